@@ -1,0 +1,6 @@
+using System.Drawing.Design;
+ 
+namespace DevExpress.Web.ASPxRichEdit {
+	class ToolboxBitmapAccess {
+	}
+}

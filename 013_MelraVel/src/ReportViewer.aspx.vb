@@ -1,0 +1,23 @@
+Option Strict On
+Option Explicit On
+
+Imports DevExpress.XtraReports.UI
+Imports FenreNix
+
+Public Class ReportViewer
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim docId As String = ""
+        If Not Request.QueryString("DocID") Is Nothing Then
+            docId = Request.QueryString("DocID").ToString()
+        End If
+        Dim rptFilePath As String = ""
+        rptFilePath = Document.GetDocumentByID(CInt(docId)).FilePath
+        Dim rptMaster As New XtraReport
+        rptMaster.LoadLayout(rptFilePath)
+        Dim dsMasterReport = rptMaster.DataSource
+        webreportViewer.OpenReport(rptMaster)
+    End Sub
+
+End Class
