@@ -721,7 +721,7 @@ End Class
 ''' </summary>
 <DataObject()> _
 Public Class ScheduleParameter
-    Inherits FenreNix.RSBase
+    Inherits RSBase
 
 #Region "Private Member Variables"
 

@@ -350,7 +350,7 @@ Public Class User
 
             Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = FenreNix.SecurityRole.GetAssignedRoles(output.ID)
+            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -397,7 +397,7 @@ Public Class User
 
             Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = FenreNix.SecurityRole.GetAssignedRoles(output.ID)
+            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -449,7 +449,7 @@ Public Class User
 
             Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = FenreNix.SecurityRole.GetAssignedRoles(output.ID)
+            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -468,7 +468,7 @@ Public Class User
 
         'If the trace logging is turned on 
         If Utilities.IsTraceLogOn = True Then
-            Dim log As New Common.Log("", "", "")
+            Dim log As New Dorveno.Common.Log("", "", "")
             log.WriteComment("Get User BLL - End")
             log.Close()
         End If

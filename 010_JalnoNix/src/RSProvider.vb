@@ -27,7 +27,7 @@ Public MustInherit Class RSProvider
             'if the instance doesn't exist, make it and return it
             If IsNothing(_instance) Then
                 'Construct new strategy object.
-                _instance = CType(Activator.CreateInstance(Type.GetType(Globals.Settings.rsWeb.ProviderType, False, True)), RSProvider)
+                _instance = CType(Activator.CreateInstance(GetType(RSProvider).Assembly.GetType(Globals.Settings.rsWeb.ProviderType, False, True)), RSProvider)
             End If
             Return _instance
         End Get

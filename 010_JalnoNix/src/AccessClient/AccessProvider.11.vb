@@ -6,7 +6,7 @@ Imports System.Collections.Generic
 Namespace AccessClient
 
     Partial Public Class AccessProvider
-        Inherits JalnoNix.RSProvider
+        Inherits Global.JalnoNix.RSProvider
 
 #Region " Methods "
 

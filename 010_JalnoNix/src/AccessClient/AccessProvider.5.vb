@@ -194,7 +194,7 @@ Namespace AccessClient
 
     Public Overrides Function GetAssignedAdminRoles(ByVal userID As Integer) As List(Of SecurityRoleDetails)
 
-      Dim adminRoles As New List(Of RSProvider.SecurityRoleDetails)
+      Dim adminRoles As New List(Of SecurityRoleDetails)
 
       Dim commandText As String = "SELECT Roles.* " & _
                                   "FROM Roles INNER JOIN UserRoles ON Roles.RoleID = UserRoles.RoleID " & _

@@ -3,7 +3,7 @@ Imports System.Data.OleDb
 Namespace AccessClient
 
     Partial Public Class AccessProvider
-        Inherits JalnoNix.RSProvider
+        Inherits Global.JalnoNix.RSProvider
 
 #Region "Schedule Layouts"
 

@@ -198,9 +198,9 @@ Namespace AccessClient
             connection.Open()
             Dim conString As String = connection.DataSource
 
-            ' The first test adds nothing. Only a ProviderType equal to "SQLServer" appends the
+            ' The first test adds nothing. Only the SQL Server ProviderType appends the
             ' database name.
-            If folder <> "Access" AndAlso folder = "SQLServer" Then
+            If folder <> "JalnoNix.AccessClient.AccessProvider" AndAlso folder = "JalnoNix.SqlClient.SQLProvider" Then
                 conString = conString & "/" & connection.Database
             End If
 

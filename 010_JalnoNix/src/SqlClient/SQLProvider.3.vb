@@ -16,8 +16,8 @@ Namespace SqlClient
             ' an existing report or connection.
             Dim strSQL As String = "INSERT INTO DynamicParameters(ReportID, ConnectionID, ParameterName, LookupSQL) VALUES (@ReportID, @ConnectionID, @ParameterName, @LookupSQL)"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@ReportID", SqlDbType.Int).Value = dynamicParameter.ReportID
@@ -35,7 +35,7 @@ Namespace SqlClient
                 ' @@IDENTITY is the last identity value made on this session in any scope, so this
                 ' query must run on the same open connection, straight after the insert and before
                 ' the Using block closes it.
-                Return CInt(New SqlClient.SqlCommand("SELECT @@IDENTITY", conn).ExecuteScalar())
+                Return CInt(New SqlCommand("SELECT @@IDENTITY", conn).ExecuteScalar())
             End Using
         End Function
 
@@ -43,8 +43,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "UPDATE DynamicParameters SET ReportID = @ReportID, ConnectionID = @ConnectionID, ParameterName = @ParameterName, LookupSQL = @LookupSQL WHERE ParameterID = @ParameterID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@ReportID", SqlDbType.Int).Value = dynamicParameter.ReportID
@@ -64,8 +64,8 @@ Namespace SqlClient
         Public Overrides Function DeleteDynamicParameterByID(ByVal parameterID As Integer) As Boolean
             Dim strSQL As String = "DELETE FROM DynamicParameters WHERE ParameterID = @ParameterID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@ParameterID", SqlDbType.Int).Value = parameterID
@@ -102,8 +102,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "DELETE FROM ExportFolder WHERE ID = @ID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@ID", SqlDbType.Int).Value = ID
@@ -118,8 +118,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "SELECT * FROM ExportFolder WHERE ID = @ID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@ID", SqlDbType.Int).Value = ID
@@ -141,8 +141,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "SELECT * FROM ExportFolder"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -156,8 +156,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "INSERT INTO ExportFolder(FolderPath, AddedBy, AddedDate, ModifiedBy, ModifiedDate) VALUES (@FolderPath, @AddedBy, @AddedDate, @ModifiedBy, @ModifiedDate)"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' Paths longer than 255 characters are cut to 255 before the insert, so the stored
@@ -172,7 +172,7 @@ Namespace SqlClient
                 ExecuteNonQuery(sqlCmd)
                 ' The insert and this identity query must share the open connection, as @@IDENTITY
                 ' is per session.
-                Return CInt(New SqlClient.SqlCommand("SELECT @@IDENTITY", conn).ExecuteScalar())
+                Return CInt(New SqlCommand("SELECT @@IDENTITY", conn).ExecuteScalar())
             End Using
         End Function
 
@@ -182,8 +182,8 @@ Namespace SqlClient
             ' fields change.
             Dim strSQL As String = "UPDATE ExportFolder SET FolderPath = @FolderPath, ModifiedBy = @ModifiedBy, ModifiedDate = @ModifiedDate WHERE ID = @ID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@FolderPath", SqlDbType.VarChar, 255).Value = record.FolderPath
@@ -213,14 +213,14 @@ Namespace SqlClient
                                    "FROM Folders INNER JOIN (FolderSecurity INNER JOIN UserRoles ON FolderSecurity.RoleID = UserRoles.RoleID) ON " & _
                                    "Folders.FolderID = FolderSecurity.FolderID WHERE UserRoles.UserID = @UserID"
             Dim ds As New DataSet
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@UserID", SqlDbType.Int).Value = userID
 
                 conn.Open()
-                Dim da As New SqlClient.SqlDataAdapter(sqlCmd)
+                Dim da As New SqlDataAdapter(sqlCmd)
 
                 ' Fill puts the rows in a table named "Table" (ds.Tables(0)). A user with no
                 ' grants gets that table empty rather than no table. The connection was opened
@@ -234,8 +234,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "SELECT * FROM FolderSecurity WHERE RoleID = @RoleID AND FolderID = @FolderID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
@@ -263,8 +263,8 @@ Namespace SqlClient
             Dim strSQL As String = "SELECT * FROM FolderSecurity WHERE RoleID = @RoleID AND FolderID = @FolderID"
             Dim bExists As Boolean = False
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
@@ -347,8 +347,8 @@ Namespace SqlClient
         Public Overrides Function DeleteLink(ByVal linkID As Integer) As Boolean
             Dim strSQL As String = "DELETE FROM Links WHERE LinkID = @LinkID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@LinkID", SqlDbType.Int).Value = linkID
@@ -363,8 +363,8 @@ Namespace SqlClient
         Public Overrides Function GetLinks() As List(Of LinkDetails)
             Dim strSQL As String = "SELECT * FROM Links"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -376,8 +376,8 @@ Namespace SqlClient
             Dim strSQL As String = "INSERT INTO Links(HyperLink, LinkDescription) " & _
                                    " VALUES (@HyperLink, @LinkDescription) "
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' HyperLink and LinkDescription are each cut at 255 characters.
@@ -397,8 +397,8 @@ Namespace SqlClient
             Dim strSQL As String = "UPDATE Links SET HyperLink = @HyperLink, LinkDescription = @LinkDescription" & _
                                    " WHERE LinkID = @LinkID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@HyperLink", SqlDbType.VarChar, 255).Value = hyperLink
@@ -419,8 +419,8 @@ Namespace SqlClient
         Public Overrides Function DeleteLoggedInUserBySessionID(ByVal sessionID As String) As Boolean
             Dim strSQL As String = "DELETE FROM LoggedInUsers WHERE SessionID = @SessionID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' The size is taken from the SessionID value, so a partial match on a longer ID
@@ -436,8 +436,8 @@ Namespace SqlClient
         Public Overrides Function DeleteLoggedInUserByUserName(ByVal userName As String) As Boolean
             Dim strSQL As String = "DELETE FROM LoggedInUsers WHERE UserID = @UserID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' The user name is matched against the UserID column, the same string
@@ -455,8 +455,8 @@ Namespace SqlClient
         Public Overrides Function DeleteLoggedInUsersByDate(ByVal loginDate As Date) As Boolean
             Dim strSQL As String = "DELETE FROM LoggedInUsers WHERE StartDate < @StartDate"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' Values are sent as SQL DateTime, which holds about one three-hundredth of a
@@ -476,8 +476,8 @@ Namespace SqlClient
             ' Oldest session first; sessions that start at the same time are ordered by UserID.
             Dim strSQL As String = "SELECT * FROM LoggedInUsers ORDER BY StartDate, UserID"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -489,8 +489,8 @@ Namespace SqlClient
             Dim strSQL As String = "INSERT INTO LoggedInUsers (SessionID, UserID, StartDate) " & _
                                   "VALUES (@SessionID, @UserID, @StartDate)"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@SessionID", SqlDbType.VarChar).Value = sessionID
@@ -513,8 +513,8 @@ Namespace SqlClient
             Dim strSQL As String = "SELECT * FROM LoggedInUsers WHERE SessionID = @SessionID"
             Dim bExists As Boolean = False
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@SessionID", SqlDbType.VarChar).Value = sessionID
@@ -542,8 +542,8 @@ Namespace SqlClient
         Public Overrides Function GetMonthlyScheduleByID(ByVal jobID As Integer) As MonthlyScheduleDetails
             Dim strSQL As String = "SELECT * FROM MonthlySchedule WHERE JobID = @JobID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
                 sqlCmd.Parameters.Add("@JobID", SqlDbType.Int).Value = jobID
                 conn.Open()
@@ -560,8 +560,8 @@ Namespace SqlClient
         Public Overrides Function DeleteMonthlyScheduleByID(ByVal ID As Integer) As Boolean
             Dim strSQL As String = "DELETE FROM MonthlySchedule WHERE JobID = @JobID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
                 sqlCmd.Parameters.Add("@JobID", SqlDbType.Int).Value = ID
                 conn.Open()
@@ -575,8 +575,8 @@ Namespace SqlClient
                                    "VariableTarget) " & _
                                     "VALUES (@JobID, @MonthlyType, @MonthlyDay, @VariableInterval, @VariableTarget)"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 ' JobID is taken from record.ID and supplied by the caller, so the schedule row is
@@ -600,8 +600,8 @@ Namespace SqlClient
                                        "VariableInterval = @VariableInterval, VariableTarget = @VariableTarget " & _
                                        "WHERE JobID = @JobID"
 
-            Using conn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As SqlConnection = New SqlConnection(ConnectionString)
+                Dim sqlCmd As SqlCommand = New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@MonthlyType", SqlDbType.Int).Value = record.MonthlyType
@@ -625,8 +625,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "SELECT * FROM Operators ORDER BY SortOrder"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -643,8 +643,8 @@ Namespace SqlClient
 
             Dim strSQL As String = "SELECT * FROM ReportConstants"
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -665,8 +665,8 @@ Namespace SqlClient
             Dim strSQL As String = "SELECT ProductName FROM ReportConstants"
             productName = ""
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 conn.Open()
@@ -697,8 +697,8 @@ Namespace SqlClient
                                    "ProductKey = @ProductKey, UseReportSecurity = @UseReportSecurity, " & _
                                    "FooterText = @FooterText, DefaultStyleSheet = @DefaultStyleSheet "
 
-            Using conn As New SqlClient.SqlConnection(ConnectionString)
-                Dim sqlCmd As New SqlClient.SqlCommand(strSQL, conn)
+            Using conn As New SqlConnection(ConnectionString)
+                Dim sqlCmd As New SqlCommand(strSQL, conn)
                 sqlCmd.CommandType = CommandType.Text
 
                 sqlCmd.Parameters.Add("@UseRowSecurity", SqlDbType.Bit).Value = reportConstant.UseRowSecurity

@@ -16,13 +16,13 @@ Partial Public Class SQLProvider
 
         Dim sSQL As String = "Select * FROM Roles "
         Select Case RoleType
-            Case JalnoNix.RSProvider.RoleType.SuperUser
+            Case Global.JalnoNix.RSProvider.RoleType.SuperUser
                 sSQL += "WHERE SuperUser = 1 "
-            Case JalnoNix.RSProvider.RoleType.Administrator
+            Case Global.JalnoNix.RSProvider.RoleType.Administrator
                 sSQL += "WHERE Administrator = 1 "
-            Case JalnoNix.RSProvider.RoleType.Publisher
+            Case Global.JalnoNix.RSProvider.RoleType.Publisher
                 sSQL += "WHERE Publisher = 1 "
-            Case JalnoNix.RSProvider.RoleType.Scheduler
+            Case Global.JalnoNix.RSProvider.RoleType.Scheduler
                 sSQL += "WHERE Scheduler = 1 "
         End Select
 

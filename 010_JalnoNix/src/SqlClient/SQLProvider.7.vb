@@ -15,7 +15,7 @@ Namespace SqlClient
         ''' before the connection opens. Zero, negative, unset and whitespace-only values are stored
         ''' as NULL, as described below.
         ''' </summary>
-        Public Overrides Function InsertScheduleJob(ByVal record As JalnoNix.ScheduleJobDetails) As Integer
+        Public Overrides Function InsertScheduleJob(ByVal record As Global.JalnoNix.ScheduleJobDetails) As Integer
             Dim sqlInsert As String
             sqlInsert = "INSERT INTO ScheduleJobs (JobDescription, ReportID, RoleID, FrequencyID, StartDate, EndDate, StartTimeHour, StartTimeMinute, StartTimeAmPm, LastExecutionDate, OutputTypeID, DisableLiveData, IsEmailReport, SendMailTo, MailFrom, MailSubject, MailBody, IsAlertReport, AlertTableColumn, SaveEmptyAlert, IsUnmanagedReport, OutputFileName, FTPHostName, FTPUserName, FTPPassword, FTPRemoteFolder, FTPFileName, FTPPort, FTPTransferType, PrinterName, HistoryDuration, HistoryType, DaysToRun, UseEachUserInRole, UseRoleForEmail, HourlyStartTime, HourlyEndTime, NextRunDate, Active, CreatedBy, CreatedDate, ModifiedBy, ModifiedDate) VALUES (@JobDescription, @ReportID, @RoleID, @FrequencyID, @StartDate, @EndDate, @StartTimeHour, @StartTimeMinute, @StartTimeAmPm, @LastExecutionDate, @OutputTypeID, @DisableLiveData, @IsEmailReport, @SendMailTo, @MailFrom, @MailSubject, @MailBody, @IsAlertReport, @AlertTableColumn, @SaveEmptyAlert, @IsUnmanagedReport, @OutputFileName, @FTPHostName, @FTPUserName, @FTPPassword, @FTPRemoteFolder, @FTPFileName, @FTPPort, @FTPTransferType, @PrinterName, @HistoryDuration, @HistoryType, @DaysToRun, @UseEachUserInRole, @UseRoleForEmail, @HourlyStartTime, @HourlyEndTime, @NextRunDate, @Active, @CreatedBy, @CreatedDate, @ModifiedBy, @ModifiedDate)"
             Dim newID As Integer
@@ -250,7 +250,7 @@ Namespace SqlClient
         ''' helper reports exactly one affected row, so an unknown JobID gives False rather than an
         ''' error. Like the insert, it requires all string properties to be non-Nothing.
         ''' </summary>
-        Public Overrides Function UpdateScheduleJob(ByVal record As JalnoNix.ScheduleJobDetails) As Boolean
+        Public Overrides Function UpdateScheduleJob(ByVal record As Global.JalnoNix.ScheduleJobDetails) As Boolean
 
             Dim sqlUpdate As String
             sqlUpdate = "UPDATE ScheduleJobs Set JobDescription = @JobDescription, ReportID = @ReportID, RoleID = @RoleID, FrequencyID = @FrequencyID, StartDate = @StartDate, EndDate = @EndDate, StartTimeHour = @StartTimeHour, StartTimeMinute = @StartTimeMinute, StartTimeAmPm = @StartTimeAmPm, LastExecutionDate = @LastExecutionDate, OutputTypeID = @OutputTypeID, DisableLiveData = @DisableLiveData, IsEmailReport = @IsEmailReport, SendMailTo = @SendMailTo, MailFrom = @MailFrom, MailSubject = @MailSubject, MailBody = @MailBody, IsAlertReport = @IsAlertReport, AlertTableColumn = @AlertTableColumn, SaveEmptyAlert = @SaveEmptyAlert, IsUnmanagedReport = @IsUnmanagedReport, OutputFileName = @OutputFileName, FTPHostName = @FTPHostName, FTPUserName = @FTPUserName, FTPPassword = @FTPPassword, FTPRemoteFolder = @FTPRemoteFolder, FTPFileName = @FTPFileName, FTPPort = @FTPPort, FTPTransferType = @FTPTransferType, PrinterName = @PrinterName, HistoryDuration = @HistoryDuration, HistoryType = @HistoryType, DaysToRun = @DaysToRun, UseEachUserInRole = @UseEachUserInRole, UseRoleForEmail = @UseRoleForEmail, HourlyStartTime = @HourlyStartTime, HourlyEndTime = @HourlyEndTime, NextRunDate = @NextRunDate, Active = @Active, ModifiedBy = @ModifiedBy, ModifiedDate = @ModifiedDate WHERE JobID = @JobID"
@@ -499,7 +499,7 @@ Namespace SqlClient
         ''' <summary>
         ''' Returns all of the user's saved layouts, sorted by LayoutName.
         ''' </summary>
-        Public Overrides Function GetScheduleLayoutByUserID(ByVal userID As Integer) As System.Collections.Generic.List(Of JalnoNix.ScheduleLayoutDetails)
+        Public Overrides Function GetScheduleLayoutByUserID(ByVal userID As Integer) As System.Collections.Generic.List(Of Global.JalnoNix.ScheduleLayoutDetails)
             Dim sqlSelect As String = "Select * FROM ScheduleLayout WHERE UserID = @UserID ORDER BY LayoutName "
             Dim results As List(Of ScheduleLayoutDetails)
 
@@ -523,7 +523,7 @@ Namespace SqlClient
         ''' query has no ORDER BY, so if several rows carry the flag, the server decides which one
         ''' is read.
         ''' </summary>
-        Public Overrides Function GetDefaultScheduleLayout(ByVal userID As Integer) As JalnoNix.ScheduleLayoutDetails
+        Public Overrides Function GetDefaultScheduleLayout(ByVal userID As Integer) As Global.JalnoNix.ScheduleLayoutDetails
             Dim sqlSelect As String = "Select * FROM ScheduleLayout WHERE UserID = @UserID And DefaultLayout = 1 "
             Dim result As ScheduleLayoutDetails
 

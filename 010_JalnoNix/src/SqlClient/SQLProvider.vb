@@ -143,7 +143,7 @@ Partial Public Class SQLProvider
 
     ''' <summary>
     ''' Builds a display string for the configured database. Example: with data source "srv01" and
-    ''' database "Reports", a "SQLServer" provider type gives "srv01/Reports". "Access" and any
+    ''' database "Reports", the SQL Server provider type gives "srv01/Reports". Access and any
     ''' other type give just "srv01".
     ''' </summary>
     Public Overrides Function GetDataSource() As String
@@ -156,9 +156,9 @@ Partial Public Class SQLProvider
         temp.Open()
         Dim dataSource As String = temp.DataSource
 
-        If type <> "Access" Then
+        If type <> "JalnoNix.AccessClient.AccessProvider" Then
 
-            If type = "SQLServer" Then
+            If type = "JalnoNix.SqlClient.SQLProvider" Then
                 dataSource = dataSource & "/" & temp.Database
             End If
 
@@ -175,7 +175,7 @@ Partial Public Class SQLProvider
 
 #Region "AlertDetail Methods"
 
-    Public Overrides Function GetAlertDetailsByJobID(ByVal jobID As Integer) As System.Collections.Generic.List(Of JalnoNix.AlertDetails)
+    Public Overrides Function GetAlertDetailsByJobID(ByVal jobID As Integer) As System.Collections.Generic.List(Of Global.JalnoNix.AlertDetails)
 
         Dim sql As String = "SELECT * FROM AlertDetail WHERE JobID = @JobID"
 
