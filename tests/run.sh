@@ -1,12 +1,26 @@
 #!/usr/bin/env bash
-# Builds Dorveno.sln and runs every test project under Mono; last line: "N passed, N failed".
+# Builds Dorveno.sln, starts the SQL Server stand-in on a free loopback port with a new database and a
+# new BasePath, points the test projects' configuration at them, runs every test project under Mono
+# and stops the stand-in by its process id. Last line: "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build Dorveno.sln -v q -nologo || exit 1
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+
+export DORVENO_TEST_BASE=$(mktemp -d /tmp/dorveno-tests.XXXXXX)
+mkdir -p "$DORVENO_TEST_BASE/Data" "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs"
+cp Data/Dorveno.config "$DORVENO_TEST_BASE/Data/"
+export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$DORVENO_TEST_BASE/Data/Dorveno.db" \
+  010_JalnoNix/src/Database/Dorveno.sql > "$DORVENO_TEST_BASE/sqlserver.log" 2>&1 &
+sqlpid=$!
+trap 'kill $sqlpid 2>/dev/null' EXIT
+for i in $(seq 50); do grep -q listening "$DORVENO_TEST_BASE/sqlserver.log" && break; sleep 0.2; done
+
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+  sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#" "$dll.config"
   out=$(mono "$runner" "$dll" -parallel none 2>&1); rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+" | tail -1)
