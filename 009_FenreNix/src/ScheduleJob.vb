@@ -254,7 +254,7 @@ End Property
 ''' Monthly also returns MinValue when it has no MonthlySchedule. mode "C" lets a future start
 ''' date take precedence.
 ''' </summary>
-Public ReadOnly Property NextScheduledRun(ByVal mode As String) As Date
+Public ReadOnly Property NextScheduledRun(Optional ByVal mode As String = "") As Date
     Get
 
         'Returns the next DateTime when report is supposed to run

@@ -75,7 +75,7 @@ Public Class CrystalReportExport
 
     Private m_PrinterName As String = ""
 
-    Private m_ScheduledJob As ScheduleJob
+    Private m_ScheduledJob As FenreNix.ScheduleJob
     Private m_EmailOutput As Boolean = True
     Private _useUserID As Boolean
     ''' <summary>
@@ -443,7 +443,7 @@ Public Class CrystalReportExport
     ''' Alert Information required to future filter the Crystal Report Data.
     ''' New Role property for this object is the role to export with and the role to deliver the report to
     ''' </remarks>
-    Sub New(ByVal ScheduleJob As ScheduleJob, ByVal AlertDetail As AlertDetail)
+    Sub New(ByVal ScheduleJob As FenreNix.ScheduleJob, ByVal AlertDetail As AlertDetail)
         ' The job's Report, its Folder and the job's Role are read without checks, so none may be
         ' Nothing.
         Me.Folder = ScheduleJob.Report.Folder.FolderName
@@ -496,7 +496,7 @@ Public Class CrystalReportExport
     ''' <remarks>
     ''' New Role property for this object is the role to export with and the role to deliver the report to
     ''' </remarks>
-    Sub New(ByVal ScheduleJob As ScheduleJob)
+    Sub New(ByVal ScheduleJob As FenreNix.ScheduleJob)
         Me.Folder = ScheduleJob.Report.Folder.FolderName
         Me.FolderID = ScheduleJob.Report.FolderID
         Me.Report = ScheduleJob.Report.FileName
@@ -556,7 +556,7 @@ Public Class CrystalReportExport
         Dim ErrorFound As Boolean = False
         Dim oCrystalReport As ReportDocument = Nothing
 
-        Dim ReportConstant As ReportConstant = ReportConstant.GetReportConstant()
+        Dim ReportConstant As FenreNix.ReportConstant = FenreNix.ReportConstant.GetReportConstant()
 
         Try
             ' The report path is BasePath\ReportFolders\<full folder path>\<report file>. The
@@ -591,12 +591,12 @@ Public Class CrystalReportExport
             If Not ErrorFound Then
 
                 'Log in to the report
-                CrystalReportHelper.DoDBLogIn(oCrystalReport.Database.Tables, m_ScheduledJob.ReportID, "")
+                CR.CrystalReportHelper.DoDBLogIn(oCrystalReport.Database.Tables, m_ScheduledJob.ReportID, "")
 
                 ' Subreports have their own table connections, so they need the login as well as
                 ' the main tables. Both logins must happen before any data is read, including
                 ' HasRecords below.
-                CrystalReportHelper.SetDBLoginForSubReports(oCrystalReport, m_ScheduledJob.ReportID)
+                CR.CrystalReportHelper.SetDBLoginForSubReports(oCrystalReport, m_ScheduledJob.ReportID)
 
                 'Export Crystal Report.
                 If ReportConstant.UseRowSecurity Then

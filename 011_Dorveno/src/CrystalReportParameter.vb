@@ -178,9 +178,9 @@ Public Class CrystalReportParameter
                 oDynParam.LookupSQL = SQL
 
                 Dim oDTR As IDataReader
-                ' DotNET goes through OLE DB. Every other provider type goes through ODBC. Both
+                ' OLEDB goes through OLE DB. Every other provider type goes through ODBC. Both
                 ' helpers return Nothing when the connection or query fails.
-                If oDynParam.ProviderType = FenreNix.DynamicParameter.RSProviderTypes.DotNET Then
+                If oDynParam.ProviderType = "OLEDB" Then
                     oDTR = SQLHelper.GetDataReader(oDynParam.ConnectString, oDynParam.LookupSQL)
                 Else
                     oDTR = SQLHelper.GetDataReaderODBC(oDynParam.ConnectString, oDynParam.LookupSQL)

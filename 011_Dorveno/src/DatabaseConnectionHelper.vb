@@ -2,6 +2,9 @@ Public Class DatabaseConnectionHelper
     Private _DatabaseConnectionIndex As Integer = 0
     Private _DatabaseConnectionType As String = ""
     Private _DatabaseConnectionName As String = ""
+    Private _DatabaseConnectionServerName As String = ""
+    Private _DatabaseConnectionDatabaseName As String = ""
+    Private _DatabaseConnectionUserID As String = ""
 
     Public Property DatabaseConnectionIndex() As Integer
         Get
@@ -27,6 +30,33 @@ Public Class DatabaseConnectionHelper
         End Get
         Set(ByVal value As String)
             _DatabaseConnectionName = value
+        End Set
+    End Property
+
+    Public Property DatabaseConnectionServerName() As String
+        Get
+            Return _DatabaseConnectionServerName
+        End Get
+        Set(ByVal value As String)
+            _DatabaseConnectionServerName = value
+        End Set
+    End Property
+
+    Public Property DatabaseConnectionDatabaseName() As String
+        Get
+            Return _DatabaseConnectionDatabaseName
+        End Get
+        Set(ByVal value As String)
+            _DatabaseConnectionDatabaseName = value
+        End Set
+    End Property
+
+    Public Property DatabaseConnectionUserID() As String
+        Get
+            Return _DatabaseConnectionUserID
+        End Get
+        Set(ByVal value As String)
+            _DatabaseConnectionUserID = value
         End Set
     End Property
 

@@ -108,7 +108,7 @@ Public Class EVSATOLog
     ''' </summary>
     Private Function GetFileName() As String
         Dim sb As New StringBuilder
-        sb.Append(Configuration.ConfigurationManager.AppSettings("BasePath"))
+        sb.Append(System.Configuration.ConfigurationManager.AppSettings("BasePath"))
         sb.Append("\Data\")
 
         m_HttpContext = HttpContext.Current

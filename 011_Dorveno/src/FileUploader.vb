@@ -41,7 +41,7 @@ Public Class FileUploader
                 Dim FolderPath As String = FenreNix.DocumentFolder.GetFullFolderPath(FolderID, False, "\")
                 ' Target folder is BasePath\ReportFolders\<folder path>\, with the folder path
                 ' joined by "\".
-                Dim FilePath As String = Configuration.ConfigurationManager.AppSettings("BasePath") & "\ReportFolders\" & FolderPath & "\"
+                Dim FilePath As String = System.Configuration.ConfigurationManager.AppSettings("BasePath") & "\ReportFolders\" & FolderPath & "\"
 
                 ' Strip the path from the uploaded filename
                 _FileName = IO.Path.GetFileName(FileName)

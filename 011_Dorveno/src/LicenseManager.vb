@@ -74,7 +74,7 @@ Public Class LicenseManager
 
     Public Sub New()
 
-        Dim rsReportConstant As ReportConstant = BLL.ReportConstant.GetReportConstant()
+        Dim rsReportConstant As BLL.ReportConstant = BLL.ReportConstant.GetReportConstant()
         If TraceLog Then
             Dim log As New EVSATOLog
             log.WriteComment("Current Culture: " & System.Globalization.CultureInfo.CurrentCulture.ToString())

@@ -1013,7 +1013,7 @@ Public Class RSCommon
     ''' on the passed object itself, so a second call with the same object appends them again.
     ''' UserIDFromRole is read only when both UseRoleForEmail and UseEachUserInRole are True.
     ''' </summary>
-    Public Shared Sub EmailReport(ByVal MyJob As ScheduleJob, ByVal AttachmentFile As String, Optional ByVal UserIDFromRole As Integer = 0)
+    Public Shared Sub EmailReport(ByVal MyJob As FenreNix.ScheduleJob, ByVal AttachmentFile As String, Optional ByVal UserIDFromRole As Integer = 0)
 
         Using mail As New MailMessage()
             ' In Visual Basic a string compared with Nothing is treated as "", so an empty

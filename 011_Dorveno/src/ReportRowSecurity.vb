@@ -16,7 +16,7 @@ Public Class ReportRowSecurity
     Private m_RowSecuritySelectionFormula As New StringBuilder
 
     Private m_RowSecurityOnlySelection As String = "" 'I know..just too sleepy at the moment to come up with a clever name!
-    Private m_RowSecurityCollection As New List(Of RowSecurity)
+    Private m_RowSecurityCollection As New List(Of FenreNix.RowSecurity)
     Private m_MatchCount As Integer
     Private _UserLogin As String = ""
     Private _UserID As Integer
@@ -96,7 +96,7 @@ Public Class ReportRowSecurity
 
         ' Rules for every role in the list are fetched together. All matching rules are later
         ' joined with AND.
-        m_RowSecurityCollection = RowSecurity.GetRowSecurityByRoleIDs(Me.Role)
+        m_RowSecurityCollection = FenreNix.RowSecurity.GetRowSecurityByRoleIDs(Me.Role)
 
         For Each Table In Me.DatabaseTables
             For Each Column In Table.Fields
@@ -139,7 +139,7 @@ Public Class ReportRowSecurity
             End If
         End If
 
-        Dim RowSecurity As RowSecurity
+        Dim RowSecurity As FenreNix.RowSecurity
         Dim MatchFolder As Boolean = False
         Dim MatchTable As Boolean = False
         Dim MatchColumn As Boolean = False

@@ -237,9 +237,9 @@ Public Class ScheduledDocumentsDataSet
     ''' because they go into query values.
     ''' </summary>
     Private Function GetHistoryHref(ByVal jobID As Integer) As String
-        Dim job As New ScheduleJob
+        Dim job As New FenreNix.ScheduleJob
 
-        job = ScheduleJob.GetScheduleJobByID(jobID)
+        job = FenreNix.ScheduleJob.GetScheduleJobByID(jobID)
 
         Return String.Format("ScheduleHistory.aspx?JobId={0}&Folder={1}&RptTitle={2}&nodeValue=D{3}", _
                              jobID, HttpUtility.UrlEncode(job.Report.Folder.FolderName), HttpUtility.UrlEncode(job.Report.Title), job.ReportID)

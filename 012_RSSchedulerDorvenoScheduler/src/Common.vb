@@ -26,7 +26,7 @@ Public Class Common
     ' of "[Date:".
     If NewFileName.Contains("[Date:") Or NewFileName.Contains("[DATE:") Then
       Dim myString As String = NewFileName
-      Dim iStart As Integer = myString.IndexOf("[Date:")
+      Dim iStart As Integer = myString.IndexOf("[Date:", StringComparison.OrdinalIgnoreCase)
       Dim sBeforeDate As String = myString.Substring(0, iStart)
       Dim sDate As String = myString.Substring(iStart + 6)
       Dim iFinish As Integer = sDate.IndexOf("]")
@@ -631,7 +631,7 @@ Public Class Common
 
     If SubjectLine.Contains("[Date:") Or SubjectLine.Contains("[DATE:") Then
       Dim myString As String = SubjectLine
-      Dim iStart As Integer = myString.IndexOf("[Date:")
+      Dim iStart As Integer = myString.IndexOf("[Date:", StringComparison.OrdinalIgnoreCase)
 
       Dim sBeforeDate As String = myString.Substring(0, iStart)
       Dim sDate As String = myString.Substring(iStart + 6)
@@ -1223,7 +1223,7 @@ Public Class Common
     ' file name, it removes no characters and adds no extension.
     If FTPFileName.Contains("[Date:") Or FTPFileName.Contains("[DATE:") Then
       Dim myString As String = FTPFileName
-      Dim iStart As Integer = myString.IndexOf("[Date:")
+      Dim iStart As Integer = myString.IndexOf("[Date:", StringComparison.OrdinalIgnoreCase)
       Dim sBeforeDate As String = myString.Substring(0, iStart)
       Dim sDate As String = myString.Substring(iStart + 6)
       Dim iFinish As Integer = sDate.IndexOf("]")

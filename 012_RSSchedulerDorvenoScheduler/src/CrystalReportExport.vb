@@ -15,9 +15,9 @@ Public Class CrystalReportExport
     Private m_ExportStartTime As DateTime
     Private m_ExportEndTime As DateTime
     Private m_ReportHistoryName As String = ""
-    Private m_ScheduledJob As ScheduleJob
+    Private m_ScheduledJob As Global.FenreNix.ScheduleJob
     Private m_IsAlertReport As Boolean
-    Private _AlertDetail As AlertDetail
+    Private _AlertDetail As Global.FenreNix.AlertDetail
     Private m_AlertReportRecordsFound As Boolean
     Private m_DestinationFileName As String
     Private m_ExportType As Integer
@@ -155,7 +155,7 @@ Public Class CrystalReportExport
     ''' <summary>
     ''' Leaves _AlertDetail Nothing, so it suits only jobs whose alert steps will not run.
     ''' </summary>
-    Public Sub New(ByVal ScheduleJob As ScheduleJob)
+    Public Sub New(ByVal ScheduleJob As Global.FenreNix.ScheduleJob)
         Me.Folder = ScheduleJob.Report.Folder.FolderName
         Me.FolderID = ScheduleJob.Report.FolderID
         Me.Report = ScheduleJob.Report.FileName
@@ -200,7 +200,7 @@ Public Class CrystalReportExport
     ''' Alert jobs use this overload. _AlertDetail is needed by GetSelectionCriteria, the alert
     ''' email and the [AlertSelectionValue] token.
     ''' </summary>
-    Public Sub New(ByVal ScheduleJob As ScheduleJob, ByVal AlertDetail As AlertDetail)
+    Public Sub New(ByVal ScheduleJob As Global.FenreNix.ScheduleJob, ByVal AlertDetail As Global.FenreNix.AlertDetail)
         Me.Folder = ScheduleJob.Report.Folder.FolderName
         Me.FolderID = ScheduleJob.Report.FolderID
         Me.Report = ScheduleJob.Report.FileName
@@ -278,7 +278,7 @@ Public Class CrystalReportExport
                 ' Refresh discards data saved in the template, so the export queries the database.
                 ReportDocument.Refresh()
             Catch ex As Exception
-                ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Could not open Crystal Report File for job " & Me.m_ScheduledJob.JobDescription & " (Job ID " & CStr(Me.m_JobId) & ")")
+                Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Could not open Crystal Report File for job " & Me.m_ScheduledJob.JobDescription & " (Job ID " & CStr(Me.m_JobId) & ")")
                 LogExceptions(ex, "Could not open Crystal Report File for job " & Me.m_ScheduledJob.JobDescription & " (Job ID " & CStr(Me.m_JobId) & ")")
                 ' This flag also stops every later step. Nothing below the load runs when the file
                 ' cannot be opened.
@@ -558,7 +558,7 @@ Public Class CrystalReportExport
                         tr = New RSLog
                         tr.WriteComment("File Export Path and Name: " & Me.m_DestinationFileName)
                         tr.Close()
-                        ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error exporting the report for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
+                        Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error exporting the report for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         LogExceptions(ex, "Error exporting the report for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         Me.m_WasExported = False
                         CrystalFileOpenError = True
@@ -693,9 +693,9 @@ Public Class CrystalReportExport
                         Try
                             ' The copy overwrites an existing file of the same name.
                             IO.File.Copy(Me.m_DestinationFileName, Me.m_UnmanagedOutputFileName, True)
-                            ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Running", "Copied file to " & Me.m_UnmanagedOutputFileName)
+                            Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Running", "Copied file to " & Me.m_UnmanagedOutputFileName)
                         Catch ex As Exception
-                            ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to output folder")
+                            Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to output folder")
                             LogExceptions(ex, "Error writing the document to the unmanaged folder (" & Me.m_UnmanagedOutputFileName & ") for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                             CrystalFileOpenError = True
                         End Try
@@ -829,7 +829,7 @@ Public Class CrystalReportExport
                             End If
 
                             MyFtp.UploadFile(Me.m_DestinationFileName, DestFileName)
-                            ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Running", "FTP file to " & Me.m_FTPHostname)
+                            Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Running", "FTP file to " & Me.m_FTPHostname)
 
                             If Common.IsTraceLogOn Then
                                 Dim debugLog As New RSLog
@@ -846,7 +846,7 @@ Public Class CrystalReportExport
                             ' The FTP was failing on the first user with the following entry in messages.log:
                             ' "Scheduler: FTP java.io.IOException: java.net.SocketException: Connection reset."
                             ' This was a permission issue with the folder it was trying to copy the .xls to.
-                            ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to FTP server")
+                            Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to FTP server")
                             LogExceptions(ex, "Could not FTP the report to the remote location for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                             CrystalFileOpenError = True
                         End Try
@@ -879,7 +879,7 @@ Public Class CrystalReportExport
                                 ' printing still goes ahead with the report's own printer setting.
                                 ReportDocument.PrintOptions.PrinterName = Me.m_PrinterName
                             Catch ex As Exception
-                                ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error setting the printer name in the report")
+                                Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error setting the printer name in the report")
                                 LogExceptions(ex, "Tried to assign the printer name in the report to the selected printer for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                             End Try
                             Try
@@ -900,7 +900,7 @@ Public Class CrystalReportExport
                                     tr.Close()
                                 End If
                             Catch ex As Exception
-                                ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer")
+                                Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer")
                                 LogExceptions(ex, "Could not print the report to the defined printer using the Crystal Reports Engine for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                                 CrystalFileOpenError = True
                             End Try
@@ -925,7 +925,7 @@ Public Class CrystalReportExport
                                 startInfo.UseShellExecute = True
                                 System.Diagnostics.Process.Start(startInfo)
                             Catch ex As Exception
-                                ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer using Adobe Reader")
+                                Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer using Adobe Reader")
                                 LogExceptions(ex, "Could not print the report to the defined printer using Adobe Reader for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                                 CrystalFileOpenError = True
                             End Try
