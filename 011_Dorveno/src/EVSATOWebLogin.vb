@@ -26,6 +26,7 @@ Public Class EVSATOWebLogin
         InvalidProductKey
         TrialLicenseExpired
         NotActive
+        SessionExpired
     End Enum
 
     Public ReadOnly Property LoginResult() As LoginStatus

@@ -15,7 +15,7 @@ Public Class AdminDashboard
         gaugeReportsRun.Value = documentsRunToday.ToString
 
         'get jobs that have run today
-        Dim runningJobs As List(Of ScheduleHistory) = FenreNix.ScheduleHistory.GetScheduleJobsRunToday
+        Dim runningJobs As List(Of FenreNix.ScheduleHistory) = FenreNix.ScheduleHistory.GetScheduleJobsRunToday
         gaugeScheduledJobs.Value = runningJobs.Count.ToString
 
 

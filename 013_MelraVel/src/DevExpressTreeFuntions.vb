@@ -129,7 +129,7 @@ Public Class DevExpressTreeFuntions
                     ' Several grant rows can match the same folder, within one table or across
                     ' tables. The FindByName checks are what stop a node from being added more
                     ' than once.
-                    Dim drsFolderSecurity() As Data.DataRow = _dtFolderSecurity.Select("FolderID = " & strFolderID)
+                    Dim drsFolderSecurity() As System.Data.DataRow = _dtFolderSecurity.Select("FolderID = " & strFolderID)
                     For Each drFSecurity As DataRow In drsFolderSecurity
                         Dim iFSParentID As Integer = CType(drFSecurity("ParentID"), Integer)
                         ' Grants on a direct child of the root attach straight under the current
@@ -165,7 +165,7 @@ Public Class DevExpressTreeFuntions
 
                 'Check whether user has security access on UserFolderSecurity table
                 If (Not _dtUserFolderSecurity Is Nothing) Then
-                    Dim drsFolderSecurity() As Data.DataRow = _dtUserFolderSecurity.Select("FolderID = " & strFolderID)
+                    Dim drsFolderSecurity() As System.Data.DataRow = _dtUserFolderSecurity.Select("FolderID = " & strFolderID)
                     For Each drFSecurity As DataRow In drsFolderSecurity
                         Dim iFSParentID As Integer = CType(drFSecurity("ParentID"), Integer)
                         If (RootFolderID = iFSParentID) Then
@@ -197,7 +197,7 @@ Public Class DevExpressTreeFuntions
 
                 'Check whether user has security access on UserDocumentSecurity table
                 If (Not _dtUserDocumentSecurity Is Nothing) Then
-                    Dim drsFolderSecurity() As Data.DataRow = _dtUserDocumentSecurity.Select("FolderID = " & strFolderID)
+                    Dim drsFolderSecurity() As System.Data.DataRow = _dtUserDocumentSecurity.Select("FolderID = " & strFolderID)
                     For Each drFSecurity As DataRow In drsFolderSecurity
                         Dim iFSParentID As Integer = CType(drFSecurity("ParentID"), Integer)
                         If (RootFolderID = iFSParentID) Then
@@ -239,7 +239,7 @@ Public Class DevExpressTreeFuntions
     Private Shared Function LoadParent(ByRef objTree As ASPxTreeView, ByVal node As TreeViewNode) As TreeViewNode
         ' The name prefix is dropped before parsing, so "F42" gives folder 42.
         Dim iCurFolderID As Integer = CType(node.Name.Substring(1), Integer)
-        Dim drsFolders() As Data.DataRow = _dsFolders.Tables(0).Select("FolderID = " & iCurFolderID.ToString)
+        Dim drsFolders() As System.Data.DataRow = _dsFolders.Tables(0).Select("FolderID = " & iCurFolderID.ToString)
         Dim i As Integer = 0
         Dim len As Integer = drsFolders.Length
         ' Both branches return, so only the first matching folder row is ever used.

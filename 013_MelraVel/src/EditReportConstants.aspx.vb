@@ -86,7 +86,7 @@ Public Class EditReportConstants
     Protected WithEvents ASPxbtnCancel As Global.DevExpress.Web.ASPxButton
 
     Private Sub ASPxbtnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ASPxbtnSave.Click
-        Dim RSC As ReportConstant = ReportConstant.GetReportConstant()
+        Dim RSC As FenreNix.ReportConstant = FenreNix.ReportConstant.GetReportConstant()
 
         'IntegratedSecurity
         If chkUseWindowsUserId.Checked Then
@@ -214,9 +214,9 @@ Public Class EditReportConstants
 
         'Update print mode for none LogOn Print URL request
         If optPrintPDF.Checked Then
-            ReportViewerOptions.UpdateReportViewerOption("pdf")
+            FenreNix.ReportViewerOptions.UpdateReportViewerOption("pdf")
         Else
-            ReportViewerOptions.UpdateReportViewerOption("ActiveX")
+            FenreNix.ReportViewerOptions.UpdateReportViewerOption("ActiveX")
         End If
 
         'Default Report Viewer and default print viewer.
@@ -331,7 +331,7 @@ Public Class EditReportConstants
 
         Utilities.UpdateDorvenoConfig("SchedulerFTPLogType", Me.ASPxcboFTPLog.SelectedItem.Value.ToString)
         RSC.ProductKey = Me.ASPxtxtProductKey.Text
-        ReportConstant.UpdateReportConstant(RSC)
+        FenreNix.ReportConstant.UpdateReportConstant(RSC)
 
         Dim lm As New LicenseManager
 
@@ -352,12 +352,12 @@ Public Class EditReportConstants
     End Sub
 
     Private Sub ASPxbtnPurgeCache_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ASPxbtnPurgeCache.Click, ASPxPurgeCache1.Click
-        RSBase.PurgeCache("")
+        FenreNix.RSBase.PurgeCache("")
     End Sub
 
     Private Sub ASPxbtnTestEmail_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ASPxbtnTestEmail.Click
         If ASPxtxtEmailTestAddress.Text.Trim.Length > 0 Then
-            Dim ProdName As String = ReportConstant.GetReportConstantProductName
+            Dim ProdName As String = FenreNix.ReportConstant.GetReportConstantProductName
 
             Dim TestMessage As String = ""
             If ProdName.Trim.Length > 0 Then
@@ -380,10 +380,10 @@ Public Class EditReportConstants
     End Sub
 
     Protected Sub btnNextRunDate_Click(sender As Object, e As EventArgs) Handles btnNextRunDate.Click
-        Dim lstJobs As New List(Of ScheduleJob)
-        Dim ActiveJob As New ScheduleJob
+        Dim lstJobs As New List(Of FenreNix.ScheduleJob)
+        Dim ActiveJob As New FenreNix.ScheduleJob
         Try
-            lstJobs = ScheduleJob.GetScheduleJobs
+            lstJobs = FenreNix.ScheduleJob.GetScheduleJobs
         Catch ex As Exception
             Dim MyTrace As New EVSATOLog
             MyTrace.WriteComment("Error getting the list of jobs to update the NextRunDate value")
@@ -393,7 +393,7 @@ Public Class EditReportConstants
 
         Try
             For Each ActiveJob In lstJobs
-                ScheduleJob.UpdateNextRunDate(ActiveJob.NextScheduledRun, ActiveJob.ID)
+                FenreNix.ScheduleJob.UpdateNextRunDate(ActiveJob.NextScheduledRun, ActiveJob.ID)
             Next
         Catch ex As Exception
             Dim MyTrace As New EVSATOLog
@@ -407,7 +407,7 @@ Public Class EditReportConstants
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
-        Dim ProdName As String = ReportConstant.GetReportConstantProductName
+        Dim ProdName As String = FenreNix.ReportConstant.GetReportConstantProductName
 
         If ProdName.Trim.Length > 0 Then
             Me.Page.Title = ProdName & " :: " & Me.Page.Title
@@ -437,7 +437,7 @@ Public Class EditReportConstants
     End Sub
 
     Private Sub PopulateControls()
-        Dim RSC As ReportConstant = ReportConstant.GetReportConstant()
+        Dim RSC As FenreNix.ReportConstant = FenreNix.ReportConstant.GetReportConstant()
         '   Populate
         'IntegratedSecurity
         chkUseWindowsUserId.Checked = Utilities.GetDorvenoConfigBooleanValue("UseIntegratedSecurity", "0")
@@ -450,7 +450,7 @@ Public Class EditReportConstants
 
         'PrintMode for none LogOn Print URL request
         Try
-            If ReportViewerOptions.GetReportViewerGlobalPrintMode = "pdf" Then
+            If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode = "pdf" Then
                 optPrintPDF.Checked = True
             Else
                 optPrintActiveX.Checked = True
@@ -727,20 +727,20 @@ Public Class EditReportConstants
         Dim strNewValue As String = ""
         Dim ListOfUsers As List(Of FenreNix.User) = FenreNix.User.GetAllUsers(0)
         For Each ActiveUser As FenreNix.User In ListOfUsers
-            strNewValue = Crypto.EncryptData(ActiveUser.Password)
+            strNewValue = Dorveno.Common.Crypto.EncryptData(ActiveUser.Password)
             FenreNix.User.UpdatePassword(strNewValue, ActiveUser.ID)
         Next
-        RSBase.PurgeCache("user")
+        FenreNix.RSBase.PurgeCache("user")
 
         Dim ListOfDBs As List(Of DataConnection) = DataConnection.GetDatabaseConnections(0)
         Dim strNewString As String = ""
         For Each ActiveDB As DataConnection In ListOfDBs
             If Not ActiveDB.Password Is Nothing AndAlso ActiveDB.Password.Trim.Length > 0 Then
-                strNewValue = Crypto.EncryptData(ActiveDB.Password)
+                strNewValue = Dorveno.Common.Crypto.EncryptData(ActiveDB.Password)
                 DataConnection.UpdateDatabaseConnectionPassword(ActiveDB.ID, strNewValue)
             End If
             If Not ActiveDB.ConnectString Is Nothing AndAlso ActiveDB.ConnectString.Trim.Length > 0 Then
-                strNewString = Crypto.EncryptData(ActiveDB.ConnectString)
+                strNewString = Dorveno.Common.Crypto.EncryptData(ActiveDB.ConnectString)
                 DataConnection.UpdateDatabaseConnectionString(ActiveDB.ID, strNewString)
 
             End If
@@ -752,20 +752,20 @@ Public Class EditReportConstants
         Dim strNewValue As String = ""
         Dim ListOfUsers As List(Of FenreNix.User) = FenreNix.User.GetAllUsers(0)
         For Each ActiveUser As FenreNix.User In ListOfUsers
-            strNewValue = Crypto.DecryptData(ActiveUser.Password)
+            strNewValue = Dorveno.Common.Crypto.DecryptData(ActiveUser.Password)
             FenreNix.User.UpdatePassword(strNewValue, ActiveUser.ID)
         Next
-        RSBase.PurgeCache("user")
+        FenreNix.RSBase.PurgeCache("user")
 
         Dim ListOfDBs As List(Of DataConnection) = DataConnection.GetDatabaseConnections(0)
         Dim strNewString As String = ""
         For Each ActiveDB As DataConnection In ListOfDBs
             If Not ActiveDB.Password Is Nothing AndAlso ActiveDB.Password.Trim.Length > 0 Then
-                strNewValue = Crypto.DecryptData(ActiveDB.Password)
+                strNewValue = Dorveno.Common.Crypto.DecryptData(ActiveDB.Password)
                 DataConnection.UpdateDatabaseConnectionPassword(ActiveDB.ID, strNewValue)
             End If
             If Not ActiveDB.ConnectString Is Nothing AndAlso ActiveDB.ConnectString.Trim.Length > 0 Then
-                strNewString = Crypto.DecryptData(ActiveDB.ConnectString)
+                strNewString = Dorveno.Common.Crypto.DecryptData(ActiveDB.ConnectString)
                 DataConnection.UpdateDatabaseConnectionString(ActiveDB.ID, strNewString)
             End If
         Next

@@ -13,7 +13,7 @@ Imports Telerik.Web.UI
 Partial Public Class EditSchedule
     Inherits System.Web.UI.Page
 
-    Private Sub PopulateControls(ByVal objUser As dorveno.BLL.User, ByVal mode As String)
+    Private Sub PopulateControls(ByVal objUser As FenreNix.User, ByVal mode As String)
         Try
             Dim sCurrentFolder As String
             Dim objScheduleJob As ScheduleJob
@@ -43,7 +43,7 @@ Partial Public Class EditSchedule
             Else
                 txtJobDescription.Text = "Copy of " & objScheduleJob.JobDescription
             End If
-            sCurrentFolder = dorveno.BLL.DocumentFolder.GetFullFolderPath(objScheduleJob.Report.FolderID, False, "/")
+            sCurrentFolder = FenreNix.DocumentFolder.GetFullFolderPath(objScheduleJob.Report.FolderID, False, "/")
             If mode = "edit" Then
                 lblScheduleName.Text = objScheduleJob.JobDescription & "<br />Location: " & sCurrentFolder
             Else
@@ -98,7 +98,7 @@ Partial Public Class EditSchedule
             'set the defaults for the month section -assume monthly
             If objScheduleJob.FrequencyID = 5 Or objScheduleJob.FrequencyID = 6 Then
                 If Not objScheduleJob.MonthlySchedule Is Nothing Then
-                    If objScheduleJob.MonthlySchedule.MonthlyType = MonthlyScheduleType.SpecificDayOfMonth Then
+                    If objScheduleJob.MonthlySchedule.MonthlyType = ScheduleJob.MonthlyType.SpecificDay Then
                         ASPxrdoSpecificDay.Checked = True
                         ASPxrdoVariable.Checked = False
                         If objScheduleJob.MonthlySchedule.MonthlyDay > 0 Then
@@ -269,8 +269,8 @@ Partial Public Class EditSchedule
                 ASPxtxtFTPFileName.ClientEnabled = False
                 ASPxchkFTPFilename.Checked = True
             End If
-            Dim doc As dorveno.BLL.Document
-            doc = dorveno.BLL.Document.GetDocumentByID(objScheduleJob.ReportID)
+            Dim doc As FenreNix.Document
+            doc = FenreNix.Document.GetDocumentByID(objScheduleJob.ReportID)
             Select Case doc.ReportType.ToLower
                 Case "crystal report"
                     If objScheduleJob.PrinterName <> Nothing Then

@@ -25,12 +25,12 @@ Partial Class EditSchedule
             If (sMode = Nothing) Then
                 sMode = "C"
             End If
-            Dim myScheduleJob As New ScheduleJob
+            Dim myScheduleJob As New FenreNix.ScheduleJob
             If (sMode = "C") Then
                 ' In "C" mode the stored job is loaded first, so fields this method does not set,
                 ' or sets only conditionally, keep their saved values. A new job starts from
                 ' ScheduleJob's defaults.
-                myScheduleJob = ScheduleJob.GetScheduleJobByID(CType(lblJobID.Text, Integer))
+                myScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(CType(lblJobID.Text, Integer))
             End If
             myScheduleJob.Active = chkActive.Checked
             myScheduleJob.JobDescription = txtJobDescription.Text
@@ -214,7 +214,7 @@ Partial Class EditSchedule
             If (sMode = "C") Then
                 intScheduleJobID = CType(lblJobID.Text, Integer)
                 myScheduleJob.ID = intScheduleJobID
-                ScheduleJob.UpdateScheduleJob(myScheduleJob)
+                FenreNix.ScheduleJob.UpdateScheduleJob(myScheduleJob)
                 ' Parameters are deleted and then rebuilt by SaveParameters from the posted form,
                 ' so every save replaces the job's whole parameter set. This delete must come
                 ' before SaveParameters, or the new rows are added to the old ones.
@@ -225,7 +225,7 @@ Partial Class EditSchedule
 
                 myScheduleJob.CreatedBy = thisUser.ID
                 myScheduleJob.AddedDate = Date.Now()
-                intScheduleJobID = ScheduleJob.InsertScheduleJob(myScheduleJob)
+                intScheduleJobID = FenreNix.ScheduleJob.InsertScheduleJob(myScheduleJob)
                 ' The new ID is written back to lblJobID and to the job object, because
                 ' SaveParameters, the monthly row and every option below are keyed on it.
                 lblJobID.Text = intScheduleJobID.ToString
@@ -287,7 +287,7 @@ Partial Class EditSchedule
 
             ' Runs after the insert or update, so intScheduleJobID is the saved job's ID in both
             ' modes.
-            ScheduleJob.UpdateNextRunDate(myScheduleJob.NextScheduledRun(sMode), intScheduleJobID)
+            FenreNix.ScheduleJob.UpdateNextRunDate(myScheduleJob.NextScheduledRun(sMode), intScheduleJobID)
 
             If (Not ASPxcboHourlyInterval.SelectedItem Is Nothing) Then
                 ScheduleOption.InsertScheduleOption(intScheduleJobID, "HourlyInterval", ASPxcboHourlyInterval.SelectedItem.Value.ToString())
@@ -427,7 +427,7 @@ Partial Class EditSchedule
     ''' P{x} for the value, and so on) for x from 0 through Count inclusive. An index whose type
     ''' matches no case writes nothing.
     ''' </summary>
-    Private Sub SaveParameters(ByVal MyScheduleJob As ScheduleJob)
+    Private Sub SaveParameters(ByVal MyScheduleJob As FenreNix.ScheduleJob)
         Dim intCount As Integer = CType(Request.Form("Count"), Integer)
         Dim x As Integer = 0
         For x = 0 To intCount

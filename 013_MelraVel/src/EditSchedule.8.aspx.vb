@@ -572,22 +572,22 @@ Partial Public Class EditSchedule : Inherits System.Web.UI.Page
         If _historyType <> "off" Then
             ' An empty job label skips the purge.
             If lblJobID.Text.Trim.Length > 0 Then
-                Dim histories As List(Of ScheduleHistory) = ScheduleHistory.GetScheduleHistoryByJobID(CInt(lblJobID.Text))
+                Dim histories As List(Of FenreNix.ScheduleHistory) = FenreNix.ScheduleHistory.GetScheduleHistoryByJobID(CInt(lblJobID.Text))
 
                 ' For "items", the first maxItems entries in the order GetScheduleHistoryByJobID
                 ' returns them are kept and the rest are deleted. With maxItems 30 and 45 entries,
                 ' entries 31 to 45 go. A limit of 0 deletes every entry.
-                For Each history As ScheduleHistory In histories
+                For Each history As FenreNix.ScheduleHistory In histories
                     If _historyType = "items" Then
                         counter = counter + 1
 
                         If counter > maxItems Then
-                            ScheduleHistory.DeleteScheduleHistoryByHistoryID(history.HistoryID)
+                            FenreNix.ScheduleHistory.DeleteScheduleHistoryByHistoryID(history.HistoryID)
                         End If
 
                     ElseIf _historyType = "days" Then
                         If history.StartTime < deleteHistoryBeforeDate Then
-                            ScheduleHistory.DeleteScheduleHistoryByHistoryID(history.HistoryID)
+                            FenreNix.ScheduleHistory.DeleteScheduleHistoryByHistoryID(history.HistoryID)
                         End If
                     End If
                 Next

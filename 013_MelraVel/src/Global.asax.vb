@@ -35,8 +35,8 @@ Public Class Global_asax
         pageName = Me.Request.Url.Segments(Me.Request.Url.Segments.Length - 1)
         ' Viewer requests skip the update check here and the Windows sign-in below.
         If pageName.ToLower <> "crviewer.aspx" Then
-            Dim oReportConstants As New ReportConstant
-            oReportConstants = ReportConstant.GetReportConstant
+            Dim oReportConstants As New FenreNix.ReportConstant
+            oReportConstants = FenreNix.ReportConstant.GetReportConstant
             Dim oUpdate As New RSUpdate
             ' The version comes from the assembly that defines ReportConstant, so version 5.2.1
             ' sets Major 5, Minor 2 and Build 1.
@@ -74,12 +74,12 @@ Public Class Global_asax
                     oErrorLog.WriteComment("Login Result: " & oWebLogin.LoginResult.ToString)
                     oErrorLog.Close()
                 End If
-                ' Only the statuses listed below redirect; Success and any other value let the
+                ' Only the statuses listed below redirect; LoginSucceeded and any other value let the
                 ' request continue.
                 Select Case oWebLogin.LoginResult
-                    Case EVSATOWebLogin.LoginStatus.Success
+                    Case EVSATOWebLogin.LoginStatus.LoginSucceeded
                         Exit Select
-                    Case EVSATOWebLogin.LoginStatus.UserNotActive
+                    Case EVSATOWebLogin.LoginStatus.NotActive
                         Dim oErrorLog As New EVSATOLog
                         oErrorLog.WriteEntry("Global.asax: Session_Start", "Message", "User (" & LoginName & ") is Not Active")
                         oErrorLog.Close()
@@ -94,7 +94,7 @@ Public Class Global_asax
                             Response.Redirect(Me.Request.Url.PathAndQuery)
                         End If
                         Exit Sub
-                    Case EVSATOWebLogin.LoginStatus.Failed
+                    Case EVSATOWebLogin.LoginStatus.AuthenticationFailed
                         Dim oErrorLog As New EVSATOLog
                         oErrorLog.WriteEntry("Global.asax: Session_Start", "Message", "Login Failed for " & LoginName)
                         oErrorLog.Close()
@@ -112,13 +112,13 @@ Public Class Global_asax
                         oErrorLog.Close()
                         Response.Redirect("ApplicationError.aspx?Error=017&Page=Global.aspx")
                         Exit Sub
-                    Case EVSATOWebLogin.LoginStatus.TrialExpired
+                    Case EVSATOWebLogin.LoginStatus.TrialLicenseExpired
                         Dim oErrorLog As New EVSATOLog
                         oErrorLog.WriteEntry("Global.asax: Session_Start", "Message", "Trial License Has Expired")
                         oErrorLog.Close()
                         Response.Redirect("ApplicationError.aspx?Error=018&Page=Global.aspx")
                         Exit Sub
-                    Case EVSATOWebLogin.LoginStatus.LicensesInUse
+                    Case EVSATOWebLogin.LoginStatus.AllLicensesInUse
                         Dim oErrorLog As New EVSATOLog
                         oErrorLog.WriteEntry("Global.asax: Session_Start", "Message", "All Licenses Are In Use")
                         oErrorLog.Close()

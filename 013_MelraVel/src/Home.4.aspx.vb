@@ -309,14 +309,14 @@ Partial Public Class Home
                     LoadWordDocument(DocID)
                 Case "PowerPoint", "Acrobat"
                     'Insert the row into tblRepDocumentUsage
-                    DocumentUsage.InsertDocumentUsage(DocID, intUserID, Now)
+                    FenreNix.DocumentUsage.InsertDocumentUsage(DocID, intUserID, Now)
                     Dim strRelativeURLPath As String = String.Format("ReportFolders/{0}/{1}", DocumentFolder.GetFullFolderPath(oDoc.FolderID, False, "/"), oDoc.FileName)
                     strRunReportScript = "<script>window.open('" & System.Web.HttpUtility.JavaScriptStringEncode(strRelativeURLPath) & "','_blank');</script>"
                     Me.Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "openOfficeDoc", strRunReportScript)
                     Return True
                 Case "Hyperlink"
                     'Insert the row into tblRepDocumentUsage
-                    DocumentUsage.InsertDocumentUsage(DocID, intUserID, Now)
+                    FenreNix.DocumentUsage.InsertDocumentUsage(DocID, intUserID, Now)
                     strRunReportScript = "<script>window.open('" & System.Web.HttpUtility.JavaScriptStringEncode(oDoc.FileName) & "','_blank');</script>"
                     Me.Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "openWebsite", strRunReportScript)
                     Return True
@@ -404,7 +404,7 @@ Partial Public Class Home
                 Else
                     CrystalReportViewer1.HyperlinkTarget = "_self"
                 End If
-                If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+                If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                     CrystalReportViewer1.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
                 Else
                     CrystalReportViewer1.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX
@@ -422,7 +422,7 @@ Partial Public Class Home
                     CrystalReportViewer2.HyperlinkTarget = "_self"
                 End If
 
-                If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+                If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                     CrystalReportViewer2.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
                 Else
                     CrystalReportViewer2.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX
@@ -440,7 +440,7 @@ Partial Public Class Home
                     CrystalReportViewer3.HyperlinkTarget = "_self"
                 End If
 
-                If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+                If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                     CrystalReportViewer3.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
                 Else
                     CrystalReportViewer3.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX
@@ -458,7 +458,7 @@ Partial Public Class Home
                     CrystalReportViewer4.HyperlinkTarget = "_self"
                 End If
 
-                If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+                If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                     CrystalReportViewer4.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
                 Else
                     CrystalReportViewer4.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX
@@ -476,7 +476,7 @@ Partial Public Class Home
                     CrystalReportViewer5.HyperlinkTarget = "_self"
                 End If
 
-                If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+                If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                     CrystalReportViewer5.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
                 Else
                     CrystalReportViewer5.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX

@@ -20,6 +20,6 @@ Partial Public Class HomeTest
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents rsTreeNav As Global.DevExpress.Web.ASPxTreeView.ASPxTreeView
+    Protected WithEvents rsTreeNav As Global.DevExpress.Web.ASPxTreeView
 
 End Class

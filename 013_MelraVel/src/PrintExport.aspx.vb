@@ -33,7 +33,7 @@ Public Class PrintExport
         If objUser.IsSuperUser = False Then
             UserID = objUser.ID
         End If
-        Dim objPE As New FenreNix.RestrictedReportCollection
+        Dim objPE As New Dorveno.RestrictedReportCollection
         objPE.GetAllFromDB(UserID)
         Me.grdPrintExport.DataSource = objPE
         Me.grdPrintExport.DataBind()
@@ -50,7 +50,7 @@ Public Class PrintExport
         ' The key is read by row position, so the grid must still match the list it was last bound
         ' to.
         Dim PrintExportID As Integer = CInt(Me.grdPrintExport.DataKeys(e.Item.ItemIndex))
-        FenreNix.RestrictedReport.DeleteFromDB(PrintExportID)
+        Dorveno.RestrictedReport.DeleteFromDB(PrintExportID)
         PopulateGrid()
     End Sub
     Private Sub grdPrintExport_ItemCreated(ByVal sender As System.Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles grdPrintExport.ItemCreated

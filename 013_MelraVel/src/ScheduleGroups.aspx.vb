@@ -22,7 +22,7 @@ Public Class ScheduleGroups
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         'For Page Title
-        Dim AppTitle As String = ReportConstant.GetReportConstantProductName()
+        Dim AppTitle As String = FenreNix.ReportConstant.GetReportConstantProductName()
         If AppTitle.Trim.Length > 0 Then
             Page.Title = AppTitle & " :: " & Page.Title
         End If
@@ -85,21 +85,21 @@ Public Class ScheduleGroups
     ''' </summary>
     Private Shared Sub RunGroupNow(ByVal groupID As String)
         'Load all the scheduled jobs from this group
-        Dim groupJobs As List(Of ScheduleGroupJob) = ScheduleGroupJob.GetScheduleGroupJobsByGroupID(CInt(groupID))
-        Dim objScheduleGroup As New ScheduleGroup
-        objScheduleGroup = ScheduleGroup.GetScheduleGroupByID(CInt(groupID))
+        Dim groupJobs As List(Of FenreNix.ScheduleGroupJob) = FenreNix.ScheduleGroupJob.GetScheduleGroupJobsByGroupID(CInt(groupID))
+        Dim objScheduleGroup As New FenreNix.ScheduleGroup
+        objScheduleGroup = FenreNix.ScheduleGroup.GetScheduleGroupByID(CInt(groupID))
 
         Dim exportFiles As New ArrayList
 
         If objScheduleGroup.RoleID > 0 AndAlso objScheduleGroup.UseEachUserInRole Then
             'Send Individual System Reports to each user in the Role
-            Dim roleUsers As List(Of User) = User.GetUsersInRole(objScheduleGroup.RoleID)
+            Dim roleUsers As List(Of User) = FenreNix.User.GetUsersInRole(objScheduleGroup.RoleID)
             For Each roleUser As User In roleUsers
                 ' Cleared for each member so one member's files are never sent to another.
                 exportFiles.Clear()
-                For Each groupJob As ScheduleGroupJob In groupJobs
-                    Dim recScheduleJob As ScheduleJob
-                    recScheduleJob = ScheduleJob.GetScheduleJobByID(groupJob.JobID)
+                For Each groupJob As FenreNix.ScheduleGroupJob In groupJobs
+                    Dim recScheduleJob As FenreNix.ScheduleJob
+                    recScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(groupJob.JobID)
 
                     Dim expRpt As New CrystalReportExport(recScheduleJob)
                     expRpt.UserIDFromRole = roleUser.ID
@@ -110,11 +110,11 @@ Public Class ScheduleGroups
                     ' A history row is written whether or not the export succeeded. Only the
                     ' status text differs, and the member's address is stored as the recipient.
                     If expRpt.WasExported Then
-                        ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName,
+                        FenreNix.ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName,
                                                               expRpt.FileType, "Success", expRpt.ExportStartTime, expRpt.ExportEndTime,
                                                               expRpt.ExportExecutionTime, roleUser.Email, "Y", expRpt.ScheduleJobMessage, 0, False)
                     Else
-                        ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName,
+                        FenreNix.ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName,
                                                               expRpt.FileType, "Failed", expRpt.ExportStartTime, expRpt.ExportEndTime,
                                                               expRpt.ExportExecutionTime, roleUser.Email, "Y", expRpt.ScheduleJobMessage, 0, False)
                     End If
@@ -130,9 +130,9 @@ Public Class ScheduleGroups
             Next
         Else
             'Send out the Group Reports
-            For Each groupJob As ScheduleGroupJob In groupJobs
-                Dim recScheduleJob As ScheduleJob
-                recScheduleJob = ScheduleJob.GetScheduleJobByID(groupJob.JobID)
+            For Each groupJob As FenreNix.ScheduleGroupJob In groupJobs
+                Dim recScheduleJob As FenreNix.ScheduleJob
+                recScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(groupJob.JobID)
 
                 Dim expRpt As New CrystalReportExport(recScheduleJob)
                 'Pass the Role - to allow export for each user in the Role
@@ -147,9 +147,9 @@ Public Class ScheduleGroups
                 If expRpt.WasExported Then
                     ' In this mode the recipient stored in history is the export's SendMailTo, not
                     ' a member address.
-                    ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName, expRpt.FileType, "Success", expRpt.ExportStartTime, expRpt.ExportEndTime, expRpt.ExportExecutionTime, expRpt.SendMailTo, "Y", expRpt.ScheduleJobMessage, 0, False)
+                    FenreNix.ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName, expRpt.FileType, "Success", expRpt.ExportStartTime, expRpt.ExportEndTime, expRpt.ExportExecutionTime, expRpt.SendMailTo, "Y", expRpt.ScheduleJobMessage, 0, False)
                 Else
-                    ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName, expRpt.FileType, "Failed", expRpt.ExportStartTime, expRpt.ExportEndTime, expRpt.ExportExecutionTime, expRpt.SendMailTo, "Y", expRpt.ScheduleJobMessage, 0, False)
+                    FenreNix.ScheduleHistory.InsertScheduleHistory(expRpt.HistoryID, recScheduleJob.ID, expRpt.ScheduleHistoryFileName, expRpt.FileType, "Failed", expRpt.ExportStartTime, expRpt.ExportEndTime, expRpt.ExportExecutionTime, expRpt.SendMailTo, "Y", expRpt.ScheduleJobMessage, 0, False)
                 End If
                 If objScheduleGroup.IsEmailReport Then
                     exportFiles.Add(expRpt.DestinationFileName)
@@ -164,7 +164,7 @@ Public Class ScheduleGroups
         End If
     End Sub
 
-    Private Shared Sub EmailOutput(objScheduleGroup As ScheduleGroup, outputFiles As ArrayList, Optional UserIDInRole As Integer = 0)
+    Private Shared Sub EmailOutput(objScheduleGroup As FenreNix.ScheduleGroup, outputFiles As ArrayList, Optional UserIDInRole As Integer = 0)
         Using message As New MailMessage()
             ' When MailFrom is empty, From is left unset and must come from the SMTP mail settings
             ' in the configuration.
@@ -196,7 +196,7 @@ Public Class ScheduleGroups
                     ' UserIDInRole of 0 means no user, so nothing is sent in this branch.
                     If UserIDInRole > 0 Then
                         Dim u As New User
-                        u = User.GetUserByID(UserIDInRole)
+                        u = FenreNix.User.GetUserByID(UserIDInRole)
                         mailTo = u.Email
                     End If
 
@@ -256,7 +256,7 @@ Public Class ScheduleGroups
 
     End Sub
 
-    Private Shared Sub MergeFilesAndSend(objScheduleGroup As ScheduleGroup, outputFiles As ArrayList, Optional UserIDInRole As Integer = 0)
+    Private Shared Sub MergeFilesAndSend(objScheduleGroup As FenreNix.ScheduleGroup, outputFiles As ArrayList, Optional UserIDInRole As Integer = 0)
 
         Dim pdfOutput As String = ""
         ' The timestamp goes down to hundredths of a second, so repeated runs of one group get

@@ -13,7 +13,7 @@ Public Class ScheduleError
         ' A missing or blank ID skips the lookup and shows the same fallback text as a blank
         ' stored message.
         If (Not strHistoryID Is Nothing) AndAlso (strHistoryID.Trim.Length > 0) Then
-            Dim sch As ScheduleHistory = ScheduleHistory.GetScheduleHistoryByHistoryID(strHistoryID)
+            Dim sch As FenreNix.ScheduleHistory = FenreNix.ScheduleHistory.GetScheduleHistoryByHistoryID(strHistoryID)
             If sch.JobMessage.Trim.Length > 0 Then
                 ' Encoded because a Literal writes its text as raw markup.
                 litErrorMessage.Text = HttpUtility.HtmlEncode(sch.JobMessage)

@@ -9,10 +9,10 @@ Partial Public Class ScheduledReports
     Private _currentGridLayout As String
 
     Public Sub Page_Load(Sender As Object, Args As EventArgs) Handles Me.Load
-        _rsUser = DorvenoWeb.GetUserFromSession
+        _rsUser = DorvenoWeb.CommonWeb.GetUserFromSession
 
         If Not Page.IsPostBack Then
-            Dim ProductName As String = ReportConstant.GetReportConstantProductName
+            Dim ProductName As String = FenreNix.ReportConstant.GetReportConstantProductName
             If ProductName.Trim.Length > 0 Then
                 Page.Title = ProductName & " :: " & Page.Title
             End If
@@ -92,7 +92,7 @@ Partial Public Class ScheduledReports
         Session("scheduleSelectedRowKey") = jobId
         Select Case e.ButtonID
             Case "btnRun"
-                Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                 Dim outputExt As String = ""
                 Select Case job.OutputTypeID
                     Case 1
@@ -120,9 +120,9 @@ Partial Public Class ScheduledReports
                 End Select
                 Dim newGUID As Guid = Guid.NewGuid
                 Dim guidString As String = newGUID.ToString
-                ScheduleHistory.InsertScheduleHistoryQueue(guidString, jobId, outputExt,
+                FenreNix.ScheduleHistory.InsertScheduleHistoryQueue(guidString, jobId, outputExt,
                                                            "QueuedOnDemand", Now)
-                ScheduleLog.InsertScheduleLog(jobId, guidString, "Queued On Demand", "Job added to queue")
+                FenreNix.ScheduleLog.InsertScheduleLog(jobId, guidString, "Queued On Demand", "Job added to queue")
                 ASPxWebControl.SetCallbackErrorMessage("")
                 Me.lblMessage.Text = "The job has been added to the queue."
             Case "btnEdit"
@@ -131,7 +131,7 @@ Partial Public Class ScheduledReports
                 If currentUser.IsSuperUser Then
                     ASPxWebControl.RedirectOnCallback(nextUrl)
                 ElseIf currentUser.IsAdministrator Then
-                    Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                    Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                     If SecurityRole.CheckPermissionsForAdmin(currentUser.ID, job.Report.FolderID) Then
                         ASPxWebControl.RedirectOnCallback(nextUrl)
                     Else
@@ -139,7 +139,7 @@ Partial Public Class ScheduledReports
                     End If
                 ElseIf currentUser.IsScheduler Then
                     If RSCommon.ReadDorvenoConfig("LimitSchedulers") = "1" Then
-                        Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                        Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                         If currentUser.ID = job.CreatedBy Then
                             ASPxWebControl.RedirectOnCallback(nextUrl)
                         Else
@@ -158,7 +158,7 @@ Partial Public Class ScheduledReports
                 If currentUser.IsSuperUser Then
                     ASPxWebControl.RedirectOnCallback(nextUrl)
                 ElseIf currentUser.IsAdministrator Then
-                    Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                    Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                     If SecurityRole.CheckPermissionsForAdmin(currentUser.ID, job.Report.FolderID) Then
                         ASPxWebControl.RedirectOnCallback(nextUrl)
                     Else
@@ -166,7 +166,7 @@ Partial Public Class ScheduledReports
                     End If
                 ElseIf currentUser.IsScheduler Then
                     If RSCommon.ReadDorvenoConfig("LimitSchedulers") = "1" Then
-                        Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                        Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                         If currentUser.ID = job.CreatedBy Then
                             ASPxWebControl.RedirectOnCallback(nextUrl)
                         Else
@@ -180,7 +180,7 @@ Partial Public Class ScheduledReports
                     Me.lblMessage.Text = "You do not have permission to copy this job"
                 End If
             Case "btnHistory"
-                Dim job As ScheduleJob = ScheduleJob.GetScheduleJobByID(jobId)
+                Dim job As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(jobId)
                 Dim folder = job.Report.Folder.FolderName
                 Dim document = job.Report.FileName
                 Dim nextUrl = String.Format("ScheduleHistory.aspx?JobId={0}&Folder={1}&RptTitle={2}", jobId, folder,

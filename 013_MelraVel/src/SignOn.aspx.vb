@@ -87,16 +87,16 @@ Public Class SignOn
                     Case EVSATOWebLogin.LoginStatus.NotActive
                         ErrorMessageRow.Visible = True
                         ctlErrorMsg.InnerHtml = "This user is not active"
-                    Case EVSATOWebLogin.LoginStatus.Passed
+                    Case EVSATOWebLogin.LoginStatus.LoginSucceeded
                         FormsAuthentication.SetAuthCookie(TSUserID, False)
                         Response.Redirect("Home.aspx")
-                    Case EVSATOWebLogin.LoginStatus.IDNotFound
+                    Case EVSATOWebLogin.LoginStatus.AuthenticationFailed
                         ctlErrorMsg.InnerHtml = "* Invalid log in credentials."
-                    Case EVSATOWebLogin.LoginStatus.LicenseKeyError
+                    Case EVSATOWebLogin.LoginStatus.InvalidProductKey
                         msg2 = "Invalid Product License<br /><br />You do not have a valid license to use this software."
                         ctlErrorMsg2.InnerHtml = msg2
                         TrialMessageRow.Visible = False
-                    Case EVSATOWebLogin.LoginStatus.TrialExpired
+                    Case EVSATOWebLogin.LoginStatus.TrialLicenseExpired
                         ctlErrorMsg2.InnerHtml = ""
                         ErrorMessageRow.Visible = False
                         TrialMsgCell.InnerHtml = mgr.TrialMessage
@@ -138,7 +138,7 @@ Public Class SignOn
             Case Dorveno.EVSATOWebLogin.LoginStatus.NotActive
                 ErrorMessageRow.Visible = True
                 ctlErrorMsg.InnerHtml = "This user is not active"
-            Case Dorveno.EVSATOWebLogin.LoginStatus.Passed
+            Case Dorveno.EVSATOWebLogin.LoginStatus.LoginSucceeded
                 Try
                     FormsAuthentication.RedirectFromLoginPage(UserID, False)
                 Catch ex As Exception
@@ -147,14 +147,14 @@ Public Class SignOn
                     msgLog.WriteEntry("Stack Trace", "Error: ", ex.StackTrace)
                     msgLog.Close()
                 End Try
-            Case Dorveno.EVSATOWebLogin.LoginStatus.IDNotFound
+            Case Dorveno.EVSATOWebLogin.LoginStatus.AuthenticationFailed
                 ErrorMessageRow.Visible = True
                 ctlErrorMsg.InnerHtml = "Invalid log in credentials."
-            Case Dorveno.EVSATOWebLogin.LoginStatus.LicenseKeyError
+            Case Dorveno.EVSATOWebLogin.LoginStatus.InvalidProductKey
                 msg = "Invalid Product License<br /><br />You do not have a valid license to use this software."
                 ctlErrorMsg2.InnerHtml = msg
                 TrialMessageRow.Visible = False
-            Case Dorveno.EVSATOWebLogin.LoginStatus.TrialExpired
+            Case Dorveno.EVSATOWebLogin.LoginStatus.TrialLicenseExpired
                 msg = "Your " & mgr.TrialLength & " day trial license has expired."
                 ctlErrorMsg2.InnerHtml = ""
                 ErrorMessageRow.Visible = False
@@ -195,7 +195,7 @@ Public Class SignOn
             Case Dorveno.EVSATOWebLogin.LoginStatus.NotActive
                 ErrorMessageRow.Visible = True
                 ctlErrorMsg.InnerHtml = "This user is not active"
-            Case Dorveno.EVSATOWebLogin.LoginStatus.Passed
+            Case Dorveno.EVSATOWebLogin.LoginStatus.LoginSucceeded
                 Try
                     FormsAuthentication.RedirectFromLoginPage(UserId, False)
                 Catch ex As Exception
@@ -204,14 +204,14 @@ Public Class SignOn
                     log.WriteEntry("Stack Trace", "Error: ", ex.StackTrace)
                     log.Close()
                 End Try
-            Case Dorveno.EVSATOWebLogin.LoginStatus.IDNotFound
+            Case Dorveno.EVSATOWebLogin.LoginStatus.AuthenticationFailed
                 ErrorMessageRow.Visible = True
                 ctlErrorMsg.InnerHtml = "Invalid log in credentials."
-            Case Dorveno.EVSATOWebLogin.LoginStatus.LicenseKeyError
+            Case Dorveno.EVSATOWebLogin.LoginStatus.InvalidProductKey
                 msg = "Invalid Product License<br /><br />You do not have a valid license to use this software."
                 ctlErrorMsg2.InnerHtml = msg
                 TrialMessageRow.Visible = False
-            Case Dorveno.EVSATOWebLogin.LoginStatus.TrialExpired
+            Case Dorveno.EVSATOWebLogin.LoginStatus.TrialLicenseExpired
                 msg = "Your " & mgr.TrialLength & " day trial license has expired."
                 ctlErrorMsg2.InnerHtml = ""
                 ErrorMessageRow.Visible = False

@@ -67,7 +67,7 @@ Partial Class TrustedUsers
         Dim txtIncomingUser As System.Web.UI.WebControls.TextBox = e.Item.FindControl("txtIncomingUser")
         Dim ddlUserIdList As System.Web.UI.WebControls.DropDownList = e.Item.FindControl("ddlUserIdList")
         ' DataKeys at the row index give the record ID to update.
-        FenreNix.TrustedUsers.UpdateTrustedUser(CInt(grdTrustedUsers.DataKeys(e.Item.ItemIndex)), CInt(ddlUserIdList.SelectedItem.Value), txtIncomingUser.Text)
+        FenreNix.TrustedUsers.UpdateTrustedUserFromGrid(CInt(grdTrustedUsers.DataKeys(e.Item.ItemIndex)), CInt(ddlUserIdList.SelectedItem.Value), txtIncomingUser.Text)
         grdTrustedUsers.EditItemIndex = -1
         PopulateTrustedUsers()
     End Sub

@@ -84,7 +84,7 @@ Public Class CRViewer
 
         'Remnant from legacy crystal viewer with postbacks and sessions, but we encounter the same thing in a shared context with RSE
         If Not Session(reportToLoad) Is Nothing Then
-            If IsTraceLogOn Then
+            If Dorveno.RSCommon.IsTraceLogOn Then
                 Dim log As New EVSATOLog
                 log.WriteComment("CRViewer.PageInit - Get report from Session")
                 log.Close()
@@ -96,7 +96,7 @@ Public Class CRViewer
     End Sub
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim productName As String = ReportConstant.GetReportConstantProductName
+        Dim productName As String = FenreNix.ReportConstant.GetReportConstantProductName
 
         If productName.Trim.Length > 0 Then
             Me.Page.Title = productName & " :: " & Me.Page.Title
@@ -104,7 +104,7 @@ Public Class CRViewer
 
         If Not Page.IsPostBack Then
 
-            If IsTraceLogOn() Then
+            If Dorveno.RSCommon.IsTraceLogOn() Then
                 Dim log As New EVSATOLog
                 log.WriteComment("CRViewer.aspx_PageLoad - First time run, doing cleanup")
                 log.Close()
@@ -169,7 +169,7 @@ Public Class CRViewer
         End If
 
         Try
-            If IsTraceLogOn() Then
+            If Dorveno.RSCommon.IsTraceLogOn() Then
                 Dim log As New EVSATOLog
                 log.WriteComment("CRViewer.aspx_LoadReport - Getting Report information from DB")
                 log.Close()
@@ -232,7 +232,7 @@ Public Class CRViewer
             If strUserName.Length > 0 Then
                 If GetDorvenoConfigBooleanValue("RSExpressUseEncryptedUserName", "0") Then
                     strUserName = strUserName.Replace(" ", "+")
-                    strUserName = Crypto.DecryptData(strUserName)
+                    strUserName = Dorveno.Common.Crypto.DecryptData(strUserName)
                 End If
                 If strUserName.Trim.Length = 0 Then
                     Response.Redirect("ApplicationError.aspx?Error=030&Page=CRViewer.aspx", True)
@@ -266,7 +266,7 @@ Public Class CRViewer
                 Return False
             End Try
 
-            If IsTraceLogOn() Then
+            If Dorveno.RSCommon.IsTraceLogOn() Then
                 Dim log As New EVSATOLog
                 log.WriteComment("CRViewer.aspx_LoadReport - Report loaded into CR Report document object")
                 log.WriteEntry("CRViewer.LoadReport", "Check the DB Login", "Tables in the report: " & _CrystalReport.Database.Tables.Count)
@@ -274,10 +274,10 @@ Public Class CRViewer
             End If
 
             'use new method for non desktop applications
-            CrystalReportHelper.DoDBLogIn(_CrystalReport.Database.Tables, intDocID, String.Empty)
+            Dorveno.CR.CrystalReportHelper.DoDBLogIn(_CrystalReport.Database.Tables, intDocID, String.Empty)
 
             'Set subreport logins
-            CrystalReportHelper.SetDBLoginForSubReports(_CrystalReport, intDocID)
+            Dorveno.CR.CrystalReportHelper.SetDBLoginForSubReports(_CrystalReport, intDocID)
 
             ' Check what format the report should be opened in
             ' Check the Web Config to see what format will be used (ReportViewer key's value) eg: value="CRWebViewer"
@@ -301,12 +301,12 @@ Public Class CRViewer
             _CrystalReport.RecordSelectionFormula = objReportRowSecurity.GetRowSecurity
 
             'Set any Properties, Formulas and dynamic params
-            CrystalReportParameter.FillRSDynamicParameters(intDocID, _CrystalReport, objRSUser)
+            Dorveno.CR.CrystalReportParameter.FillRSDynamicParameters(intDocID, _CrystalReport, objRSUser)
 
             Session.Add("CRReportRSExpress_" & intDocID, _CrystalReport)
 
 
-            If IsTraceLogOn() Then
+            If Dorveno.RSCommon.IsTraceLogOn() Then
                 Dim log As New EVSATOLog
                 log.WriteComment("CRViewer.aspx_LoadReport - Report ready to be sent to viewer")
                 log.Close()
@@ -315,11 +315,11 @@ Public Class CRViewer
             'check if parameters are needed
             If _CrystalReport.ParameterFields.Count > 0 AndAlso strEncodedParameters.Length > 0 Then
                 'there are parameters needed and they were passed to the viewer
-                Dim objCRParameter As New CrystalReportParameter
+                Dim objCRParameter As New Dorveno.CR.CrystalReportParameter
                 objCRParameter.EnterParametersFromArray(_CrystalReport, arParameters)
 
                 'insert a row into the report usage table
-                Call DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
+                Call FenreNix.DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
 
                 'check the report format
                 If reportViewer.ToLower = "pdf" Then
@@ -368,7 +368,7 @@ Public Class CRViewer
 
             ElseIf _CrystalReport.ParameterFields.Count = 0 Then
                 'insert a row into the report usage table
-                Call DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
+                Call FenreNix.DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
 
                 'check the report format
                 If reportViewer.ToLower = "pdf" Then
@@ -448,7 +448,7 @@ Public Class CRViewer
                     Response.Redirect("CRViewerPDF.aspx?DocID=" & intDocID & "&viewer=editablertf", True)
                 Else
                     'insert a row into the report usage table
-                    Call DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
+                    Call FenreNix.DocumentUsage.InsertDocumentUsage(intDocID, objRSUser.ID, Now)
 
                     'use the crystal viewer control
                     _usingCrystalViewerControl = True
@@ -509,7 +509,7 @@ Public Class CRViewer
         End If
         'set the global print mode
         Try
-            If ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
+            If FenreNix.ReportViewerOptions.GetReportViewerGlobalPrintMode() = "pdf" Then
                 CrystalReportViewer1.PrintMode = CrystalDecisions.Web.PrintMode.Pdf
             Else
                 CrystalReportViewer1.PrintMode = CrystalDecisions.Web.PrintMode.ActiveX
