@@ -1,0 +1,1 @@
+<%@ Application Inherits="MelraVel.Global_asax" %>
