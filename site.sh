@@ -1,8 +1,9 @@
 #!/usr/bin/env bash
 # Starts or stops the portal on 127.0.0.1: the SQL Server stand-in, Mono's FastCGI server with the
 # site, and nginx in front of it.   bash site.sh start | stop
-# SITE_PORT (default 8080) is the one place the site's port is set. SITE_DIR, DB_PORT, DB_FILE and
-# RUN_DIR let the tests run a copy of the site on their own database; DB_PORT=none starts no stand-in.
+# SITE_PORT (default 8080) is the one place the site's port is set. The SMTP stand-in (port 2525, as
+# in the configs) writes the mail as .eml files into Data/Mail. SITE_DIR, DB_PORT, DB_FILE and RUN_DIR
+# let the tests run a copy of the site on their own database; DB_PORT=none starts no stand-ins.
 set -uo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
@@ -14,7 +15,7 @@ RUN_DIR=${RUN_DIR:-$ROOT/run}
 FCGI_PORT=${FCGI_PORT:-$((SITE_PORT + 1000))}
 
 stop() {
-  for name in nginx fastcgi sqlserver; do
+  for name in nginx fastcgi sqlserver smtp; do
     [ -f "$RUN_DIR/$name.pid" ] && kill "$(cat "$RUN_DIR/$name.pid")" 2>/dev/null
     rm -f "$RUN_DIR/$name.pid"
   done
@@ -28,6 +29,8 @@ start)
     dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DB_PORT" "$DB_FILE" 010_JalnoNix/src/Database/Dorveno.sql > "$RUN_DIR/sqlserver.log" 2>&1 &
     echo $! > "$RUN_DIR/sqlserver.pid"
     for i in $(seq 50); do grep -q listening "$RUN_DIR/sqlserver.log" && break; sleep 0.2; done
+    dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll 2525 Data/Mail > "$RUN_DIR/smtp.log" 2>&1 &
+    echo $! > "$RUN_DIR/smtp.pid"
   fi
   MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$SITE_DIR" /socket=tcp:127.0.0.1:$FCGI_PORT > "$RUN_DIR/fastcgi.log" 2>&1 &
   echo $! > "$RUN_DIR/fastcgi.pid"

@@ -15,7 +15,10 @@ export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$DORVENO_TEST_BASE/Data/Dorveno.db" \
   010_JalnoNix/src/Database/Dorveno.sql > "$DORVENO_TEST_BASE/sqlserver.log" 2>&1 &
 sqlpid=$!
-trap 'kill $sqlpid 2>/dev/null; RUN_DIR="$DORVENO_TEST_BASE/run" bash site.sh stop' EXIT
+smtp_port=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll "$smtp_port" "$DORVENO_TEST_BASE/Data/Mail" > "$DORVENO_TEST_BASE/smtp.log" 2>&1 &
+smtppid=$!
+trap 'kill $sqlpid $smtppid 2>/dev/null; RUN_DIR="$DORVENO_TEST_BASE/run" bash site.sh stop' EXIT
 for i in $(seq 50); do grep -q listening "$DORVENO_TEST_BASE/sqlserver.log" && break; sleep 0.2; done
 
 # The site's tests run a copy of the site on the test database and BasePath, with the tests'
@@ -23,14 +26,14 @@ for i in $(seq 50); do grep -q listening "$DORVENO_TEST_BASE/sqlserver.log" && b
 site="$DORVENO_TEST_BASE/site"
 cp -r 013_MelraVel/src "$site" && rm -rf "$site/obj" && cp tests/Site.Tests/TestSignOn.aspx "$site/"
 mkdir -p "$DORVENO_TEST_BASE/Data/Mail" "$DORVENO_TEST_BASE/Data/ScheduledOutput" "$DORVENO_TEST_BASE/Style"
-sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#g; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#</configuration>#<location path=\"TestSignOn.aspx\"><system.web><authorization><allow users=\"*\" /></authorization></system.web></location></configuration>#" "$site/web.config"
+sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#g; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#; s#</configuration>#<location path=\"TestSignOn.aspx\"><system.web><authorization><allow users=\"*\" /></authorization></system.web></location></configuration>#" "$site/web.config"
 export SITE_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 SITE_DIR="$site" DB_PORT=none RUN_DIR="$DORVENO_TEST_BASE/run" bash site.sh start > /dev/null
 
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-  sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#key=\"SiteUrl\" value=\"[^\"]*\"#key=\"SiteUrl\" value=\"http://127.0.0.1:$SITE_PORT\"#" "$dll.config"
-  out=$(mono "$runner" "$dll" -parallel none 2>&1); rc=$?
+  sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#key=\"SiteUrl\" value=\"[^\"]*\"#key=\"SiteUrl\" value=\"http://127.0.0.1:$SITE_PORT\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#" "$dll.config"
+  out=$(timeout 1800 mono "$runner" "$dll" -parallel none 2>&1); rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+" | tail -1)
   if [ -z "$line" ]; then status=1; failed=$((failed + 1)); continue; fi

@@ -250,9 +250,9 @@ Public Class ReportRowSecurity
                             Counter += 1
 
                             'Remove the value from the variable
-                            If ColumnValue.Length > EndPosition + 1 Then
+                            If EndPosition > 0 AndAlso ColumnValue.Length > EndPosition + 1 Then
                                 If StartPosition >= 0 Then
-                                    ColumnValue = ColumnValue.Remove(StartPosition, EndPosition + 1)
+                                    ColumnValue = ColumnValue.Remove(0, EndPosition + 1)
                                 End If
                             Else
                                 ColumnValue = ""

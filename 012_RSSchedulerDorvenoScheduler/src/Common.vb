@@ -717,7 +717,7 @@ Public Class Common
 
               End Select
               ' Drops the trailing comma: "5,7," becomes "5,7".
-              paramValue = paramValue.Remove(paramValue.LastIndexOf(","))
+              If paramValue.Contains(",") Then paramValue = paramValue.Remove(paramValue.LastIndexOf(","))
               SubjectLine = SubjectLine.Replace(TokenVariable, paramValue)
             End If
           End If

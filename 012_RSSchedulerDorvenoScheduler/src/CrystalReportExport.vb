@@ -411,7 +411,7 @@ Public Class CrystalReportExport
                 End If
 
                 Dim bSaveOutput As Boolean = True
-                Dim strSaveOutputEnabled As String = ScheduleOption.GetOptionValueByJobIDAndDescription(m_JobId, "SaveOutputEnabled")
+                Dim strSaveOutputEnabled As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(m_JobId, "SaveOutputEnabled")
                 Dim SaveOutputEnabled As Boolean = False
 
                 If strSaveOutputEnabled.Trim.Length > 0 Then
@@ -427,7 +427,7 @@ Public Class CrystalReportExport
                         ' above. HasRecords is only meaningful after it, so this must stay after
                         ' SetParameterValues.
                         ReportDocument.ReadRecords() ' This method has returned an error: "Invalid Format" while trying to load and read a report in CR XI
-                        Dim strSaveOutputValue As String = ScheduleOption.GetOptionValueByJobIDAndDescription(m_JobId, "SaveOutputValue")
+                        Dim strSaveOutputValue As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(m_JobId, "SaveOutputValue")
                         If strSaveOutputValue.Trim.Length > 0 Then
                             Select Case strSaveOutputValue
                                 ' "empty" keeps the output only when the report returns no rows.
@@ -639,7 +639,7 @@ Public Class CrystalReportExport
                         ' With "yes", only the folder part of the configured path is kept.
                         ' "Out\old.pdf" becomes "Out\" plus the report history name and file type.
                         ' A path with no "\" leaves OutputPath empty.
-                        If ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "UseOutputFileName") = "yes" Then
+                        If Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "UseOutputFileName") = "yes" Then
                             Dim LastSlash As Integer = Me.m_UnmanagedOutputFileName.LastIndexOf("\") + 1
                             Dim OutputPath As String = Me.m_UnmanagedOutputFileName.Substring(0, LastSlash)
 
@@ -757,7 +757,7 @@ Public Class CrystalReportExport
                             MyFtp.PreferredKeyExchangeMethods = CType(255, SSHKeyExchangeMethod)
 
                             Dim strFTPType As String
-                            strFTPType = ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPType")
+                            strFTPType = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPType")
                             ' Any FTPType other than "sftp" uses plain FTP.
                             Select Case strFTPType
                                 Case "standard"
@@ -781,7 +781,7 @@ Public Class CrystalReportExport
                             End If
 
                             Dim strFTPConnectMode As String
-                            strFTPConnectMode = ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPConnectMode")
+                            strFTPConnectMode = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPConnectMode")
                             ' An unrecognised connect mode leaves the library default in place.
                             Select Case strFTPConnectMode
                                 Case "active"
@@ -792,7 +792,7 @@ Public Class CrystalReportExport
                             End Select
 
                             Dim strFTPPassphrase As String
-                            strFTPPassphrase = ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPPassphrase")
+                            strFTPPassphrase = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(Me.m_JobId, "FTPPassphrase")
                             ' The passphrase is set only when present. It is used when the
                             ' connection authenticates with a client private key.
                             If strFTPPassphrase.Trim.Length > 0 Then

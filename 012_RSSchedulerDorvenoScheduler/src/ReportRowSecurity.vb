@@ -279,9 +279,9 @@ Public Class ReportRowSecurity
                 Segment = ""
               End If
               x += 1
-              If CompareValue.Length > SecondQuote + 1 Then
+              If SecondQuote > 0 AndAlso CompareValue.Length > SecondQuote + 1 Then
                 If FirstQuote >= 0 Then
-                  CompareValue = CompareValue.Remove(FirstQuote, SecondQuote + 1)
+                  CompareValue = CompareValue.Remove(0, SecondQuote + 1)
                 End If
               Else
                 CompareValue = ""

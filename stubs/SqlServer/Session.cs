@@ -240,7 +240,7 @@ sealed class Session
             w.I32(0);  // user type
             w.U16(1);  // nullable
             TypeInfo(w, kinds[i]);
-            var name = r.GetName(i);
+            var name = System.Text.RegularExpressions.Regex.Replace(r.GetName(i), @":\d+$", "");
             w.BVarChar(name.Length > 128 ? name[..128] : name);
         }
         foreach (var row in rows)

@@ -1,0 +1,69 @@
+Imports CrystalDecisions.CrystalReports.Engine
+Imports FenreNix
+
+Public Class RowSecurityTests
+
+    Private Shared ReadOnly Admin As User = User.GetUserByUserName("admin")
+
+    Private Shared Function NewUser(ByVal login As String, ByVal userID2 As String) As Integer
+        Dim u As New User With {.UserLogin = login, .Password = "pw", .Active = True, .UserID2 = userID2}
+        Return User.InsertUser(u)
+    End Function
+
+    Private Shared Function NewRole(ByVal name As String, ByVal userID As Integer) As Integer
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole(name, "", False, False, False, False, 0)
+        UserRoles.InsertUserRole(roleID, userID, 0, 0, "admin")
+        Return roleID
+    End Function
+
+    Private Shared Function NewFolder(ByVal name As String) As Integer
+        Return DocumentFolder.InsertIntoDB(name, DocumentFolder.GetRootFolderID(), "", Admin)
+    End Function
+
+    <Fact>
+    Public Sub RulesOfTheUsersRoleAreAddedToTheReportsOwnSelection()
+        Dim userID As Integer = NewUser("rs_north_south", "")
+        Dim roleID As Integer = NewRole("RS Regional", userID)
+        Dim folderID As Integer = NewFolder("RSRegional")
+        RowSecurity.InsertRowSecurityFromGrid(roleID, folderID, "Orders", "Region", "IN", "North, South")
+        RowSecurity.InsertRowSecurityFromGrid(roleID, folderID, "Orders", "Amount", ">", "50")
+        Dim doc As ReportDocument = Rpt.Open("rowsec1", "<report><selection>{Orders.Amount} &lt; 1000</selection>" &
+            Rpt.OrdersTable("", "North:20", "South:80", "East:90", "North:500", "South:2000") & "</report>")
+
+        Dim security As New Dorveno.ReportRowSecurity(doc.Database.Tables, "RSRegional", userID, doc.RecordSelectionFormula, "rs_north_south")
+        doc.RecordSelectionFormula = security.GetRowSecurity()
+
+        Assert.Equal("({Orders.Amount} < 1000) and ({Orders.Region} = 'North' OR {Orders.Region} = 'South' ) AND {Orders.Amount} > 50", doc.RecordSelectionFormula)
+        Assert.Equal(New String() {"""South"",""80""", """North"",""500"""}, Rpt.CsvRows(doc))
+    End Sub
+
+    <Fact>
+    Public Sub RulesOfAllRolesInTheFolderApplyWithUserIDTokensAndQuotesByFieldType()
+        Dim userID As Integer = NewUser("rs_two_roles", "East")
+        Dim firstRole As Integer = NewRole("RS First", userID)
+        Dim secondRole As Integer = NewRole("RS Second", userID)
+        Dim folderID As Integer = NewFolder("RSTwoRoles")
+        Dim otherFolderID As Integer = NewFolder("RSElsewhere")
+        RowSecurity.InsertRowSecurityFromGrid(firstRole, folderID, "ALL", "Region", "=", "@USERID2")
+        RowSecurity.InsertRowSecurityFromGrid(secondRole, folderID, "Orders", "Amount", "<=", "50")
+        RowSecurity.InsertRowSecurityFromGrid(secondRole, otherFolderID, "Orders", "Region", "=", "West")
+        Dim doc As ReportDocument = Rpt.Open("rowsec2", "<report>" & Rpt.OrdersTable("") & "</report>")
+
+        Dim security As New Dorveno.ReportRowSecurity(doc.Database.Tables, "rstworoles", userID, "", "rs_two_roles")
+
+        Assert.Equal("{Orders.Region} = 'East' AND {Orders.Amount} <= 50", security.GetRowSecurity())
+    End Sub
+
+    <Fact>
+    Public Sub QuotedInListIsSplitAtItsQuotesWhateverTheSpacing()
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("RS Quoted", "", False, False, False, False, 0)
+        Dim folderID As Integer = NewFolder("RSQuoted")
+        RowSecurity.InsertRowSecurityFromGrid(roleID, folderID, "Orders", "Region", "IN", "'North', 'South','East' ")
+        Dim doc As ReportDocument = Rpt.Open("rowsec3", "<report>" & Rpt.OrdersTable("") & "</report>")
+
+        Dim security As New Dorveno.ReportRowSecurity(doc.Database.Tables, "RSQuoted", roleID.ToString, "")
+
+        Assert.Equal("({Orders.Region} = 'North' OR {Orders.Region} = 'South' OR {Orders.Region} = 'East' )", security.GetRowSecurity())
+    End Sub
+
+End Class

@@ -1,0 +1,214 @@
+Imports FenreNix
+Imports JalnoNix
+Imports PdfSharp.Pdf.IO
+
+''' <summary>
+''' Each test puts its job into the database as the site does and runs one scheduler pass
+''' (LookForMissedJobs, WatchDBForJobs, WatchForGroups, ScheduleHistoryCleanup) behind the licence check.
+''' </summary>
+Public Class SchedulerTests
+
+    <Fact>
+    Public Sub DueJobIsExportedMailedAndRecorded()
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(AddReport("S2Due", OrdersReport), "Due job", "due.reader@example.com"))
+
+        RunPass()
+
+        Dim history As ScheduleHistory = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single()
+        Assert.Equal("Success", history.Status)
+        Assert.True(PdfReader.Open(Path.Combine(OutputFolder, history.FileName), PdfDocumentOpenMode.Import).PageCount > 0)
+        Assert.Single(MailsTo("due.reader@example.com"))
+        Assert.Contains(ScheduleLog.GetScheduleLogByJobID(jobID), Function(l) l.Status = "Complete")
+        Assert.True(ScheduleJob.GetScheduleJobByID(jobID).NextRunDate > Date.Now)
+    End Sub
+
+    <Fact>
+    Public Sub MissedJobIsQueuedAndRun()
+        Dim job As ScheduleJob = NewJob(AddReport("S3Missed", OrdersReport), "Missed job", "")
+        job.NextRunDate = ThisMinute().AddMinutes(-3)
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+
+        RunPass()
+
+        Assert.Equal("Success", ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().Status)
+        Assert.Contains(ScheduleLog.GetScheduleLogByJobID(jobID), Function(l) l.Notes = "Added missed job to the queue")
+    End Sub
+
+    <Fact>
+    Public Sub OnDemandRequestFromTheSiteIsRun()
+        Dim job As ScheduleJob = NewJob(AddReport("S3Demand", OrdersReport), "On demand", "")
+        job.NextRunDate = ThisMinute().AddDays(1)
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleHistory.InsertScheduleHistoryQueue(Guid.NewGuid.ToString, jobID, "pdf", "QueuedOnDemand", Date.Now.AddMinutes(1))
+
+        RunPass()
+
+        Assert.Equal("Success", ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().Status)
+    End Sub
+
+    <Fact>
+    Public Sub AlertJobMakesOneExportPerAlertDetail()
+        Dim job As ScheduleJob = NewJob(AddReport("S4Alert", OrdersReport), "Alert job", "")
+        job.IsAlertReport = True
+        job.AlertTableColumn = "{Orders.Region}"
+        job.OutputTypeID = 4
+        job.IsEmailReport = True
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleOption.InsertScheduleOption(jobID, "OutputFileName", "Alert [AlertSelectionValue]")
+        SiteProvider.GeneralData.InsertAlertDetail(New AlertDetails(0, jobID, "North", "north@example.com", "="))
+        SiteProvider.GeneralData.InsertAlertDetail(New AlertDetails(0, jobID, "South", "south@example.com", "="))
+
+        RunPass()
+
+        Dim histories As List(Of ScheduleHistory) = ScheduleHistory.GetScheduleHistoryByJobID(jobID)
+        Assert.Equal(2, histories.Count)
+        Assert.All(histories, Sub(h) Assert.Equal("Success", h.Status))
+        Dim north As String = File.ReadAllText(Path.Combine(OutputFolder, "Alert North.csv"))
+        Assert.Contains("North", north)
+        Assert.DoesNotContain("South", north)
+        Assert.Contains("South", File.ReadAllText(Path.Combine(OutputFolder, "Alert South.csv")))
+        Assert.Single(MailsTo("north@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub EachUserInRoleGetsOnlyTheRowsTheirRowSecurityAllows()
+        Dim reportID As Integer = AddReport("S4Rows", OrdersReport)
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions", "", False, False, False, True, 0)
+        For Each login As String In {"North", "South"}
+            User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower & ".user@example.com", .Password = "x", .Active = True})
+            UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
+        Next
+        RowSecurity.InsertRowSecurity(New RowSecurity With {.RoleID = roleID, .FolderID = Document.GetDocumentByID(reportID).FolderID, .Table = "Orders", .Column = "Region", .RowOperator = "=", .Value = "@USERID"})
+        Dim job As ScheduleJob = NewJob(reportID, "Each user", "")
+        job.OutputTypeID = 4
+        job.RoleID = roleID
+        job.UseEachUserInRole = True
+        job.UseRoleForEmail = True
+        job.IsEmailReport = True
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        Dim constants As ReportConstant = ReportConstant.GetReportConstant()
+        constants.UseRowSecurity = True
+        ReportConstant.UpdateReportConstant(constants)
+
+        Try
+            RunPass()
+        Finally
+            constants.UseRowSecurity = False
+            ReportConstant.UpdateReportConstant(constants)
+        End Try
+
+        Dim outputs As List(Of String) = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Select(Function(h) File.ReadAllText(Path.Combine(OutputFolder, h.FileName))).ToList()
+        Assert.Equal(2, outputs.Count)
+        Assert.Single(outputs, Function(t) t.Contains("North") AndAlso Not t.Contains("South"))
+        Assert.Single(outputs, Function(t) t.Contains("South") AndAlso Not t.Contains("North"))
+        Assert.Single(MailsTo("south.user@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub OutputFileNameTokensExpand()
+        Dim report As String = OrdersReport.Replace("<table", "<parameter name=""Region"" type=""string""/><table")
+        Dim job As ScheduleJob = NewJob(AddReport("S2Tokens", report), "Tokens", "")
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleOption.InsertScheduleOption(jobID, "OutputFileName", "Orders [JobID] [Date:yyyy-MM-dd] [Parameter1]")
+        ScheduleParameter.InsertScheduleParameter(jobID, "Region", "North", True, False)
+
+        RunPass()
+
+        Dim expected As String = String.Format("Orders {0} {1:yyyy-MM-dd} North.pdf", jobID, Date.Now)
+        Assert.Equal(expected, ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().FileName)
+        Assert.True(File.Exists(Path.Combine(OutputFolder, expected)))
+    End Sub
+
+    <Fact>
+    Public Sub SubjectWithRangeParameterTokenIsMailed()
+        Dim report As String = OrdersReport.Replace("<table", "<parameter name=""Amount"" type=""number"" kind=""range"" multiple=""false""/><table")
+        Dim job As ScheduleJob = NewJob(AddReport("S6Range", report), "Range", "range.reader@example.com")
+        job.MailSubject = "Orders [Parameter1] [JobID]"
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleParameter.InsertScheduleParameter(jobID, "Amount", "1", True, False)
+        ScheduleParameter.InsertScheduleParameter(jobID, "Amount", "15", True, False)
+
+        RunPass()
+
+        Assert.Contains("Subject: Orders  " & jobID, MailsTo("range.reader@example.com").Single())
+    End Sub
+
+    <Fact>
+    Public Sub UnmanagedCopyPrintAndNonCrystalDocumentAreDelivered()
+        Dim target As String = Path.Combine(BasePath, "Unmanaged")
+        Directory.CreateDirectory(target)
+        Dim job As ScheduleJob = NewJob(AddReport("S6Copy", OrdersReport), "Unmanaged", "")
+        job.IsUnmanagedReport = True
+        job.OutputFileName = Path.Combine(target, "Orders [DATE:yyyy].pdf")
+        job.PrinterName = "Printer " & Guid.NewGuid.ToString("N")
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        Dim sheetID As Integer = AddReport("S6Sheet", "a,b", "Sheet.xls", "Excel")
+        Dim sheetJobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(sheetID, "Sheet", "sheet.reader@example.com"))
+
+        RunPass()
+
+        Assert.True(File.Exists(Path.Combine(target, "Orders " & Date.Now.Year & ".pdf")))
+        Dim printed As String = Path.Combine(Path.GetTempPath(), job.PrinterName & ".txt")
+        Assert.Contains("North", File.ReadAllText(printed))
+        File.Delete(printed)
+        Assert.Equal("Success", ScheduleHistory.GetScheduleHistoryByJobID(sheetJobID).Single().Status)
+        Assert.Single(MailsTo("sheet.reader@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupMergesItsJobsPdfsIntoOneAndMailsIt()
+        AwayFromMinuteEnd()
+        Dim reportID As Integer = AddReport("S7Group", OrdersReport)
+        Dim jobIDs As New List(Of Integer)
+        For i As Integer = 1 To 2
+            Dim job As ScheduleJob = NewJob(reportID, "Group part " & i, "")
+            job.Active = False
+            jobIDs.Add(ScheduleJob.InsertScheduleJob(job))
+        Next
+        Dim groupID As Integer = ScheduleGroup.InsertScheduleGroup(0, "Merged", 0, ScheduleJob.Frequency.Hourly, Date.Today, Nothing,
+            1, Date.Now.Minute, "AM", 0, 0, 0, 0, Nothing, True, "group.reader@example.com", "reports@localhost", "Group", "Merged.", "", True, False)
+        For Each jobID As Integer In jobIDs
+            ScheduleGroupJob.InsertScheduleGroupJob(groupID, jobID)
+        Next
+
+        Try
+            RunPass()
+        Finally
+            ScheduleGroup.DeleteScheduleGroupByID(groupID)
+        End Try
+
+        Dim parts As Integer = jobIDs.Sum(Function(id) PdfReader.Open(Path.Combine(OutputFolder, ScheduleHistory.GetScheduleHistoryByJobID(id).Single().FileName), PdfDocumentOpenMode.Import).PageCount)
+        Dim merged As String = Directory.GetFiles(OutputFolder, "Merged_*.pdf").Single()
+        Assert.Equal(parts, PdfReader.Open(merged, PdfDocumentOpenMode.Import).PageCount)
+        Assert.Contains(Path.GetFileName(merged), MailsTo("group.reader@example.com").Single())
+    End Sub
+
+    <Fact>
+    Public Sub CleanupDeletesHistoryRowsPastTheKeptCount()
+        Dim job As ScheduleJob = NewJob(AddReport("S8Cleanup", OrdersReport), "Cleanup", "")
+        job.NextRunDate = ThisMinute().AddDays(1)
+        job.HistoryType = "items"
+        job.HistoryDuration = 2
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        Dim ids As New List(Of String)
+        For i As Integer = 1 To 4
+            ids.Add(Guid.NewGuid.ToString)
+            ScheduleHistory.InsertScheduleHistory(ids.Last, jobID, "", "pdf", "Success", Date.Now.AddDays(-i), Date.Now.AddDays(-i), "", "", "", "", 0, False)
+        Next
+        Dim oldTemp As String = Path.Combine(OutputFolder, "rstmp_old.pdf")
+        File.WriteAllText(oldTemp, "")
+        File.SetLastWriteTime(oldTemp, Date.Now.AddDays(-3))
+        AwayFromMinuteEnd()
+        Dim before As String = SetDorvenoConfig("CleanupUtility", "on", "CleanupUtilityTime", Date.Now.ToShortTimeString)
+
+        Try
+            RunPass()
+        Finally
+            File.WriteAllText(Path.Combine(BasePath, "Data", "Dorveno.config"), before)
+        End Try
+
+        Assert.Equal(ids.Take(2), ScheduleHistory.GetScheduleHistoryByJobID(jobID).Select(Function(h) h.HistoryID))
+        Assert.False(File.Exists(oldTemp))
+    End Sub
+
+End Class
