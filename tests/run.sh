@@ -9,6 +9,7 @@ dotnet build Dorveno.sln -v q -nologo || exit 1
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
 export DORVENO_TEST_BASE=$(mktemp -d /tmp/dorveno-tests.XXXXXX)
+chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in run/body
 mkdir -p "$DORVENO_TEST_BASE/Data" "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs"
 cp Data/Dorveno.config "$DORVENO_TEST_BASE/Data/"
 export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')

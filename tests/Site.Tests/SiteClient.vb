@@ -26,6 +26,29 @@ Public Class SiteClient
 
     ''' <summary>Posts the current page's form back, as a click on the control named by eventTarget or a submit button in fields.</summary>
     Public Function Post(ByVal fields As Dictionary(Of String, String), Optional ByVal eventTarget As String = "", Optional ByVal eventArgument As String = "") As String
+        Dim body As String = String.Join("&", FormValues(fields, eventTarget, eventArgument).Select(Function(p) WebUtility.UrlEncode(p.Key) & "=" & WebUtility.UrlEncode(p.Value)))
+        Return Send(New Uri(Url).PathAndQuery, Text.Encoding.UTF8.GetBytes(body), "application/x-www-form-urlencoded")
+    End Function
+
+    ''' <summary>Posts the current page's form back as multipart/form-data, with one file in the file input named fileField.</summary>
+    Public Function PostFile(ByVal fields As Dictionary(Of String, String), ByVal fileField As String, ByVal fileName As String, ByVal content As Byte()) As String
+        Dim boundary As String = "----" & Guid.NewGuid().ToString("N")
+        Dim body As New IO.MemoryStream
+        Dim add = Sub(part As String)
+                      Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(part)
+                      body.Write(bytes, 0, bytes.Length)
+                  End Sub
+        For Each pair In FormValues(fields, "", "")
+            add("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & pair.Key & """" & vbCrLf & vbCrLf & pair.Value & vbCrLf)
+        Next
+        add("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        body.Write(content, 0, content.Length)
+        add(vbCrLf & "--" & boundary & "--" & vbCrLf)
+        Return Send(New Uri(Url).PathAndQuery, body.ToArray(), "multipart/form-data; boundary=" & boundary)
+    End Function
+
+    ''' <summary>The current page's hidden fields, the event target and argument, and the fields given.</summary>
+    Private Function FormValues(ByVal fields As Dictionary(Of String, String), ByVal eventTarget As String, ByVal eventArgument As String) As Dictionary(Of String, String)
         Dim values As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             values(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
@@ -35,19 +58,17 @@ Public Class SiteClient
         For Each pair In fields
             values(pair.Key) = pair.Value
         Next
-        Dim body As String = String.Join("&", values.Select(Function(p) WebUtility.UrlEncode(p.Key) & "=" & WebUtility.UrlEncode(p.Value)))
-        Return Send(New Uri(Url).PathAndQuery, body)
+        Return values
     End Function
 
-    Private Function Send(ByVal path As String, ByVal body As String) As String
+    Private Function Send(ByVal path As String, ByVal body As Byte(), Optional ByVal contentType As String = Nothing) As String
         Dim request As HttpWebRequest = CType(WebRequest.Create(SiteUrl & path), HttpWebRequest)
         request.CookieContainer = _cookies
         request.Timeout = 120000
         If body IsNot Nothing Then
             request.Method = "POST"
-            request.ContentType = "application/x-www-form-urlencoded"
-            Dim bytes As Byte() = Text.Encoding.UTF8.GetBytes(body)
-            request.GetRequestStream().Write(bytes, 0, bytes.Length)
+            request.ContentType = contentType
+            request.GetRequestStream().Write(body, 0, body.Length)
         End If
         Dim response As HttpWebResponse
         Try

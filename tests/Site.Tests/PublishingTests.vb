@@ -1,0 +1,106 @@
+Imports System.Configuration
+Imports System.IO
+Imports System.Net
+Imports System.Text.RegularExpressions
+Imports FenreNix
+
+''' <summary>
+''' Publishing a document (EditPublishedReport), adding a folder (EditFolders) and moving a document
+''' (MoveDocument), each posted as a browser posts the page's form.
+''' </summary>
+Public Class PublishingTests
+
+    Private Shared ReadOnly BasePath As String = ConfigurationManager.AppSettings("BasePath")
+
+    ' A report in the Crystal stand-in's .rpt format (stubs/CrystalDecisions/RptLoader.cs).
+    Private Shared ReadOnly Rpt As Byte() = Text.Encoding.UTF8.GetBytes(
+        "<report title=""Orders""><parameter name=""Region"" type=""string"" />" &
+        "<table name=""Orders"" server=""SRV1"" database=""Sales""><field name=""Region"" /></table></report>")
+
+    Private Shared Function NewName(ByVal prefix As String) As String
+        Return prefix & " " & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    ''' <summary>Adds a folder under the root through EditFolders; returns its ID from the redirect (Home.aspx?nodeValue=F id).</summary>
+    Private Shared Function AddFolder(ByVal client As SiteClient, ByVal name As String) As Integer
+        client.Get("/EditFolders.aspx?Mode=A")
+        client.Post(New Dictionary(Of String, String) From {{"txtFolderName", name}, {"RadTreeFolders$chk", "0"}, {"btnSave", "Save"}})
+        Return CInt(Regex.Match(client.Url, "nodeValue=F(\d+)").Groups(1).Value)
+    End Function
+
+    ''' <summary>The position of the tree node showing text, as its check box posts it ("" when not shown).</summary>
+    Private Shared Function NodePath(ByVal html As String, ByVal text As String) As String
+        Return Regex.Match(html, "click:([0-9_]+)&#39;\)""[^>]*>" & Regex.Escape(WebUtility.HtmlEncode(text)) & "<").Groups(1).Value
+    End Function
+
+    ''' <summary>Uploads the report as a Crystal Report with the title into the folder.</summary>
+    Private Shared Sub Publish(ByVal client As SiteClient, ByVal folderID As Integer, ByVal folder As String, ByVal title As String)
+        client.Get("/EditPublishedReport.aspx?Mode=A&folderNode=F" & folderID)
+        client.PostFile(New Dictionary(Of String, String) From {
+            {"txtTitle", title}, {"txtDescription", "Orders by region"}, {"txtAuthorContact", "admin@localhost"},
+            {"DefaultViewer", "optViewerCR"}, {"chkActive", "on"}, {"RadTreeFolders$chk", NodePath(client.Html, folder)},
+            {"btnSave", "Save"}}, "txtUploadedReport", "orders.rpt", Rpt)
+    End Sub
+
+    <Fact>
+    Public Sub PublishedReportIsFiledInItsFolder()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sales")
+        Dim folderID As Integer = AddFolder(client, folder)
+
+        Publish(client, folderID, folder, "Orders")
+
+        Dim doc As Document = Document.GetDocumentByFolderID(folderID).Single()
+        Assert.Equal("Orders", doc.Title)
+        Assert.Equal("Crystal Report", doc.ReportType)
+        Assert.Equal("CRWebViewer", doc.Viewer)
+        Assert.Contains("Home.aspx?nodeValue=D" & doc.ID, client.Url)
+        Assert.True(File.Exists(Path.Combine(BasePath, "ReportFolders", folder, "orders.rpt")))
+    End Sub
+
+    <Fact>
+    Public Sub EmptyTitleIsRefused()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sales")
+        Dim folderID As Integer = AddFolder(client, folder)
+
+        Publish(client, folderID, folder, "")
+
+        Assert.Contains("* Title is required.", client.Html)
+        Assert.Empty(Document.GetDocumentByFolderID(folderID))
+        Assert.False(File.Exists(Path.Combine(BasePath, "ReportFolders", folder, "orders.rpt")))
+    End Sub
+
+    <Fact>
+    Public Sub NewFolderShowsInTheTree()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Finance")
+
+        Dim folderID As Integer = AddFolder(client, folder)
+
+        Assert.True(Directory.Exists(Path.Combine(BasePath, "ReportFolders", folder)))
+        Assert.True(FolderSecurity.FolderSecurityExists(1, folderID))   ' the administrator role's folders grow with it
+        client.Get("/EditFolders.aspx?Mode=A")
+        Assert.NotEqual("", NodePath(client.Html, folder))
+    End Sub
+
+    <Fact>
+    Public Sub MovedDocumentIsUnderItsNewFolder()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim source As String = NewName("Sales")
+        Dim target As String = NewName("Archive")
+        Dim sourceID As Integer = AddFolder(client, source)
+        Dim targetID As Integer = AddFolder(client, target)
+        Publish(client, sourceID, source, "Orders")
+        Dim docID As Integer = CInt(Regex.Match(client.Url, "nodeValue=D(\d+)").Groups(1).Value)
+
+        client.Get("/MoveDocument.aspx?DocID=" & docID & "&FolderID=" & sourceID & "&DocName=orders.rpt")
+        client.Post(New Dictionary(Of String, String) From {{"RadTreeFolders$chk", NodePath(client.Html, target)}, {"btnSave", "Move"}})
+
+        Assert.Contains(Document.GetDocumentByFolderID(targetID), Function(d) d.ID = docID)
+        Assert.Empty(Document.GetDocumentByFolderID(sourceID))
+        Assert.True(File.Exists(Path.Combine(BasePath, "ReportFolders", target, "orders.rpt")))
+        Assert.False(File.Exists(Path.Combine(BasePath, "ReportFolders", source, "orders.rpt")))
+    End Sub
+
+End Class
