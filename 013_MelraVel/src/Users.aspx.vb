@@ -52,8 +52,8 @@ Public Class Users
             If Session("userGridLayout") IsNot Nothing Then
                 e.LayoutData = Session("userGridLayout").ToString
             End If
-            If Session("userSelectedRowKey") IsNot Nothing Then
-                gridUsers.Selection.SelectRowByKey(Session("userSelectedRowKey"))
+            If Session("editUserID") IsNot Nothing Then
+                gridUsers.Selection.SelectRowByKey(Session("editUserID"))
             End If
         End If
     End Sub
