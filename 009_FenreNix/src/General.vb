@@ -431,7 +431,9 @@ Public Class Document
         If Not deleteFromDbOnly Then
             Try
                 'delete the document's dynamicParameters
-                DynamicParameter.DeleteDynamicParameterByID(docID)
+                For Each parameter As DynamicParameter In DynamicParameter.GetDynamicParametersByReportID(docID)
+                    DynamicParameter.DeleteDynamicParameterByID(parameter.ID)
+                Next
                 PurgeCacheItems("dynamicParameter")
 
                 'Delete Permissions

@@ -30,4 +30,23 @@ Public Class DataTests
         Assert.Equal(8, CInt(ds.Tables(0).Rows(0)("LogonCount")))  ' the provider stores the count plus one
     End Sub
 
+    <Fact>
+    Public Sub DeletedDocumentTakesItsOwnDynamicParametersOnly()
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("Deletions", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        Dim other As New Document With {.FolderID = folderID, .FileName = "other.rpt", .Title = "Other", .ReportType = "Crystal Report"}
+        other.ID = Document.InsertDocument(other)
+        Dim doc As New Document With {.FolderID = folderID, .FileName = "gone.rpt", .Title = "Gone", .ReportType = "Crystal Report"}
+        doc.ID = Document.InsertDocument(doc)
+        IO.File.WriteAllText(doc.FilePath, "<report title=""Gone""/>")
+        DynamicParameter.InsertDynamicParameter(New DynamicParameter With {.ReportID = doc.ID, .ParameterName = "Region", .LookupSQL = "SELECT 1"})
+        ' Parameters are numbered on their own, so one of another document's may carry the deleted document's ID.
+        Do While DynamicParameter.InsertDynamicParameter(New DynamicParameter With {.ReportID = other.ID, .ParameterName = "P", .LookupSQL = "SELECT 1"}) < doc.ID
+        Loop
+
+        doc.DeleteDocumentByDocID(doc.ID)
+
+        Assert.Empty(DynamicParameter.GetDynamicParametersByReportID(doc.ID))
+        Assert.NotNull(DynamicParameter.GetDynamicParameterByID(doc.ID))
+    End Sub
+
 End Class
