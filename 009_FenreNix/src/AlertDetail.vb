@@ -45,6 +45,21 @@ Public Class AlertDetail
         Return list
     End Function
 
+    <DataObjectMethodAttribute(DataObjectMethodType.Insert, True)>
+    Public Shared Function InsertAlertDetail(ByVal jobID As Integer, ByVal selectionValue As String, ByVal receiverEmail As String, ByVal alertOperator As String) As Integer
+        Return SiteProvider.GeneralData.InsertAlertDetail(New DAL.AlertDetails(0, jobID, selectionValue, receiverEmail, alertOperator))
+    End Function
+
+    <DataObjectMethodAttribute(DataObjectMethodType.Update, True)>
+    Public Shared Function UpdateAlertDetail(ByVal ID As Integer, ByVal jobID As Integer, ByVal selectionValue As String, ByVal receiverEmail As String, ByVal alertOperator As String) As Boolean
+        Return SiteProvider.GeneralData.UpdateAlertDetail(New DAL.AlertDetails(ID, jobID, selectionValue, receiverEmail, alertOperator))
+    End Function
+
+    <DataObjectMethodAttribute(DataObjectMethodType.Delete, True)>
+    Public Shared Function DeleteAlertDetail(ByVal ID As Integer) As Boolean
+        Return SiteProvider.GeneralData.DeleteAlertDetailByID(ID)
+    End Function
+
     <DataObjectMethodAttribute(DataObjectMethodType.Delete, False)>
     Public Shared Function DeleteAlertDetailByJobID(ByVal jobID As Integer) As Boolean
         Return SiteProvider.GeneralData.DeleteAlertDetailByJobID(jobID)

@@ -231,7 +231,7 @@ Partial Class CRViewerPDF
                             SetupRSParameterControl(ReportBLL)
                         ElseIf txtMode.Text = "ReportRunWithParams" Then
                             FillReportWithParameters()
-                            ExportReportToFile()
+                            If Not MissingParameterMessageRow.Visible Then ExportReportToFile()
                         End If
                     End If
 
@@ -554,7 +554,7 @@ Partial Class CRViewerPDF
             Dim csText As String = "<script language=javascript>window.top.close();</script>"
             ClientScript.RegisterStartupScript(cs.GetType(), csname, csText)
 
-            HttpContext.Current.Response.RedirectLocation = "Data\ScheduledOutput\" + NowForFileNames
+            HttpContext.Current.Response.Redirect("Data\ScheduledOutput\" + NowForFileNames, False)
         Else
             HttpContext.Current.Response.Redirect("Data\ScheduledOutput\" + NowForFileNames, True)
         End If

@@ -293,17 +293,15 @@ Partial Public Class EditSchedule
         ' defaults unset.
         Try
             'get hour
-            If dtCurrentTime.Hour < 13 Then
+            If dtCurrentTime.Hour < 12 Then
                 ddlHour.ClearSelection()
-                ' FindByValue returns Nothing when no item has this value. Selecting on it then
-                ' throws, which lands in the Catch. For example, at 00:30 the value looked up is
-                ' "0".
-                ddlHour.Items.FindByValue(dtCurrentTime.Hour.ToString).Selected = True
+                ' The hour list holds 1 to 12, so 00:30 looks up "12" (with AM).
+                ddlHour.Items.FindByValue(If(dtCurrentTime.Hour = 0, 12, dtCurrentTime.Hour).ToString).Selected = True
                 ddlAmPm.ClearSelection()
                 ddlAmPm.Items.FindByValue("AM").Selected = True
             Else
-                ' For example, 15:07 gives hour "3" with PM.
-                intHour = dtCurrentTime.Hour - 12
+                ' For example, 15:07 gives hour "3" with PM, and 12:07 gives "12" with PM.
+                intHour = If(dtCurrentTime.Hour = 12, 12, dtCurrentTime.Hour - 12)
                 ddlHour.ClearSelection()
                 ddlHour.Items.FindByValue(intHour.ToString).Selected = True
                 ddlAmPm.ClearSelection()

@@ -285,10 +285,6 @@ Partial Class EditSchedule
 
             End If
 
-            ' Runs after the insert or update, so intScheduleJobID is the saved job's ID in both
-            ' modes.
-            FenreNix.ScheduleJob.UpdateNextRunDate(myScheduleJob.NextScheduledRun(sMode), intScheduleJobID)
-
             If (Not ASPxcboHourlyInterval.SelectedItem Is Nothing) Then
                 ScheduleOption.InsertScheduleOption(intScheduleJobID, "HourlyInterval", ASPxcboHourlyInterval.SelectedItem.Value.ToString())
             End If
@@ -296,6 +292,10 @@ Partial Class EditSchedule
             If (Not ASPxcboMinuteInterval.SelectedItem Is Nothing) Then
                 ScheduleOption.InsertScheduleOption(intScheduleJobID, "MinuteInterval", ASPxcboMinuteInterval.SelectedItem.Value.ToString())
             End If
+
+            ' Runs after the insert or update, so intScheduleJobID is the saved job's ID in both
+            ' modes, and after the interval options above, which NextScheduledRun reads.
+            FenreNix.ScheduleJob.UpdateNextRunDate(myScheduleJob.NextScheduledRun(sMode), intScheduleJobID)
             ' These external-parameter options are written on every save, even when their text is
             ' blank.
             ScheduleOption.InsertScheduleOption(intScheduleJobID, "ExternalParamEnabled", chkExternalParamEnabled.Checked.ToString())

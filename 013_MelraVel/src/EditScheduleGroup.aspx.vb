@@ -112,10 +112,10 @@ Public Class EditScheduleGroup
                 Dim strIndex As String
                 strIndex = Request.QueryString("Tab")
                 If strIndex = Nothing Then
-                    Me.ASPxPageControl1.TabIndex = 0
+                    Me.ASPxPageControl1.ActiveTabIndex = 0
                 Else
                     ' A Tab value that is not a number throws here.
-                    Me.ASPxPageControl1.TabIndex = CType(strIndex, Short)
+                    Me.ASPxPageControl1.ActiveTabIndex = CType(strIndex, Short)
                 End If
             Else
                 Call Me.SetDefaultsForAdd()
@@ -252,11 +252,11 @@ Public Class EditScheduleGroup
         ' "N") are left unset.
         Try
 
-            If dteStartTime.Hour < 13 Then
-                Me.ASPxcboHour.Items.FindByValue(dteStartTime.Hour).Selected = True
+            If dteStartTime.Hour < 12 Then
+                Me.ASPxcboHour.Items.FindByValue(If(dteStartTime.Hour = 0, 12, dteStartTime.Hour)).Selected = True
                 Me.ASPxcboAmPm.Items.FindByValue("AM").Selected = True
             Else
-                Me.ASPxcboHour.Items.FindByValue(dteStartTime.Hour - 12).Selected = True
+                Me.ASPxcboHour.Items.FindByValue(If(dteStartTime.Hour = 12, 12, dteStartTime.Hour - 12)).Selected = True
                 Me.ASPxcboAmPm.Items.FindByValue("PM").Selected = True
             End If
 
@@ -491,6 +491,33 @@ Public Class EditScheduleGroup
 #End Region
 
 #Region "Reports Tab"
+    ''' <summary>
+    ''' The move buttons copy the chosen jobs into lbChoosen or take them out of it, on the server
+    ''' (the list boxes keep their items in view state). lbAvailable keeps every job, as
+    ''' PopulateReportList fills it.
+    ''' </summary>
+    Private Sub btnMoveSelectedItemsToRight_Click(sender As Object, e As EventArgs) Handles btnMoveSelectedItemsToRight.Click
+        For Each item As ListEditItem In lbAvailable.SelectedItems
+            If lbChoosen.Items.FindByValue(item.Value) Is Nothing Then lbChoosen.Items.Add(item.Text, item.Value)
+        Next
+    End Sub
+
+    Private Sub btnMoveAllItemsToRight_Click(sender As Object, e As EventArgs) Handles btnMoveAllItemsToRight.Click
+        For Each item As ListEditItem In lbAvailable.Items
+            If lbChoosen.Items.FindByValue(item.Value) Is Nothing Then lbChoosen.Items.Add(item.Text, item.Value)
+        Next
+    End Sub
+
+    Private Sub btnMoveSelectedItemsToLeft_Click(sender As Object, e As EventArgs) Handles btnMoveSelectedItemsToLeft.Click
+        For Each item As ListEditItem In lbChoosen.SelectedItems
+            lbChoosen.Items.Remove(item)
+        Next
+    End Sub
+
+    Private Sub btnMoveAllItemsToLeft_Click(sender As Object, e As EventArgs) Handles btnMoveAllItemsToLeft.Click
+        lbChoosen.Items.Clear()
+    End Sub
+
     ''' <summary>
     ''' Only non-alert jobs are offered. A saved job that is no longer in the available list does
     ''' not appear as chosen, so it is dropped on the next save.

@@ -470,7 +470,7 @@ Partial Public Class Home
         Try
             Dim doc As BLL.Document = BLL.Document.GetDocumentByID(docID)
             Dim reportPath As String = doc.FilePath
-            If ASPxPageControl1.TabPages(9).Text = "Empty Excel 1" Then
+            If ASPxPageControl1.TabPages(10).Text = "Empty Word 1" Then
                 ASPxRichEdit1.Open(reportPath)
                 ASPxPageControl1.TabPages(10).Text = doc.Title
                 ASPxPageControl1.TabPages(10).ClientVisible = True

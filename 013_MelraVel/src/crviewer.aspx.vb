@@ -141,7 +141,7 @@ Public Class CRViewer
                 If Request.QueryString("Key") Is Nothing Then
                     Response.Redirect("ApplicationError.aspx?Error=027&Page=CRViewer.aspx")
                 Else
-                    If Request.QueryString("Key").ToString.Trim.Length <> 8 Then
+                    If Request.QueryString("Key").ToString.Trim.Length <> 32 Then
                         Response.Redirect("ApplicationError.aspx?Error=028&Page=CRViewer.aspx")
                     End If
                 End If

@@ -41,10 +41,22 @@ Public Class SignOnTests
     End Sub
 
     <Fact>
-    Public Sub SignedOnSessionReachesTheNavigationPage()
+    Public Sub SignedOnSessionReachesHome()
         Dim client As SiteClient = SiteClient.SignedOn()
-        client.Get("/HomeTest.aspx")
-        Assert.Contains("Scheduled Reports", client.Html)
+        client.Get("/Home.aspx")
+        Assert.EndsWith("/Home.aspx", client.Url)
+        Assert.Contains("id=""RadTreeFolders""", client.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SessionEndRemovesTheLoggedInUsersRow()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim sessionID As String = client.Html.Split(" "c).Last().Trim()
+        FenreNix.LoggedInUsers.InsertLoggedInUser(sessionID, "admin")
+        Assert.True(FenreNix.LoggedInUsers.IsLoggedIn(sessionID))
+        client.Get("/TestSignOn.aspx?end=1")
+        FenreNix.BizObject.PurgeCacheItems("")
+        Assert.False(FenreNix.LoggedInUsers.IsLoggedIn(sessionID))
     End Sub
 
 End Class

@@ -1,0 +1,24 @@
+<%@ Page AutoEventWireup="false" Inherits="MelraVel.ScheduleLastJobsRun" Title="Last Jobs Run" %>
+<html><head runat="server"><title>Last Jobs Run</title></head>
+<body><form id="form1" runat="server">
+  <h2>Last Run of Jobs</h2>
+  <asp:DropDownList ID="ddlViews" runat="server">
+    <asp:ListItem Value="1" Text="Job Queue" />
+    <asp:ListItem Value="2" Text="Why Jobs Failed" />
+  </asp:DropDownList>
+  <dx:ASPxButton ID="btnOpenView" runat="server" Text="Open View" />
+  <dx:ASPxButton ID="btnReturnTop" runat="server" Text="Return" />
+  <asp:ObjectDataSource ID="ObjectDataSource1" runat="server" TypeName="FenreNix.ScheduleHistory" SelectMethod="GetScheduleLastJobsRun" />
+  <dx:ASPxGridView ID="ASPxGridView1" runat="server" KeyFieldName="HistoryID" DataSourceID="ObjectDataSource1">
+    <Columns>
+      <dx:GridViewDataColumn FieldName="JobID" Caption="Job" />
+      <dx:GridViewDataColumn FieldName="JobDescription" Caption="Description" />
+      <dx:GridViewDataColumn FieldName="StartTime" Caption="Started" />
+      <dx:GridViewDataColumn FieldName="EndTime" Caption="Ended" />
+      <dx:GridViewDataColumn FieldName="Status" Caption="Status" />
+      <dx:GridViewDataColumn FieldName="EmailedTo" Caption="Emailed To" />
+    </Columns>
+    <SettingsPager PageSize="20" />
+  </dx:ASPxGridView>
+  <dx:ASPxButton ID="btnReturnBottom" runat="server" Text="Return" />
+</form></body></html>

@@ -1,0 +1,131 @@
+Imports System.Text.RegularExpressions
+Imports FenreNix
+
+''' <summary>
+''' The scheduling pages (W15-W17) over HTTP with a signed-on administrator: a new schedule and
+''' its checks, run now, schedule groups and the run history.
+''' </summary>
+Public Class SchedulingTests
+
+    ''' <summary>The folder of these tests, made in the portal (EditFolders) so that the site's cached folder tree shows it.</summary>
+    Private Shared ReadOnly FolderID As New Lazy(Of Integer)(
+        Function()
+            Dim client As SiteClient = SiteClient.SignedOn()
+            client.Get("/EditFolders.aspx?Mode=A")
+            client.Post(New Dictionary(Of String, String) From {{"txtFolderName", "SchedulingTests"}, {"RadTreeFolders$chk", "0"}, {"btnSave", "Save"}})
+            Return CInt(Regex.Match(client.Url, "nodeValue=F(\d+)").Groups(1).Value)
+        End Function)
+
+    ''' <summary>A stand-in .rpt (stubs/CrystalDecisions/RptLoader.cs) with one date parameter, published as a Document in that folder.</summary>
+    Private Shared Function AddReport(fileName As String) As Integer
+        Dim reportID As Integer = Document.InsertDocument(New Document With {
+            .FolderID = FolderID.Value, .FileName = fileName, .Title = fileName, .ReportType = "Crystal Report", .Active = True})
+        IO.File.WriteAllText(Document.GetDocumentByID(reportID).FilePath.Replace("\", "/"),
+            "<report title=""Orders""><parameter name=""FromDate"" type=""date""/><table name=""Orders""><field name=""Region""/></table>" &
+            "<rows><row Orders.Region=""North""/></rows></report>")
+        Return reportID
+    End Function
+
+    ''' <summary>An active daily PDF job of the report, saved as the site saves one.</summary>
+    Private Shared Function AddJob(reportID As Integer, description As String) As Integer
+        Return ScheduleJob.InsertScheduleJob(New ScheduleJob With {
+            .JobDescription = description, .ReportID = reportID, .RoleID = 1, .FrequencyID = ScheduleJob.Frequency.Daily,
+            .StartDate = Date.Today, .StartTimeHour = 9, .StartTimeMinute = 0, .StartTimeAmPm = "AM", .OutputTypeID = 2,
+            .SendMailTo = "", .MailFrom = "", .MailSubject = "", .MailBody = "", .Active = True, .CreatedBy = 1})
+    End Function
+
+    ''' <summary>
+    ''' Opens a new schedule for the document, as Home's menu does, and saves it with the fields a
+    ''' browser posts (the document checked in the tree, the role, the radio groups) plus the given ones.
+    ''' </summary>
+    Private Shared Sub SaveNewSchedule(client As SiteClient, reportID As Integer, fields As Dictionary(Of String, String))
+        client.Get("/EditSchedule.aspx?Mode=A&nodeValue=D" & reportID)
+        Dim node As String = Regex.Match(client.Html, "name=""RadTreeFolders\$chk"" value=""([^""]+)"" checked").Groups(1).Value
+        Dim form As New Dictionary(Of String, String) From {
+            {"RadTreeFolders$chk", node}, {"ddlRoleList", "1"}, {"chkActive", "on"}, {"LiveData", "optLiveDataNo"},
+            {"optIsEmailReport", "N"}, {"txtJobDescription", "Orders schedule"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")},
+            {"ddlHour", "9"}, {"ddlMinute", "15"}, {"ddlAmPm", "AM"}, {"btnSave", "Save"}}
+        For Each pair In fields
+            form(pair.Key) = pair.Value
+        Next
+        client.Post(form)
+    End Sub
+
+    <Fact>
+    Public Sub DailyScheduleIsSavedWithItsNextRunDateAndDateToken()
+        Dim reportID As Integer = AddReport("W15Daily.rpt")
+        ' Starts tomorrow; runs only on the weekday three days from today (list index = 1 for Monday ... 7 for Sunday, less one).
+        Dim runDay As Date = Date.Today.AddDays(3)
+        Dim client As SiteClient = SiteClient.SignedOn()
+        SaveNewSchedule(client, reportID, New Dictionary(Of String, String) From {
+            {"ASPxcboFrequency", "3"}, {"ASPxDateBegin", Date.Today.AddDays(1).ToString("yyyy-MM-dd")},
+            {"ASPxchklstDaily", If(runDay.DayOfWeek = DayOfWeek.Sunday, 6, CInt(runDay.DayOfWeek) - 1).ToString},
+            {"Count", "0"}, {"P0T", "Discrete"}, {"P0N", "FromDate"}, {"P0ElementType", "Date"}, {"P0", ""}, {"P0DateToken", "CurrentDate"}})
+
+        Dim job As ScheduleJob = ScheduleJob.GetScheduleJobsByDocID(reportID).Single()
+        Assert.Equal(ScheduleJob.Frequency.Daily, CType(job.FrequencyID, ScheduleJob.Frequency))
+        Assert.Equal(runDay.AddHours(9).AddMinutes(15), job.NextRunDate)
+        Dim parameter As ScheduleParameter = ScheduleParameter.GetScheduleParameterByJobID(job.ID).Single()
+        Assert.Equal("[CurrentDate]", parameter.ParameterValue)
+        Assert.True(parameter.DateToken)
+    End Sub
+
+    <Fact>
+    Public Sub MissingFromAddressIsRefusedWhenMailIsChosen()
+        Dim reportID As Integer = AddReport("W15NoFrom.rpt")
+        Dim client As SiteClient = SiteClient.SignedOn()
+        SaveNewSchedule(client, reportID, New Dictionary(Of String, String) From {
+            {"ASPxcboFrequency", "3"}, {"optIsEmailReport", "Y"}, {"txtMailFrom", ""}, {"txtSendMailTo", "reader@example.com"}, {"txtMailSubject", "Orders"}})
+
+        Assert.Contains("Email From Address Required", client.Html)
+        Assert.Empty(ScheduleJob.GetScheduleJobsByDocID(reportID))
+    End Sub
+
+    <Fact>
+    Public Sub RunNowQueuesTheJobForTheScheduler()
+        Dim jobID As Integer = AddJob(AddReport("W15RunNow.rpt"), "Run now job")
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/Scheduler.aspx?JobID=" & jobID)
+
+        Dim queued As ScheduleHistory = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single()
+        Assert.Equal("QueuedOnDemand", queued.Status)
+        Assert.Equal("pdf", queued.FileType)
+    End Sub
+
+    <Fact>
+    Public Sub GroupListsTheJobsChosenForIt()
+        AddJob(AddReport("W16Group.rpt"), "Grouped job W16")
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/EditScheduleGroup.aspx?Mode=A")
+        Dim index As String = Regex.Match(client.Html.Substring(client.Html.IndexOf("name=""lbAvailable""")), "<option value=""(\d+)"">\s*Grouped job W16").Groups(1).Value
+        client.Post(New Dictionary(Of String, String) From {{"lbAvailable", index}, {"btnMoveSelectedItemsToRight", ">"}})
+        client.Post(New Dictionary(Of String, String) From {
+            {"txtGroupDescription", "W16 group"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")}, {"ASPxcboMinute", "0"}, {"ASPxbtnSave", "Save"}})
+        Assert.Contains("W16 group", client.Html)
+
+        Dim groupID As Integer = ScheduleGroup.GetScheduleGroups().Single(Function(g) g.GroupDescription = "W16 group").ID
+        client.Get("/EditScheduleGroup.aspx?Mode=C&GroupID=" & groupID & "&Tab=3")
+        Assert.Contains("Grouped job W16", client.Html.Substring(client.Html.IndexOf("name=""lbChoosen""")))
+    End Sub
+
+    <Fact>
+    Public Sub HistoryShowsAFailedRunItsMessageAndDeletesTheRow()
+        Dim jobID As Integer = AddJob(AddReport("W17History.rpt"), "History job")
+        Dim historyID As String = Guid.NewGuid.ToString
+        ' The row a failed run leaves, written as the scheduler writes it.
+        ScheduleHistory.InsertScheduleHistory(historyID, jobID, "", "pdf", "Failed", Date.Now.AddSeconds(-2), Date.Now, "2 sec", "",
+                                              "Y", "Logon failed for table Orders", 0, False)
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/ScheduleHistory.aspx?JobId=" & jobID & "&Folder=SchedulingTests&RptTitle=W17History.rpt")
+        Assert.Contains("Failed", client.Html)
+        Assert.Contains("ScheduledError.aspx?ID=" & historyID, client.Html)
+
+        Dim errorPage As SiteClient = SiteClient.SignedOn()
+        errorPage.Get("/ScheduledError.aspx?ID=" & historyID)
+        Assert.Contains("Logon failed for table Orders", errorPage.Html)
+
+        client.Post(New Dictionary(Of String, String), "gridHistory", "delete:0")
+        Assert.Empty(ScheduleHistory.GetScheduleHistoryByJobID(jobID))
+    End Sub
+
+End Class
