@@ -1,16 +1,18 @@
 #!/usr/bin/env bash
 # Starts or stops the portal on 127.0.0.1: the SQL Server stand-in, Mono's FastCGI server with the
 # site, and nginx in front of it.   bash site.sh start | stop
-# SITE_PORT (default 8080) is the one place the site's port is set. The SMTP stand-in (port 2525, as
-# in the configs) writes the mail as .eml files into Data/Mail. SITE_DIR, DB_PORT, DB_FILE and RUN_DIR
-# let the tests run a copy of the site on their own database; DB_PORT=none starts no stand-ins.
+# SITE_PORT (default 8080) is the one place the site's port is set. The site folder is the portal's
+# BasePath (Data, ReportFolders, logs; web.config's "." is the folder the site is started from), and the
+# SMTP stand-in (port 2525, as in the configs) writes the mail as .eml files into its Data/Mail.
+# SITE_DIR, DB_PORT, DB_FILE and RUN_DIR let the tests run a copy of the site on their own database;
+# DB_PORT=none starts no stand-ins.
 set -uo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
 SITE_PORT=${SITE_PORT:-8080}
 SITE_DIR=${SITE_DIR:-$ROOT/013_MelraVel/src}
 DB_PORT=${DB_PORT:-14330}
-DB_FILE=${DB_FILE:-$ROOT/Data/Dorveno.db}
+DB_FILE=${DB_FILE:-$ROOT/run/Dorveno.db}
 RUN_DIR=${RUN_DIR:-$ROOT/run}
 FCGI_PORT=${FCGI_PORT:-$((SITE_PORT + 1000))}
 
@@ -24,15 +26,15 @@ stop() {
 
 case "${1:-start}" in
 start)
-  mkdir -p "$RUN_DIR" Data/Mail Data/ScheduledOutput ReportFolders/Reports logs Style
+  mkdir -p "$RUN_DIR" "$SITE_DIR/Data/Mail" "$SITE_DIR/Data/ScheduledOutput" "$SITE_DIR/ReportFolders/Reports" "$SITE_DIR/logs" "$SITE_DIR/Style"
   if [ "$DB_PORT" != none ]; then
     dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DB_PORT" "$DB_FILE" 010_JalnoNix/src/Database/Dorveno.sql > "$RUN_DIR/sqlserver.log" 2>&1 &
     echo $! > "$RUN_DIR/sqlserver.pid"
     for i in $(seq 50); do grep -q listening "$RUN_DIR/sqlserver.log" && break; sleep 0.2; done
-    dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll 2525 Data/Mail > "$RUN_DIR/smtp.log" 2>&1 &
+    dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll 2525 "$SITE_DIR/Data/Mail" > "$RUN_DIR/smtp.log" 2>&1 &
     echo $! > "$RUN_DIR/smtp.pid"
   fi
-  MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$SITE_DIR" /socket=tcp:127.0.0.1:$FCGI_PORT > "$RUN_DIR/fastcgi.log" 2>&1 &
+  (cd "$SITE_DIR" && MONO_IOMAP=all exec fastcgi-mono-server4 /applications=/:"$SITE_DIR" /socket=tcp:127.0.0.1:$FCGI_PORT > "$RUN_DIR/fastcgi.log" 2>&1) &
   echo $! > "$RUN_DIR/fastcgi.pid"
   cat > "$RUN_DIR/nginx.conf" <<CONF
 daemon off;

@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
-# Builds Dorveno.sln, starts the SQL Server stand-in on a free loopback port with a new database and a
-# new BasePath, points the test projects' configuration at them, runs every test project under Mono
-# and stops the stand-in by its process id. Last line: "N passed, N failed".
+# Builds Dorveno.sln, makes a copy of the site as a new BasePath (with the tests' own sign-on page,
+# tests/Site.Tests/TestSignOn.aspx, beside its pages), starts the SQL Server and SMTP stand-ins and the
+# site on free loopback ports, points the site's and the test projects' configuration at them, runs
+# every test project under Mono and stops what it started. Last line: "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
@@ -9,27 +10,24 @@ dotnet build Dorveno.sln -v q -nologo || exit 1
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
 export DORVENO_TEST_BASE=$(mktemp -d /tmp/dorveno-tests.XXXXXX)
-chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in run/body
-mkdir -p "$DORVENO_TEST_BASE/Data" "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs"
-cp Data/Dorveno.config "$DORVENO_TEST_BASE/Data/"
+run="$DORVENO_TEST_BASE.run"
+chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in $run/body
+mkdir -m 755 "$run"
+cp -r 013_MelraVel/src/. "$DORVENO_TEST_BASE/" && rm -rf "$DORVENO_TEST_BASE/obj" && cp tests/Site.Tests/TestSignOn.aspx "$DORVENO_TEST_BASE/"
+mkdir -p "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs" "$DORVENO_TEST_BASE/Data/Mail" "$DORVENO_TEST_BASE/Data/ScheduledOutput" "$DORVENO_TEST_BASE/Style"
 export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
-dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$DORVENO_TEST_BASE/Data/Dorveno.db" \
-  010_JalnoNix/src/Database/Dorveno.sql > "$DORVENO_TEST_BASE/sqlserver.log" 2>&1 &
+dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$run/Dorveno.db" \
+  010_JalnoNix/src/Database/Dorveno.sql > "$run/sqlserver.log" 2>&1 &
 sqlpid=$!
 smtp_port=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
-dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll "$smtp_port" "$DORVENO_TEST_BASE/Data/Mail" > "$DORVENO_TEST_BASE/smtp.log" 2>&1 &
+dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll "$smtp_port" "$DORVENO_TEST_BASE/Data/Mail" > "$run/smtp.log" 2>&1 &
 smtppid=$!
-trap 'kill $sqlpid $smtppid 2>/dev/null; RUN_DIR="$DORVENO_TEST_BASE/run" bash site.sh stop' EXIT
-for i in $(seq 50); do grep -q listening "$DORVENO_TEST_BASE/sqlserver.log" && break; sleep 0.2; done
+trap 'kill $sqlpid $smtppid 2>/dev/null; RUN_DIR="$run" bash site.sh stop' EXIT
+for i in $(seq 50); do grep -q listening "$run/sqlserver.log" && break; sleep 0.2; done
 
-# The site's tests run a copy of the site on the test database and BasePath, with the tests'
-# own sign-on page (tests/Site.Tests/TestSignOn.aspx) beside its pages.
-site="$DORVENO_TEST_BASE/site"
-cp -r 013_MelraVel/src "$site" && rm -rf "$site/obj" && cp tests/Site.Tests/TestSignOn.aspx "$site/"
-mkdir -p "$DORVENO_TEST_BASE/Data/Mail" "$DORVENO_TEST_BASE/Data/ScheduledOutput" "$DORVENO_TEST_BASE/Style"
-sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#g; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#; s#</configuration>#<location path=\"TestSignOn.aspx\"><system.web><authorization><allow users=\"*\" /></authorization></system.web></location></configuration>#" "$site/web.config"
+sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#g; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#; s#</configuration>#<location path=\"TestSignOn.aspx\"><system.web><authorization><allow users=\"*\" /></authorization></system.web></location></configuration>#" "$DORVENO_TEST_BASE/web.config"
 export SITE_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
-SITE_DIR="$site" DB_PORT=none RUN_DIR="$DORVENO_TEST_BASE/run" bash site.sh start > /dev/null
+SITE_DIR="$DORVENO_TEST_BASE" DB_PORT=none RUN_DIR="$run" bash site.sh start > /dev/null
 
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do

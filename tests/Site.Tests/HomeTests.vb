@@ -60,7 +60,7 @@ Public Class HomeTests
             ' The site keeps folders cached for ten minutes; a new start of the application (as after a
             ' deployment) reads the folders published here. The tests' copy of the site is BasePath\site;
             ' the restart is seen when a session begun before it is gone (Home sends to SignOn).
-            Dim config As String = Path.Combine(BasePath, "site", "web.config")
+            Dim config As String = Path.Combine(BasePath, "web.config")
             If File.Exists(config) Then
                 Dim watcher As SiteClient = SiteClient.SignedOn()
                 watcher.Get("/Home.aspx")
@@ -187,9 +187,8 @@ Public Class HomeTests
     Public Sub PdfExportIsAPdf()
         Dim client As SiteClient = OpenHome()
         client.Get("/CRViewerPDF.aspx?DocID=" & Doc("HT Orders") & "&viewer=pdf")
-        Dim file As String = SentFile(client)
-        Assert.EndsWith(".pdf", file)
-        Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(IO.File.ReadAllBytes(file), 0, 4))
+        Assert.EndsWith(".pdf", SentFile(client))
+        Assert.StartsWith("%PDF", client.Html)  ' the browser is sent the file itself
     End Sub
 
     <Fact>
