@@ -5,6 +5,7 @@ using System.Web;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 using CrystalDecisions.CrystalReports.Engine;
+using CrystalDecisions.Shared;
 
 namespace CrystalDecisions.Web
 {
@@ -15,7 +16,9 @@ namespace CrystalDecisions.Web
     /// the selection formula and the filtered rows as a table (subreports after it). Renders nothing
     /// without a ReportSource. If the records cannot be read (logon failed, missing parameter values)
     /// it renders that message instead. The toolbar and print settings are stored only: the stand-in
-    /// has no toolbar.
+    /// has no toolbar. With EnableParameterPrompt, the main report's parameters that still lack values
+    /// are asked for first (a range as two fields, several values separated by commas); the answers
+    /// posted back are set on the report before it renders.
     /// </summary>
     public class CrystalReportViewer : WebControl
     {
@@ -40,6 +43,48 @@ namespace CrystalDecisions.Web
         /// <summary>The whole report renders as one page, so the first page is the only one.</summary>
         public void ShowFirstPage() { }
 
+        private static ParameterFieldDefinition[] Unanswered(ReportDocument doc)
+        {
+            return doc.DataDefinition.ParameterFields.Where(p => p.ReportName.Length == 0 && !p.IsLinked && !p.IsOptionalPrompt
+                                                                 && p.CurrentValues.Count == 0 && !p.CurrentValues.IsNoValue).ToArray();
+        }
+
+        protected override void OnPreRender(EventArgs e)
+        {
+            base.OnPreRender(e);
+            var doc = ReportSource as ReportDocument;
+            if (doc == null || Page == null || Page.Request.Form[UniqueID + "$prompt"] == null) return;
+            foreach (var p in Unanswered(doc))
+            {
+                string start = (Page.Request.Form[UniqueID + "$" + p.Name] ?? "").Trim();
+                string end = (Page.Request.Form[UniqueID + "$" + p.Name + "$end"] ?? "").Trim();
+                if (p.DiscreteOrRangeKind == DiscreteOrRangeKind.RangeValue)
+                {
+                    if (start.Length > 0 && end.Length > 0) doc.SetParameterValue(p.Name, new ParameterRangeValue { StartValue = start, EndValue = end });
+                }
+                else
+                {
+                    foreach (string value in p.EnableAllowMultipleValue ? start.Split(',') : new[] { start })
+                        if (value.Trim().Length > 0) doc.SetParameterValue(p.Name, value.Trim());
+                }
+            }
+        }
+
+        private void RenderPrompt(HtmlTextWriter w, ParameterFieldDefinition[] parameters)
+        {
+            w.Write("<table class=\"crPrompt\">\n");
+            foreach (var p in parameters)
+            {
+                string name = UniqueID + "$" + p.Name;
+                string defaults = string.Join(", ", p.DefaultValues.OfType<ParameterDiscreteValue>().Select(v => Convert.ToString(v.Value)));
+                w.Write("<tr><td>" + Enc(p.PromptText.Length > 0 ? p.PromptText : p.Name) + "</td><td><input type=\"text\" name=\"" + Enc(name) + "\" />");
+                if (p.DiscreteOrRangeKind == DiscreteOrRangeKind.RangeValue) w.Write(" to <input type=\"text\" name=\"" + Enc(name + "$end") + "\" />");
+                if (defaults.Length > 0) w.Write(" <span class=\"crDefaults\">(" + Enc(defaults) + ")</span>");
+                w.Write("</td></tr>\n");
+            }
+            w.Write("</table>\n<input type=\"submit\" name=\"" + Enc(UniqueID + "$prompt") + "\" value=\"OK\" />\n");
+        }
+
         protected override void Render(HtmlTextWriter writer)
         {
             if (ReportSource is ReportDocument) base.Render(writer);
@@ -53,8 +98,15 @@ namespace CrystalDecisions.Web
 
         protected override void RenderContents(HtmlTextWriter w)
         {
+            var doc = (ReportDocument)ReportSource;
+            var unanswered = EnableParameterPrompt ? Unanswered(doc) : new ParameterFieldDefinition[0];
+            if (unanswered.Length > 0)
+            {
+                RenderPrompt(w, unanswered);
+                return;
+            }
             ReportContent c;
-            try { c = ReportContent.From((ReportDocument)ReportSource); }
+            try { c = ReportContent.From(doc); }
             catch (Exception ex)
             {
                 w.Write("<p class=\"crError\">" + Enc(ex.Message) + "</p>");

@@ -173,6 +173,18 @@ Public Class HomeTests
     End Sub
 
     <Fact>
+    Public Sub ReportInAHomeTabAsksForItsParameterFirst()
+        Dim client As SiteClient = OpenHome()
+        RunFromSearch(client, "HT Orders by region")
+        Assert.Contains("Pick a region", client.Html)
+        Dim answer As String = Regex.Match(client.Html, "name=""([^""]+\$Region)""").Groups(1).Value
+        Dim ok As String = Regex.Match(client.Html, "name=""([^""]+\$prompt)""").Groups(1).Value
+        client.Post(Fields(answer, "South", ok, "OK"))
+        Assert.Contains("<td>South</td><td>80</td>", client.Html)
+        Assert.DoesNotContain("<td>North</td>", client.Html)
+    End Sub
+
+    <Fact>
     Public Sub RowSecurityOfTheUsersRoleNarrowsTheSelection()
         Dim client As SiteClient = OpenHome()
         RunFromSearch(client, "HT Secured orders")
