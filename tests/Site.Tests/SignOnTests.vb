@@ -31,6 +31,10 @@ Public Class SignOnTests
         Assert.Contains("Invalid Product License", client.Html)
         client.Get("/SignOn.aspx?System=Unknown&TSUID=7")
         Assert.Contains("Error=031", client.Url)
+        FenreNix.TrustedSystems.InsertTrustedSystem("Payroll", "http://payroll.example/")
+        FenreNix.TrustedUsers.InsertTrustedUser("Payroll", "p-42", FenreNix.User.GetUserByUserName("admin").ID)
+        client.Get("/SignOn.aspx?System=Payroll&TSUID=p-42")
+        Assert.Contains("Invalid Product License", client.Html)
     End Sub
 
     <Fact>
