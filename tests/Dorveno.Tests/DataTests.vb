@@ -7,7 +7,7 @@ Public Class DataTests
     Public Sub SeededAdministratorIsReadByLoginAndPassword()
         Dim admin As User = User.GetUserByUserNameAndPassword("admin", "admin")
         Assert.NotNull(admin)
-        Assert.True(admin.IsAdministrator)
+        Assert.True(admin.IsSuperUser)
         Assert.Null(User.GetUserByUserNameAndPassword("admin", "wrong"))
     End Sub
 

@@ -79,7 +79,6 @@ Public Class PublishingTests
         Dim folderID As Integer = AddFolder(client, folder)
 
         Assert.True(Directory.Exists(Path.Combine(BasePath, "ReportFolders", folder)))
-        Assert.True(FolderSecurity.FolderSecurityExists(1, folderID))   ' the administrator role's folders grow with it
         client.Get("/EditFolders.aspx?Mode=A")
         Assert.NotEqual("", NodePath(client.Html, folder))
     End Sub

@@ -167,9 +167,11 @@ GO
 INSERT INTO [dbo].[Users] ([User],[FirstName],[LastName],[Email],[Password],[WindowsUserID],[Active],[LogonCount])
 VALUES ('admin','Portal','Administrator',NULL,'admin',0,1,0)
 GO
--- RoleID 1: all four flags and every admin ribbon area (bits 0x1..0x200 = 1023). The code relies on the flags, not names.
+-- RoleID 1: a super user who also publishes and schedules, with every admin ribbon area (bits 0x1..0x200 = 1023).
+-- The Administrator flag marks a delegated administrator, whom the pages limit to assigned users and folders.
+-- The code relies on the flags, not names.
 INSERT INTO [dbo].[Roles] ([Role],[Description],[SuperUser],[Administrator],[Publisher],[Scheduler],[AdminRibbonDisplay])
-VALUES ('Administrator','Built-in administrator role',1,1,1,1,1023)
+VALUES ('Administrator','Built-in administrator role',1,0,1,1,1023)
 GO
 INSERT INTO [dbo].[Roles] ([Role],[Description],[SuperUser],[Administrator],[Publisher],[Scheduler],[AdminRibbonDisplay])
 VALUES ('Publisher','Publishes reports',0,0,1,0,0)
