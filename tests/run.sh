@@ -1,8 +1,9 @@
 #!/usr/bin/env bash
 # Builds Dorveno.sln, makes a copy of the site as a new BasePath (with the tests' own sign-on page,
-# tests/Site.Tests/TestSignOn.aspx, beside its pages), starts the SQL Server and SMTP stand-ins and the
+# tests/Site.Tests/TestSignOn.aspx, beside its pages and the tests' assembly in its bin), starts the SQL Server and SMTP stand-ins and the
 # site on free loopback ports, points the site's and the test projects' configuration at them, runs
-# every test project under Mono and stops what it started. Last line: "N passed, N failed".
+# every test project under Mono (arguments go to the xunit runner, e.g. -class Site.Tests.HomeTests)
+# and stops what it started. Last line: "N passed, N failed".
 set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
@@ -13,7 +14,7 @@ export DORVENO_TEST_BASE=$(mktemp -d /tmp/dorveno-tests.XXXXXX)
 run="$DORVENO_TEST_BASE.run"
 chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in $run/body
 mkdir -m 755 "$run"
-cp -r 013_MelraVel/src/. "$DORVENO_TEST_BASE/" && rm -rf "$DORVENO_TEST_BASE/obj" && cp tests/Site.Tests/TestSignOn.aspx "$DORVENO_TEST_BASE/"
+cp -r 013_MelraVel/src/. "$DORVENO_TEST_BASE/" && rm -rf "$DORVENO_TEST_BASE/obj" && cp tests/Site.Tests/TestSignOn.aspx "$DORVENO_TEST_BASE/" && cp tests/Site.Tests/bin/Debug/net48/Site.Tests.dll "$DORVENO_TEST_BASE/bin/"
 mkdir -p "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs" "$DORVENO_TEST_BASE/Data/Mail" "$DORVENO_TEST_BASE/Data/ScheduledOutput" "$DORVENO_TEST_BASE/Style"
 export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$run/Dorveno.db" \
@@ -32,12 +33,12 @@ SITE_DIR="$DORVENO_TEST_BASE" DB_PORT=none RUN_DIR="$run" bash site.sh start > /
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#key=\"SiteUrl\" value=\"[^\"]*\"#key=\"SiteUrl\" value=\"http://127.0.0.1:$SITE_PORT\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#" "$dll.config"
-  out=$(timeout 1800 mono "$runner" "$dll" -parallel none 2>&1); rc=$?
+  out=$(timeout 1800 mono "$runner" "$dll" -parallel none "$@" 2>&1); rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+" | tail -1)
   if [ -z "$line" ]; then status=1; failed=$((failed + 1)); continue; fi
-  t=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/'); e=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
-  f=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/'); s=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
+  num() { echo "$line" | grep -oE "$1: [0-9]+" | grep -oE '[0-9]+' || echo 0; }   # a run of no test prints only Total
+  t=$(num Total); e=$(num Errors); f=$(num Failed); s=$(num Skipped)
   passed=$((passed + t - f - s)); failed=$((failed + f + e))
   [ $rc -ne 0 ] && status=1
 done
