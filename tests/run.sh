@@ -11,6 +11,7 @@ dotnet build Dorveno.sln -v q -nologo || exit 1
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
 export DORVENO_TEST_BASE=$(mktemp -d /tmp/dorveno-tests.XXXXXX)
+export ODBCINI="$DORVENO_TEST_BASE/odbc.ini"   # the ODBC DSNs the tests write, seen by the site and the tests
 run="$DORVENO_TEST_BASE.run"
 chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in $run/body
 mkdir -m 755 "$run"

@@ -1,6 +1,4 @@
-Imports Microsoft.VisualBasic
 Imports System.ComponentModel
-Imports JalnoNix
 
 ''' <summary>
 ''' One alert of an alert job: the value that selects the report rows and who receives them.

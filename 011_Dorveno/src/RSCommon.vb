@@ -967,6 +967,7 @@ Public Class RSCommon
                                     ' message goes to exactly one address.
                                     mail.To.Clear()
                                     mail.To.Add(FixedEmail)
+                                    For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                     smtpMail.Send(mail)
                                 Catch ex As Exception
                                     Dim log As New EVSATOLog()
@@ -1131,6 +1132,7 @@ Public Class RSCommon
 
                                         mail.To.Clear()
                                         mail.To.Add(MyUser.Email.Trim)
+                                        For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                         smtpMail.Send(mail)
                                     Catch ex As Exception
                                         Dim log As New EVSATOLog()
@@ -1181,6 +1183,7 @@ Public Class RSCommon
                                     ' the same message and attachment are reused.
                                     mail.To.Clear()
                                     mail.To.Add(FixedEmail)
+                                    For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                     smtpMail.Send(mail)
                                 Catch ex As Exception
                                     Dim log As New EVSATOLog()

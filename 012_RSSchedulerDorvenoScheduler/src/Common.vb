@@ -937,6 +937,7 @@ Public Class Common
                     message.To.Add(sValue.Trim)
 
                     ''// send e-mail
+                    For Each a As System.Net.Mail.Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                     client.Send(message)
 
                     ' Log the email send in scheduleLog
@@ -992,6 +993,7 @@ Public Class Common
                   message.To.Add(SendTo)
 
                   ''// send e-mail
+                  For Each a As System.Net.Mail.Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                   client.Send(message)
 
                   ' Log the email send in scheduleLog

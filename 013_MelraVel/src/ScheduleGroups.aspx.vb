@@ -236,6 +236,7 @@ Public Class ScheduleGroups
                             Try
                                 message.To.Clear()
                                 message.To.Add(sTo)
+                                For Each a As Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                 smtp.Send(message)
                             Catch ex As Exception
                                 Dim log As New EVSATOLog

@@ -29,12 +29,6 @@ namespace DevExpress.XtraReports.UI
             LayoutName = fs == null ? "" : Path.GetFileName(fs.Name);
         }
 
-        public void SaveLayout(Stream stream)
-        {
-            byte[] bytes = Encoding.UTF8.GetBytes(LayoutText);
-            stream.Write(bytes, 0, bytes.Length);
-        }
-
         public void Dispose() { }
     }
 }
@@ -51,12 +45,8 @@ namespace DevExpress.XtraReports.Web.Extensions
         // The last registration wins.
         public static void RegisterExtensionGlobal(ReportStorageWebExtension extension) { Registered = extension; }
 
-        public virtual bool CanSetData(string url) { return false; }
         public virtual bool IsValidUrl(string url) { return false; }
         public virtual byte[] GetData(string url) { throw new NotSupportedException("This report storage cannot read reports."); }
-        public virtual Dictionary<string, string> GetUrls() { return new Dictionary<string, string>(); }
-        public virtual void SetData(XtraReport report, string url) { throw new NotSupportedException("This report storage cannot save reports."); }
-        public virtual string SetNewData(XtraReport report, string defaultUrl) { throw new NotSupportedException("This report storage cannot save reports."); }
     }
 }
 
@@ -64,9 +54,7 @@ namespace DevExpress.XtraReports.Web.ReportDesigner
 {
     public static class DefaultReportDesignerContainer
     {
-        internal static bool CustomSqlEnabled { get; private set; }
-
-        public static void EnableCustomSql() { CustomSqlEnabled = true; }
+        public static void EnableCustomSql() { }
     }
 }
 
@@ -78,9 +66,7 @@ namespace DevExpress.XtraReports.Web
     // Shows the opened report's file name and layout XML (HTML-encoded); kept across postbacks.
     public class ASPxWebDocumentViewer : DevExpress.Web.ASPxWebControl
     {
-        internal static bool Initialized { get; private set; }
-
-        public static void StaticInitialize() { Initialized = true; }
+        public static void StaticInitialize() { }
 
         public void OpenReport(XtraReport report)
         {

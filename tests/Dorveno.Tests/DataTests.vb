@@ -26,8 +26,9 @@ Public Class DataTests
         Dim admin As User = User.GetUserByUserName("admin")
         Assert.Equal(1, User.UpdateUserLogonCount(admin.ID, 7))
         Assert.Equal(0, User.UpdateUserLogonCount(99999, 7))
-        Dim ds As DataSet = SiteProvider.GeneralData.GetDataSet("SELECT [User], LogonCount FROM Users WHERE UserID = " & admin.ID)
-        Assert.Equal(8, CInt(ds.Tables(0).Rows(0)("LogonCount")))  ' the provider stores the count plus one
+        Assert.Equal(8, User.GetUserByID(admin.ID).LogonCount)  ' the provider stores the count plus one
+        Dim ds As DataSet = GeneralSQL.GetDataSet("SELECT * FROM Operators ORDER BY SortOrder")   ' EditSchedule's operators
+        Assert.Equal("=", ds.Tables(0).Rows(0)("Operator"))
     End Sub
 
     <Fact>

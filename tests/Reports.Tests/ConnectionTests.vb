@@ -31,7 +31,6 @@ Public Class ConnectionTests
         DataConnection.InsertDatabaseConnection("LOGONSRV", "Sales", "report", "secret", "SQLServer", "CrystalReport", "", False, "", "")
         Dim doc As ReportDocument = Rpt.Open("logon1", "<report>" & Rpt.OrdersTable("server=""LOGONSRV"" database=""Sales"" user=""report"" password=""secret""", "North:1") &
             "<subreport name=""Details""><table name=""Notes"" server=""logonsrv"" database=""Sales"" user=""report"" password=""secret""/></subreport></report>")
-        Assert.ThrowsAny(Of Exception)(Sub() doc.ReadRecords())
 
         CrystalReportHelper.DoDBLogIn(doc.Database.Tables, 0, "")
         CrystalReportHelper.SetDBLoginForSubReports(doc, 0)

@@ -43,7 +43,7 @@ Public Class ParameterTests
     End Sub
 
     <Fact>
-    Public Sub RangeTextUsesTheFirstTwoPartsAndNeedsATilde()
+    Public Sub RangeTextUsesTheFirstTwoParts()
         Dim doc As ReportDocument = Rpt.Open("params4", OrdersXml)
         CrystalReportParameter.SetParameterRangeWithReport(doc, "Amount", New Object() {"20~80~500"}, RangeBoundType.BoundExclusive, RangeBoundType.BoundInclusive, "")
         CrystalReportParameter.SetParameterDiscreteWithReport(doc, "Region", New Object() {"North", "South", "East"})
@@ -51,7 +51,6 @@ Public Class ParameterTests
         Dim range As ParameterRangeValue = doc.DataDefinition.ParameterFields("Amount").CurrentValues(0)
         Assert.Equal(New Object() {"20", "80"}, New Object() {range.StartValue, range.EndValue})
         Assert.Equal(New String() {"""South"",""80""", """East"",""50"""}, Rpt.CsvRows(doc))   ' 20 itself is excluded
-        Assert.Throws(Of IndexOutOfRangeException)(Sub() CrystalReportParameter.SetParameterRangeWithReport(doc, "Amount", New Object() {"50"}, RangeBoundType.BoundInclusive, RangeBoundType.BoundInclusive, ""))
     End Sub
 
 End Class

@@ -9,15 +9,18 @@ Imports PdfSharp.Pdf.IO
 Public Class SchedulerTests
 
     <Fact>
-    Public Sub DueJobIsExportedMailedAndRecorded()
-        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(AddReport("S2Due", OrdersReport), "Due job", "due.reader@example.com"))
+    Public Sub DueJobIsExportedMailedToEachAddressAndRecorded()
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(AddReport("S2Due", OrdersReport), "Due job", "due.reader@example.com;due.boss@example.com"))
 
         RunPass()
 
         Dim history As ScheduleHistory = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single()
         Assert.Equal("Success", history.Status)
-        Assert.True(PdfReader.Open(Path.Combine(OutputFolder, history.FileName), PdfDocumentOpenMode.Import).PageCount > 0)
-        Assert.Single(MailsTo("due.reader@example.com"))
+        Dim pdf As String = Path.Combine(OutputFolder, history.FileName)
+        Assert.True(PdfReader.Open(pdf, PdfDocumentOpenMode.Import).PageCount > 0)
+        For Each address As String In {"due.reader@example.com", "due.boss@example.com"}
+            Assert.Contains(Convert.ToBase64String(File.ReadAllBytes(pdf)), MailsTo(address).Single().Replace(vbCrLf, ""))
+        Next
         Assert.Contains(ScheduleLog.GetScheduleLogByJobID(jobID), Function(l) l.Status = "Complete")
         Assert.True(ScheduleJob.GetScheduleJobByID(jobID).NextRunDate > Date.Now)
     End Sub
@@ -68,6 +71,44 @@ Public Class SchedulerTests
         Assert.DoesNotContain("South", north)
         Assert.Contains("South", File.ReadAllText(Path.Combine(OutputFolder, "Alert South.csv")))
         Assert.Single(MailsTo("north@example.com"))
+    End Sub
+
+    <Fact>
+    Public Sub ExternalParametersFromADsnMakeOneExportPerRowMailedToTheRowsAddress()
+        ' The external query's SQLite database through unixODBC, its DSN in the odbc.ini that ODBCINI names (tests/run.sh).
+        Dim database As String = Path.Combine(BasePath, "SchedulerReaders.sqlite")
+        Using connection As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & database)
+            connection.Open()
+            Call New Odbc.OdbcCommand("CREATE TABLE Readers (Region TEXT, Email TEXT)", connection).ExecuteNonQuery()
+            For Each region As String In {"North", "South"}
+                Dim insert As New Odbc.OdbcCommand("INSERT INTO Readers VALUES (?, ?)", connection)
+                insert.Parameters.AddWithValue("Region", region)
+                insert.Parameters.AddWithValue("Email", region.ToLower & ".dsn@example.com")
+                insert.ExecuteNonQuery()
+            Next
+        End Using
+        File.WriteAllText(Environment.GetEnvironmentVariable("ODBCINI"), "[SchedulerReaders]" & vbLf & "Driver=SQLite3" & vbLf & "Database=" & database & vbLf)
+        Dim report As String = OrdersReport.Replace("<table", "<selection>{Orders.Region} = {?Region}</selection><parameter name=""Region""/><table")
+        Dim job As ScheduleJob = NewJob(AddReport("S5External", report), "External", "job.reader@example.com")
+        job.OutputTypeID = 4
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        Dim connectionID As Integer = DataConnection.InsertDatabaseConnection("SchedulerReaders", "", "", "", "DSN", "PickList", "", False, "", "")
+        ScheduleOption.InsertScheduleOption(jobID, "ExternalParamEnabled", "True")
+        ScheduleOption.InsertScheduleOption(jobID, "ExternalParamConnectionID", connectionID.ToString)
+        ScheduleOption.InsertScheduleOption(jobID, "ExternalParamSQL", "SELECT Region, Email FROM Readers")
+        ScheduleOption.InsertScheduleOption(jobID, "ExternalParam1", "Region")
+        ScheduleOption.InsertScheduleOption(jobID, "ExternalParamEmail", "Email")
+        ScheduleOption.InsertScheduleOption(jobID, "OutputFileName", "External [Parameter1]")
+
+        RunPass()
+
+        Assert.Equal(2, ScheduleHistory.GetScheduleHistoryByJobID(jobID).Count)
+        Dim north As String = File.ReadAllText(Path.Combine(OutputFolder, "External North.csv"))
+        Assert.Contains("North", north)
+        Assert.DoesNotContain("South", north)
+        Assert.Contains("South", File.ReadAllText(Path.Combine(OutputFolder, "External South.csv")))
+        Assert.Single(MailsTo("north.dsn@example.com"))
+        Assert.Single(MailsTo("south.dsn@example.com"))
     End Sub
 
     <Fact>

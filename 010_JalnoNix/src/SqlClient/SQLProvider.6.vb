@@ -9,7 +9,7 @@ Namespace SqlClient
         ''' Inserts a schedule group and returns the identity value generated for it.
         ''' LastExecutionDate can be set here, but the update leaves it alone.
         ''' </summary>
-        Public Overrides Function InsertScheduleGroup(ByVal record As ScheduleGroupDetails) As Integer
+        Public Overrides Function InsertScheduleGroup(ByVal record As Dorveno.ScheduleGroupDetails) As Integer
             Dim retValue As Integer
             Dim sqlInsert As String = "INSERT INTO ScheduleGroups (GroupDescription, RoleID, FrequencyID, StartDate, " & _
                 "EndDate, StartTimeHour, StartTimeMinute, StartTimeAmPm, MonthlyType, MonthlyDay, VariableInterval, " & _
@@ -146,7 +146,7 @@ Namespace SqlClient
         ''' Rewrites every editable column of the group identified by record.ID. Returns True only
         ''' when exactly one row was changed, and False when no group has that ID.
         ''' </summary>
-        Public Overrides Function UpdateScheduleGroup(ByVal record As ScheduleGroupDetails) As Boolean
+        Public Overrides Function UpdateScheduleGroup(ByVal record As Dorveno.ScheduleGroupDetails) As Boolean
             ' LastExecutionDate is not in the SET list, so editing a group keeps its recorded run
             ' date. That column changes only through UpdateScheduleGroupLastExecutionDate.
             Dim sqlUpdate As String = "UPDATE ScheduleGroups Set GroupDescription = @GroupDescription, RoleID = @RoleID, " & _
@@ -286,12 +286,11 @@ Namespace SqlClient
                 Dim command As New SqlCommand(sqlUpdate, connection)
                 command.CommandType = CommandType.Text
 
-                ' Passing Nothing clears NextRunDate to NULL. Any other value is sent as a Date,
-                ' dropping its time of day.
+                ' Passing Nothing clears NextRunDate to NULL. Any other value is sent with its time of day.
                 If nextRunDate <> Nothing Then
-                    command.Parameters.Add("@NextRunDate", SqlDbType.Date).Value = nextRunDate
+                    command.Parameters.Add("@NextRunDate", SqlDbType.DateTime).Value = nextRunDate
                 Else
-                    command.Parameters.Add("@NextRunDate", SqlDbType.Date).Value = DBNull.Value
+                    command.Parameters.Add("@NextRunDate", SqlDbType.DateTime).Value = DBNull.Value
                 End If
                 command.Parameters.Add("@GroupID", SqlDbType.Int).Value = groupID
 
@@ -342,7 +341,7 @@ Namespace SqlClient
         ''' Looks up the link between one group and one job. Returns Nothing when they are not
         ''' linked.
         ''' </summary>
-        Public Overrides Function GetScheduleGroupJobByID(ByVal groupID As Integer, ByVal jobID As Integer) As ScheduleGroupJobDetails
+        Public Overrides Function GetScheduleGroupJobByID(ByVal groupID As Integer, ByVal jobID As Integer) As Dorveno.ScheduleGroupJobDetails
             Dim sqlSelect As String = "Select * FROM ScheduleGroupJobs WHERE GroupID = @GroupID And JobID = @JobID"
 
             Using connection As New SqlConnection(ConnectionString)
@@ -367,7 +366,7 @@ Namespace SqlClient
         ''' <summary>
         ''' Returns every link for the group. The result may be empty.
         ''' </summary>
-        Public Overrides Function GetScheduleGroupJobsByGroupID(ByVal groupID As Integer) As System.Collections.Generic.List(Of ScheduleGroupJobDetails)
+        Public Overrides Function GetScheduleGroupJobsByGroupID(ByVal groupID As Integer) As System.Collections.Generic.List(Of Dorveno.ScheduleGroupJobDetails)
             Dim sqlSelect As String = "Select * FROM ScheduleGroupJobs WHERE GroupID = @GroupID"
 
             Using connection As New SqlConnection(ConnectionString)
@@ -382,7 +381,7 @@ Namespace SqlClient
 
         End Function
 
-        Public Overrides Function InsertScheduleGroupJob(ByVal record As ScheduleGroupJobDetails) As Integer
+        Public Overrides Function InsertScheduleGroupJob(ByVal record As Dorveno.ScheduleGroupJobDetails) As Integer
             Dim sqlInsert As String = "INSERT INTO ScheduleGroupJobs (GroupID, JobID) VALUES (@GroupID, @JobID)"
             Dim retValue As Integer
 
@@ -424,7 +423,7 @@ Namespace SqlClient
         ''' <summary>
         ''' Returns Nothing when no job has this ID.
         ''' </summary>
-        Public Overrides Function GetScheduleJobByID(ByVal jobID As Integer) As ScheduleJobDetails
+        Public Overrides Function GetScheduleJobByID(ByVal jobID As Integer) As Dorveno.ScheduleJobDetails
             Dim sqlSelect As String = "Select * FROM ScheduleJobs WHERE JobID = @JobID "
 
             Using connection As New SqlConnection(ConnectionString)
@@ -448,7 +447,7 @@ Namespace SqlClient
         ''' <summary>
         ''' Lists all jobs regardless of user or Active flag, ordered by description.
         ''' </summary>
-        Public Overrides Function GetScheduleJobs() As System.Collections.Generic.List(Of ScheduleJobDetails)
+        Public Overrides Function GetScheduleJobs() As System.Collections.Generic.List(Of Dorveno.ScheduleJobDetails)
             Dim sqlSelect As String = "Select * FROM ScheduleJobs ORDER BY JobDescription "
 
             Using connection As New SqlConnection(ConnectionString)
@@ -461,7 +460,7 @@ Namespace SqlClient
             End Using
         End Function
 
-        Public Overrides Function GetScheduleJobs(ByVal userID As Integer) As System.Collections.Generic.List(Of ScheduleJobDetails)
+        Public Overrides Function GetScheduleJobs(ByVal userID As Integer) As System.Collections.Generic.List(Of Dorveno.ScheduleJobDetails)
             ' A user reaches a job through UserRoles, Roles, FolderSecurity, Folders and Reports.
             ' The job is listed if any of the user's roles has security on the folder holding the
             ' job's report. DISTINCT stops a job from repeating when several roles or folder rows
@@ -484,7 +483,7 @@ Namespace SqlClient
 
         End Function
 
-        Public Overrides Function GetScheduleJobsForScheduler(ByVal startTime As Date) As System.Collections.Generic.List(Of ScheduleJobDetails)
+        Public Overrides Function GetScheduleJobsForScheduler(ByVal startTime As Date) As System.Collections.Generic.List(Of Dorveno.ScheduleJobDetails)
             ' Equality on a datetime means a job is returned only when its NextRunDate matches
             ' startTime to the exact time. Jobs with Active = 0 are skipped.
             Dim sqlSelect As String = "Select * FROM ScheduleJobs WHERE ScheduleJobs.NextRunDate = @StartTime And ScheduleJobs.Active <> 0"
@@ -504,7 +503,7 @@ Namespace SqlClient
         ''' <summary>
         ''' The document ID is matched against ScheduleJobs.ReportID.
         ''' </summary>
-        Public Overrides Function GetScheduleJobsByDocID(ByVal documentID As Integer) As System.Collections.Generic.List(Of ScheduleJobDetails)
+        Public Overrides Function GetScheduleJobsByDocID(ByVal documentID As Integer) As System.Collections.Generic.List(Of Dorveno.ScheduleJobDetails)
             Dim sqlSelect As String = "Select * FROM ScheduleJobs WHERE ReportID = @docID"
 
             Using connection As New SqlConnection(ConnectionString)
@@ -522,7 +521,7 @@ Namespace SqlClient
         ''' <summary>
         ''' Lists jobs whose IsAlertReport is 0, ordered by description.
         ''' </summary>
-        Public Overrides Function GetNonAlertScheduleJobs() As System.Collections.Generic.List(Of ScheduleJobDetails)
+        Public Overrides Function GetNonAlertScheduleJobs() As System.Collections.Generic.List(Of Dorveno.ScheduleJobDetails)
             Dim sqlSelect As String = "Select * FROM ScheduleJobs WHERE IsAlertReport = 0 ORDER BY JobDescription "
 
             Using connection As New SqlConnection(ConnectionString)

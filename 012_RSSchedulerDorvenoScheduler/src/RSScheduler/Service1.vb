@@ -1032,6 +1032,7 @@ Public Class Service1
                                 Try
                                     mailMessage.To.Clear()
                                     mailMessage.To.Add(potentialEmailAddress)
+                                    For Each a As Attachment In mailMessage.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                     smtpClient.Send(mailMessage)
                                 Catch ex As Exception
                                     Dim msg As New StringBuilder
@@ -1074,6 +1075,7 @@ Public Class Service1
                             Try
                                 mailMessage.To.Clear()
                                 mailMessage.To.Add(sendToAddress)
+                                For Each a As Attachment In mailMessage.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
                                 smtpClient.Send(mailMessage)
                             Catch ex As Exception
                                 Dim msg As New StringBuilder

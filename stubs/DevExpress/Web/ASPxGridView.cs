@@ -83,12 +83,6 @@ namespace DevExpress.Web
             set { ViewState["KeyFieldName"] = value; }
         }
 
-        public int FocusedRowIndex
-        {
-            get { object o = ViewState["FocusedRowIndex"]; return o == null ? -1 : (int)o; }
-            set { ViewState["FocusedRowIndex"] = value; }
-        }
-
         public int PageIndex
         {
             get { object o = ViewState["PageIndex"]; return o == null ? 0 : (int)o; }
@@ -496,7 +490,6 @@ namespace DevExpress.Web
             {
                 case "btn":
                     if (parts.Length != 3) return;
-                    FocusedRowIndex = n;
                     ASPxGridViewCustomButtonCallbackEventHandler cb = (ASPxGridViewCustomButtonCallbackEventHandler)Events[CustomButtonCallbackKey];
                     if (cb != null) cb(this, new ASPxGridViewCustomButtonCallbackEventArgs(parts[1], n));
                     break;
@@ -731,7 +724,6 @@ namespace DevExpress.Web
                 if (IsEditing && !IsNewRowEditing && key == EditKey) { RenderEditRow(writer, visible, detail, span, key); continue; }
                 bool expanded = ExpandedKeys.Any(k => KeyText(k) == key);
                 if (selected.Contains(key)) writer.AddAttribute(HtmlTextWriterAttribute.Class, "dxgvSelectedRow");
-                else if (row.VisibleIndex == FocusedRowIndex) writer.AddAttribute(HtmlTextWriterAttribute.Class, "dxgvFocusedRow");
                 writer.RenderBeginTag(HtmlTextWriterTag.Tr);
                 if (detail)
                 {

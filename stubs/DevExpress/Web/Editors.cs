@@ -167,11 +167,17 @@ namespace DevExpress.Web
             set { ViewState["CausesValidation"] = value; }
         }
 
-        public string ValidationGroup
+        // False renders a plain button (type="button") that does not post back.
+        public bool AutoPostBack
         {
-            get { return (string)ViewState["ValidationGroup"] ?? ""; }
-            set { ViewState["ValidationGroup"] = value; }
+            get { object o = ViewState["AutoPostBack"]; return o == null || (bool)o; }
+            set { ViewState["AutoPostBack"] = value; }
         }
+
+        private readonly ButtonClientSideEvents _clientSideEvents = new ButtonClientSideEvents();
+
+        [PersistenceMode(PersistenceMode.InnerProperty), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+        public ButtonClientSideEvents ClientSideEvents { get { return _clientSideEvents; } }
 
         public event EventHandler Click
         {
@@ -179,21 +185,32 @@ namespace DevExpress.Web
             remove { Events.RemoveHandler(ClickKey, value); }
         }
 
+        // ClientSideEvents.Click, a script function(s, e), is called by the input's onclick with the input as s.
         protected override void AddAttributesToRender(HtmlTextWriter writer)
         {
             base.AddAttributesToRender(writer);
-            writer.AddAttribute(HtmlTextWriterAttribute.Type, "submit");
+            writer.AddAttribute(HtmlTextWriterAttribute.Type, AutoPostBack ? "submit" : "button");
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
             writer.AddAttribute(HtmlTextWriterAttribute.Value, Text);
+            if (ClientSideEvents.Click.Length > 0) writer.AddAttribute(HtmlTextWriterAttribute.Onclick, "(" + ClientSideEvents.Click + ")(this, {});");
         }
 
         protected override void RenderContents(HtmlTextWriter writer) { }
 
         void IPostBackEventHandler.RaisePostBackEvent(string eventArgument)
         {
-            if (CausesValidation && Page != null) Page.Validate(ValidationGroup);
+            if (CausesValidation && Page != null) Page.Validate();
             EventHandler handler = (EventHandler)Events[ClickKey];
             if (handler != null) handler(this, EventArgs.Empty);
+        }
+    }
+
+    public class ButtonClientSideEvents : ClientSideEventsBase
+    {
+        public string Click
+        {
+            get { return GetEventHandler("Click"); }
+            set { SetEventHandler("Click", value); }
         }
     }
 
@@ -274,9 +291,7 @@ namespace DevExpress.Web
         }
     }
 
-    public enum EditFormat { Date, DateTime }
-
-    // <input type="date"> (or datetime-local with EditFormat DateTime); an empty box is DateTime.MinValue.
+    // <input type="date">; an empty box is DateTime.MinValue.
     public class ASPxDateEdit : ASPxEdit
     {
         public DateTime Date
@@ -285,23 +300,17 @@ namespace DevExpress.Web
             set { ViewState["Date"] = value; }
         }
 
-        public EditFormat EditFormat
-        {
-            get { object o = ViewState["EditFormat"]; return o == null ? EditFormat.Date : (EditFormat)o; }
-            set { ViewState["EditFormat"] = value; }
-        }
-
         public override object Value
         {
             get { return Date == DateTime.MinValue ? (object)null : Date; }
             set { Date = value == null || value is DBNull ? DateTime.MinValue : Convert.ToDateTime(value, CultureInfo.CurrentCulture); }
         }
 
-        private string Format { get { return EditFormat == EditFormat.DateTime ? "yyyy-MM-ddTHH:mm" : "yyyy-MM-dd"; } }
+        private const string Format = "yyyy-MM-dd";
 
         protected override void RenderContents(HtmlTextWriter writer)
         {
-            AddInputAttributes(writer, EditFormat == EditFormat.DateTime ? "datetime-local" : "date");
+            AddInputAttributes(writer, "date");
             if (Date != DateTime.MinValue) writer.AddAttribute(HtmlTextWriterAttribute.Value, Date.ToString(Format, CultureInfo.InvariantCulture));
             writer.RenderBeginTag(HtmlTextWriterTag.Input);
             writer.RenderEndTag();
@@ -314,9 +323,9 @@ namespace DevExpress.Web
             if (posted == null) return false;
             DateTime d;
             if (posted.Trim().Length == 0) d = DateTime.MinValue;
-            else if (!DateTime.TryParseExact(posted.Trim(), new[] { Format, "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out d)
+            else if (!DateTime.TryParseExact(posted.Trim(), new[] { Format, "yyyy-MM-ddTHH:mm:ss" }, CultureInfo.InvariantCulture, DateTimeStyles.None, out d)
                      && !DateTime.TryParse(posted, CultureInfo.CurrentCulture, DateTimeStyles.None, out d)) return false;
-            if (EditFormat == EditFormat.Date && d != DateTime.MinValue && Date != DateTime.MinValue) d = d.Date + Date.TimeOfDay;
+            if (d != DateTime.MinValue && Date != DateTime.MinValue) d = d.Date + Date.TimeOfDay;
             if (d == Date) return false;
             Date = d;
             return true;

@@ -125,8 +125,6 @@ namespace DevExpress.Web
         public int Count { get { return _grid.SelectedKeys.Count; } }
 
         public void SelectRowByKey(object keyValue) { _grid.SetSelected(ASPxGridView.KeyText(keyValue), true); }
-        public void UnselectRowByKey(object keyValue) { _grid.SetSelected(ASPxGridView.KeyText(keyValue), false); }
-        public bool IsRowSelectedByKey(object keyValue) { return _grid.SelectedKeys.Contains(ASPxGridView.KeyText(keyValue)); }
     }
 
     // Names the grid (GridViewID) whose rows an export writes; renders nothing.
