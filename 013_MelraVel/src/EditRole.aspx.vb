@@ -43,6 +43,10 @@ Partial Public Class EditRole
             Response.Redirect("ApplicationError.aspx?Error=022&User=" & currentUser.UserLogin & "&Page=EditRole.aspx")
         End If
 
+        ListBoxMoves.HandleMoveButtons(lbAvailable, lbChoosen, btnMoveSelectedItemsToRight, btnMoveAllItemsToRight, btnMoveSelectedItemsToLeft, btnMoveAllItemsToLeft)
+        ListBoxMoves.HandleMoveButtons(lbAssignedRolesAvailable, lbAssignedRolesSelected, btnMoveAssignedRolesToRight, btnMoveAllAssignedRolesToRight, btnMoveAssignedRolesToLeft, btnMoveAllAssignedRolesToLeft)
+        ListBoxMoves.HandleMoveButtons(lbAssignedUsersAvailable, lbAssignedUsersSelected, btnMoveAssignedUsersToRight, btnMoveAllAssignedUsersToRight, btnMoveAssignedUsersToLeft, btnMoveAllAssignedUsersToLeft)
+
         Dim mode As String = Request.QueryString("Mode")
         _roleID = CInt(Request.QueryString("Role"))
 

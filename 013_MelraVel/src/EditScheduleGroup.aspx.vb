@@ -97,6 +97,8 @@ Public Class EditScheduleGroup
             Response.Redirect("ApplicationError.aspx?Error=021&Page=EditScheduleGroup.aspx")
         End Try
 
+        ListBoxMoves.HandleMoveButtons(lbAvailable, lbChoosen, btnMoveSelectedItemsToRight, btnMoveAllItemsToRight, btnMoveSelectedItemsToLeft, btnMoveAllItemsToLeft)
+
         ' On postbacks the controls keep their posted state, so they are filled only on the first
         ' request.
         If Page.IsPostBack = False Then
@@ -491,33 +493,6 @@ Public Class EditScheduleGroup
 #End Region
 
 #Region "Reports Tab"
-    ''' <summary>
-    ''' The move buttons copy the chosen jobs into lbChoosen or take them out of it, on the server
-    ''' (the list boxes keep their items in view state). lbAvailable keeps every job, as
-    ''' PopulateReportList fills it.
-    ''' </summary>
-    Private Sub btnMoveSelectedItemsToRight_Click(sender As Object, e As EventArgs) Handles btnMoveSelectedItemsToRight.Click
-        For Each item As ListEditItem In lbAvailable.SelectedItems
-            If lbChoosen.Items.FindByValue(item.Value) Is Nothing Then lbChoosen.Items.Add(item.Text, item.Value)
-        Next
-    End Sub
-
-    Private Sub btnMoveAllItemsToRight_Click(sender As Object, e As EventArgs) Handles btnMoveAllItemsToRight.Click
-        For Each item As ListEditItem In lbAvailable.Items
-            If lbChoosen.Items.FindByValue(item.Value) Is Nothing Then lbChoosen.Items.Add(item.Text, item.Value)
-        Next
-    End Sub
-
-    Private Sub btnMoveSelectedItemsToLeft_Click(sender As Object, e As EventArgs) Handles btnMoveSelectedItemsToLeft.Click
-        For Each item As ListEditItem In lbChoosen.SelectedItems
-            lbChoosen.Items.Remove(item)
-        Next
-    End Sub
-
-    Private Sub btnMoveAllItemsToLeft_Click(sender As Object, e As EventArgs) Handles btnMoveAllItemsToLeft.Click
-        lbChoosen.Items.Clear()
-    End Sub
-
     ''' <summary>
     ''' Only non-alert jobs are offered. A saved job that is no longer in the available list does
     ''' not appear as chosen, so it is dropped on the next save.

@@ -147,30 +147,30 @@
 </dx:ContentControl></ContentCollection></dx:TabPage>
 <dx:TabPage Text="Empty Report 1" ClientVisible="false"><ContentCollection><dx:ContentControl ID="tabcontentReport1" runat="server">
   <div id="report1" runat="server">
-    <dx:ASPxButton ID="aspxbtnReportRefresh1" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport1" runat="server" Text="Export" /> <dx:ASPxButton ID="aspxbtnCloseReport1" runat="server" Text="Close" />
+    <dx:ASPxButton ID="aspxbtnReportRefresh1" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport1" runat="server" Text="Export" AutoPostBack="false"><ClientSideEvents Click="function(s, e) { window.open('CRViewerPDF.aspx?DocID=' + document.getElementById('hideDocID1').value + '&viewer=pdf&paramType=CR', '_blank'); }" /></dx:ASPxButton> <dx:ASPxButton ID="aspxbtnCloseReport1" runat="server" Text="Close" />
     <asp:HiddenField ID="hideDocID1" runat="server" />
     <CR:CrystalReportViewer ID="CrystalReportViewer1" runat="server" />
   </div>
 </dx:ContentControl></ContentCollection></dx:TabPage>
 <dx:TabPage Text="Empty Report 2" ClientVisible="false"><ContentCollection><dx:ContentControl ID="tabcontentReport2" runat="server">
   <div id="report2" runat="server">
-    <dx:ASPxButton ID="aspxbtnReportRefresh2" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport2" runat="server" Text="Export" /> <dx:ASPxButton ID="aspxbtnCloseReport2" runat="server" Text="Close" />
+    <dx:ASPxButton ID="aspxbtnReportRefresh2" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport2" runat="server" Text="Export" AutoPostBack="false"><ClientSideEvents Click="function(s, e) { window.open('CRViewerPDF.aspx?DocID=' + document.getElementById('hideDocID2').value + '&viewer=pdf&paramType=CR', '_blank'); }" /></dx:ASPxButton> <dx:ASPxButton ID="aspxbtnCloseReport2" runat="server" Text="Close" />
     <asp:HiddenField ID="hideDocID2" runat="server" />
     <CR:CrystalReportViewer ID="CrystalReportViewer2" runat="server" />
   </div>
 </dx:ContentControl></ContentCollection></dx:TabPage>
 <dx:TabPage Text="Empty Report 3" ClientVisible="false"><ContentCollection><dx:ContentControl ID="tabcontentReport3" runat="server">
-  <dx:ASPxButton ID="aspxbtnReportRefresh3" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport3" runat="server" Text="Export" /> <dx:ASPxButton ID="aspxbtnCloseReport3" runat="server" Text="Close" />
+  <dx:ASPxButton ID="aspxbtnReportRefresh3" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport3" runat="server" Text="Export" AutoPostBack="false"><ClientSideEvents Click="function(s, e) { window.open('CRViewerPDF.aspx?DocID=' + document.getElementById('HideDocID3').value + '&viewer=pdf&paramType=CR', '_blank'); }" /></dx:ASPxButton> <dx:ASPxButton ID="aspxbtnCloseReport3" runat="server" Text="Close" />
   <asp:HiddenField ID="HideDocID3" runat="server" />
   <CR:CrystalReportViewer ID="CrystalReportViewer3" runat="server" />
 </dx:ContentControl></ContentCollection></dx:TabPage>
 <dx:TabPage Text="Empty Report 4" ClientVisible="false"><ContentCollection><dx:ContentControl ID="tabcontentReport4" runat="server">
-  <dx:ASPxButton ID="aspxbtnReportRefresh4" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport4" runat="server" Text="Export" /> <dx:ASPxButton ID="aspxbtnCloseReport4" runat="server" Text="Close" />
+  <dx:ASPxButton ID="aspxbtnReportRefresh4" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport4" runat="server" Text="Export" AutoPostBack="false"><ClientSideEvents Click="function(s, e) { window.open('CRViewerPDF.aspx?DocID=' + document.getElementById('HideDocID4').value + '&viewer=pdf&paramType=CR', '_blank'); }" /></dx:ASPxButton> <dx:ASPxButton ID="aspxbtnCloseReport4" runat="server" Text="Close" />
   <asp:HiddenField ID="HideDocID4" runat="server" />
   <CR:CrystalReportViewer ID="CrystalReportViewer4" runat="server" />
 </dx:ContentControl></ContentCollection></dx:TabPage>
 <dx:TabPage Text="Empty Report 5" ClientVisible="false"><ContentCollection><dx:ContentControl ID="tabcontentReport5" runat="server">
-  <dx:ASPxButton ID="aspxbtnReportRefresh5" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport5" runat="server" Text="Export" /> <dx:ASPxButton ID="aspxbtnCloseReport5" runat="server" Text="Close" />
+  <dx:ASPxButton ID="aspxbtnReportRefresh5" runat="server" Text="Refresh" /> <dx:ASPxButton ID="aspxbtnCustomExport5" runat="server" Text="Export" AutoPostBack="false"><ClientSideEvents Click="function(s, e) { window.open('CRViewerPDF.aspx?DocID=' + document.getElementById('HideDocID5').value + '&viewer=pdf&paramType=CR', '_blank'); }" /></dx:ASPxButton> <dx:ASPxButton ID="aspxbtnCloseReport5" runat="server" Text="Close" />
   <asp:HiddenField ID="HideDocID5" runat="server" />
   <CR:CrystalReportViewer ID="CrystalReportViewer5" runat="server" />
 </dx:ContentControl></ContentCollection></dx:TabPage>

@@ -206,6 +206,8 @@ Public Class CRViewer
                     Dim strUniqueKey As String = DocumentOption.GetOptionValueByReportIDAndDescription(intDocID, "RSExpressUniqueKey")
                     If strUniqueKey <> strKey Then
                         Response.Redirect("ApplicationError.aspx?Error=028&Page=CRViewer.aspx")
+                        ' Under Mono the redirect does not end LoadReport; True ends it here without Page_Load's 006.
+                        Return True
                     End If
                 End If
             End If
@@ -238,8 +240,9 @@ Public Class CRViewer
                     Response.Redirect("ApplicationError.aspx?Error=030&Page=CRViewer.aspx", True)
                 End If
                 objRSUser = FenreNix.User.GetUserByUserName(strUserName)
-                If Not objRSUser.HasBeenAuthenticated Then
+                If objRSUser Is Nothing OrElse Not objRSUser.HasBeenAuthenticated Then
                     Response.Redirect("ApplicationError.aspx?Error=002&Page=CRViewer.aspx&User=" & strUserName & "&Report=" & strFileName, True)
+                    Return True
                 Else
                     If Not objRSUser.IsSuperUser Then
                         If Not Document.HasPermissionsToRunDocument(intDocID, objRSUser.ID) _
@@ -247,11 +250,13 @@ Public Class CRViewer
                         AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(intDocID, objRSUser.ID) Then
                             'if the user does not have permissions to this report then stop 
                             Response.Redirect("ApplicationError.aspx?Error=024&Page=CRViewer.aspx&User=" & strUserName & "&Report=" & strFileName, True)
+                            Return True
                         End If
                     End If
                 End If
             Else
                 Response.Redirect("ApplicationError.aspx?Error=003&Page=CRViewer.aspx&User=unknown&Report=" & strFileName, True)
+                Return True
             End If
 
             Try

@@ -137,7 +137,26 @@ Public Class AdminTests
         role = SecurityRole.GetSecurityRoleByID(role.ID)
         Assert.Equal("changed", role.Description)
         Assert.True(role.IsPublisher AndAlso role.IsScheduler)
-        Assert.EndsWith("/Roles.aspx", client.Url)   ' the page the code returns to does not exist
+        Assert.EndsWith("/Roles.aspx", client.Url)
+    End Sub
+
+    <Fact>
+    Public Sub UserMovedIntoTheMembersIsSavedInTheRoleAndTheRolesAreListed()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim login As String = NewName("user")
+        Dim name As String = NewName("role")
+        AddUser(client, login)
+
+        client.Get("/EditRole.aspx?Mode=A")
+        Dim index As String = Regex.Match(client.Html, "<option value=""(\d+)"">\s*" & login & "\s*</option>").Groups(1).Value
+        Submit(client, New Dictionary(Of String, String) From {{"ASPxtxtRole", name}, {"lbAvailable", index}, {"btnMoveSelectedItemsToRight", "&gt;"}})
+        Submit(client, New Dictionary(Of String, String) From {{"ASPxbtnSave", "Save"}})
+
+        Assert.EndsWith("/Roles.aspx", client.Url)
+        Assert.Contains(">" & name & "</a>", client.Html)
+        RSBase.PurgeCache("")
+        Dim role As SecurityRole = SecurityRole.GetSecurityRoles(0).Single(Function(r) r.Role = name)
+        Assert.Equal({User.GetUserByUserName(login).ID}, UserRoles.GetUserRolesByRoleID(role.ID).Select(Function(r) r.UserID))
     End Sub
 
     <Fact>
@@ -269,6 +288,22 @@ Public Class AdminTests
         Assert.Contains("href=""DownloadLog.aspx?FileName=" & name & """", client.Html)
         client.Get("/DownloadLog.aspx?FileName=" & name)
         Assert.Equal("first line" & vbLf, client.Html)
+    End Sub
+
+    <Fact>
+    Public Sub PrintExportRestrictionIsListedAndDeleted()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim file As String = NewName("restricted") & ".rpt"
+        Dim docID As Integer = Document.InsertDocument(New Document(0, 1, file, file, "", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+        Dim userID As Integer = User.GetUserByUserName("admin").ID
+        Dorveno.RestrictedReport.InsertIntoDB(docID, userID, False, True)
+
+        client.Get("/PrintExport.aspx")
+        Assert.Matches("<td>admin</td><td>" & Regex.Escape(file) & "</td><td>No</td><td>Yes</td>", client.Html)
+        client.Post(New Dictionary(Of String, String), Regex.Match(Row(client.Html, file), "__doPostBack\(&#39;([^&]+)&#39;").Groups(1).Value)
+
+        Assert.DoesNotContain(file, client.Html)
+        Assert.False(Dorveno.RestrictedReport.ExistsInDB(userID, docID))
     End Sub
 
     <Fact>

@@ -58,7 +58,7 @@ Public Class HomeTests
             RowSecurity.InsertRowSecurityFromGrid(1, securedID, "Orders", "Region", "=", "North")
 
             ' The site keeps folders cached for ten minutes; a new start of the application (as after a
-            ' deployment) reads the folders published here. The tests' copy of the site is BasePath\site;
+            ' deployment) reads the folders published here. The tests' copy of the site is BasePath itself;
             ' the restart is seen when a session begun before it is gone (Home sends to SignOn).
             Dim config As String = Path.Combine(BasePath, "web.config")
             If File.Exists(config) Then
@@ -185,6 +185,35 @@ Public Class HomeTests
     End Sub
 
     <Fact>
+    Public Sub DynamicParameterOnADsnConnectionOffersTheLookupRowsInAHomeTab()
+        Dim client As SiteClient = OpenHome()
+        ' A SQLite report database reached through unixODBC, its DSN in the odbc.ini that ODBCINI names (tests/run.sh).
+        Dim database As String = Path.Combine(BasePath, "HomeTestsRegions.sqlite")
+        Using connection As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & database)
+            connection.Open()
+            Call New Odbc.OdbcCommand("CREATE TABLE Regions (Code TEXT, Name TEXT)", connection).ExecuteNonQuery()
+            For Each region As String() In {New String() {"North", "Northern region"}, New String() {"East", "Eastern region"}}
+                Dim insert As New Odbc.OdbcCommand("INSERT INTO Regions VALUES (?, ?)", connection)
+                insert.Parameters.AddWithValue("Code", region(0))
+                insert.Parameters.AddWithValue("Name", region(1))
+                insert.ExecuteNonQuery()
+            Next
+        End Using
+        File.WriteAllText(Environment.GetEnvironmentVariable("ODBCINI"), "[HomeTestsRegions]" & vbLf & "Driver=SQLite3" & vbLf & "Database=" & database & vbLf)
+        Dim docID As Integer = Document.InsertDocument(New Document(0, Seeded.Value.FolderID, "byregion.rpt", "HT Regions from a DSN", "Pick list from a DSN", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+        Dim connectionID As Integer = DataConnection.InsertDatabaseConnection("HomeTestsRegions", "", "", "", "DSN", "PickList", "", False, "", "")
+        DynamicParameter.InsertDynamicParameter(New DynamicParameter(0, docID, connectionID, "Region", "SELECT Code AS ValueColumn, Name AS DescriptionColumn FROM Regions"))
+
+        RunFromSearch(client, "HT Regions from a DSN")
+        Assert.Contains("<span class=""crDefaults"">(North, East)</span>", client.Html)   ' the lookup rows in place of the report's own defaults
+        Dim answer As String = Regex.Match(client.Html, "name=""([^""]+\$Region)""").Groups(1).Value
+        Dim ok As String = Regex.Match(client.Html, "name=""([^""]+\$prompt)""").Groups(1).Value
+        client.Post(Fields(answer, "East", ok, "OK"))
+        Assert.Contains("<td>East</td><td>50</td>", client.Html)
+        Assert.DoesNotContain("<td>North</td>", client.Html)
+    End Sub
+
+    <Fact>
     Public Sub RowSecurityOfTheUsersRoleNarrowsTheSelection()
         Dim client As SiteClient = OpenHome()
         RunFromSearch(client, "HT Secured orders")
@@ -220,6 +249,18 @@ Public Class HomeTests
         Assert.Matches("<input disabled=""disabled"" id=""aspxbtnCustomExport\d""", client.Html)
     End Sub
 
+    <Fact>
+    Public Sub ExportButtonOfAReportTabExportsItsReport()
+        Dim client As SiteClient = OpenHome()
+        RunFromSearch(client, "HT Orders")
+        Dim click As String = Net.WebUtility.HtmlDecode(Regex.Match(client.Html, "id=""aspxbtnCustomExport1""[^>]* onclick=""([^""]*)""").Groups(1).Value)
+        Dim open As Match = Regex.Match(click, "window\.open\('([^']*)' \+ document\.getElementById\('(\w+)'\)\.value \+ '([^']*)'")
+        Dim docID As String = Regex.Match(client.Html, "id=""" & open.Groups(2).Value & """[^>]* value=""(\d+)""").Groups(1).Value
+        Assert.Equal(Doc("HT Orders").ToString(), docID)
+        client.Get("/" & open.Groups(1).Value & docID & open.Groups(3).Value)
+        Assert.StartsWith("%PDF", client.Html)
+    End Sub
+
     ' ---- W7: direct link
 
     <Fact>
@@ -234,6 +275,14 @@ Public Class HomeTests
         client.Get(link & "fedcba9876543210fedcba9876543210")
         Assert.Contains("/ApplicationError.aspx?Error=", client.Url)
         Assert.DoesNotContain("<td>East</td><td>50</td>", client.Html)
+    End Sub
+
+    <Fact>
+    Public Sub DirectLinkOfAnUnknownUserIsRefusedWithError002()
+        OpenHome()
+        Dim client As New SiteClient
+        client.Get("/crviewer.aspx?DocID=" & Doc("HT Linked orders") & "&User=nobody&Params=East&Key=" & Seed.RSExpressKey)
+        Assert.Contains("/ApplicationError.aspx?Error=002&", client.Url)
     End Sub
 
     ' ---- W8: other documents
@@ -266,6 +315,19 @@ Public Class HomeTests
         Assert.Contains("<td>East</td><td>50</td>", client.Html)
         client.Get("/ScheduledFile.aspx?FolderID=" & folder & "&Rpt=HomeTests_missing.pdf&FileType=pdf&JobID=0")
         Assert.Contains("The scheduled file could not be found", client.Html)
+    End Sub
+
+    ' ---- W18: HomeTest
+
+    <Fact>
+    Public Sub HomeTestShowsTheNavigationTreeAndExpandsANode()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/HomeTest.aspx")
+        Assert.Contains("<a href=""ScheduledReports.aspx"">Scheduled Reports</a>", client.Html)
+        Assert.DoesNotContain(">Users</a>", client.Html)
+
+        client.Post(New Dictionary(Of String, String), "rsTreeNav", "t:2")   ' expands Administration
+        Assert.Contains("<a href=""Users.aspx"">Users</a>", client.Html)
     End Sub
 
 End Class

@@ -59,6 +59,29 @@ Public Class PublishingTests
     End Sub
 
     <Fact>
+    Public Sub DynamicParameterIsSavedForTheReportsParameter()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sales")
+        Publish(client, AddFolder(client, folder), folder, "Orders")
+        Dim docID As Integer = CInt(Regex.Match(client.Url, "nodeValue=D(\d+)").Groups(1).Value)
+        Dim server As String = NewName("Regions")
+        client.Get("/EditConnection.aspx?Mode=A")   ' a pick-list connection (type 1) on SQL Server (data source 0)
+        client.Post(New Dictionary(Of String, String) From {
+            {"cboConnectionType", "1"}, {"ASPxTxtServerName", server}, {"ASPxTxtDatabaseName", "Sales"}, {"cboDataSource", "0"}, {"ASPxbtnOk", "OK"}})
+
+        client.Get("/EditDynamicParameter.aspx?Mode=A&ReportId=" & docID)
+        Dim connectionID As String = Regex.Match(client.Html, "<option value=""(\d+)"">" & server & "<").Groups(1).Value
+        Dim sql As String = "SELECT Code AS ValueColumn, Name AS DescriptionColumn FROM Regions"
+        client.Post(New Dictionary(Of String, String) From {{"ddlParameterList", "Region"}, {"ddlServerName", connectionID}, {"txtSQL", sql}, {"btnOK", "OK"}})
+
+        Assert.Contains("<td>Region</td><td>" & sql & "</td>", client.Html)   ' back on the document's Dynamic Parameters tab
+        Dim saved As DynamicParameter = DynamicParameter.GetDynamicParametersByReportID(docID).Single()
+        Assert.Equal("Region", saved.ParameterName)
+        Assert.Equal(CInt(connectionID), saved.ConnectionID)
+        Assert.Equal(sql, saved.LookupSQL)
+    End Sub
+
+    <Fact>
     Public Sub EmptyTitleIsRefused()
         Dim client As SiteClient = SiteClient.SignedOn()
         Dim folder As String = NewName("Sales")

@@ -27,11 +27,11 @@ Public Class SchedulingTests
     End Function
 
     ''' <summary>An active daily PDF job of the report, saved as the site saves one.</summary>
-    Private Shared Function AddJob(reportID As Integer, description As String) As Integer
+    Private Shared Function AddJob(reportID As Integer, description As String, Optional sendMailTo As String = "") As Integer
         Return ScheduleJob.InsertScheduleJob(New ScheduleJob With {
             .JobDescription = description, .ReportID = reportID, .RoleID = 1, .FrequencyID = ScheduleJob.Frequency.Daily,
             .StartDate = Date.Today, .StartTimeHour = 9, .StartTimeMinute = 0, .StartTimeAmPm = "AM", .OutputTypeID = 2,
-            .SendMailTo = "", .MailFrom = "", .MailSubject = "", .MailBody = "", .Active = True, .CreatedBy = 1})
+            .SendMailTo = sendMailTo, .MailFrom = "", .MailSubject = "", .MailBody = "", .Active = True, .CreatedBy = 1})
     End Function
 
     ''' <summary>
@@ -82,7 +82,7 @@ Public Class SchedulingTests
     End Sub
 
     <Fact>
-    Public Sub RunNowQueuesTheJobForTheScheduler()
+    Public Sub RunNowQueuesTheJobForTheSchedulerAndTheQueueShowsIt()
         Dim jobID As Integer = AddJob(AddReport("W15RunNow.rpt"), "Run now job")
         Dim client As SiteClient = SiteClient.SignedOn()
         client.Get("/Scheduler.aspx?JobID=" & jobID)
@@ -90,22 +90,54 @@ Public Class SchedulingTests
         Dim queued As ScheduleHistory = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single()
         Assert.Equal("QueuedOnDemand", queued.Status)
         Assert.Equal("pdf", queued.FileType)
+        client.Get("/ScheduleJobQueue.aspx")   ' the monitoring page
+        Assert.Contains("<td>" & jobID & "</td><td>Run now job</td><td>QueuedOnDemand</td>", client.Html)
     End Sub
 
     <Fact>
-    Public Sub GroupListsTheJobsChosenForIt()
+    Public Sub UnsubscribeTakesTheAddressOffTheJob()
+        Dim jobID As Integer = AddJob(AddReport("W15Unsubscribe.rpt"), "Unsubscribe job", "first@example.com;second@example.com")
+        Dim reader As New SiteClient   ' the link in the mail needs no session
+        reader.Get("/Unsubscribe.aspx?jobID=" & jobID & "&email=second@example.com")
+
+        Assert.Contains("Your address has been removed", reader.Html)
+        Assert.Equal("first@example.com", ScheduleJob.GetScheduleJobByID(jobID).SendMailTo)
+        Assert.StartsWith("second@example.com,", ScheduleOption.GetOptionValueByJobIDAndDescription(jobID, "UnsubscribedEmail"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupListsTheJobsChosenForItAndKeepsItsStartTime()
         AddJob(AddReport("W16Group.rpt"), "Grouped job W16")
         Dim client As SiteClient = SiteClient.SignedOn()
         client.Get("/EditScheduleGroup.aspx?Mode=A")
         Dim index As String = Regex.Match(client.Html.Substring(client.Html.IndexOf("name=""lbAvailable""")), "<option value=""(\d+)"">\s*Grouped job W16").Groups(1).Value
         client.Post(New Dictionary(Of String, String) From {{"lbAvailable", index}, {"btnMoveSelectedItemsToRight", ">"}})
         client.Post(New Dictionary(Of String, String) From {
-            {"txtGroupDescription", "W16 group"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")}, {"ASPxcboMinute", "0"}, {"ASPxbtnSave", "Save"}})
+            {"txtGroupDescription", "W16 group"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")},
+            {"ASPxcboHour", "9"}, {"ASPxcboMinute", "6"}, {"ASPxcboAmPm", "1"}, {"ASPxbtnSave", "Save"}})   ' 10:30 PM (the combo boxes post item positions)
         Assert.Contains("W16 group", client.Html)
 
-        Dim groupID As Integer = ScheduleGroup.GetScheduleGroups().Single(Function(g) g.GroupDescription = "W16 group").ID
+        Dim group As ScheduleGroup = ScheduleGroup.GetScheduleGroups().Single(Function(g) g.GroupDescription = "W16 group")
+        Assert.Equal(New TimeSpan(22, 30, 0), group.NextRunDate.TimeOfDay)
+        Dim groupID As Integer = group.ID
         client.Get("/EditScheduleGroup.aspx?Mode=C&GroupID=" & groupID & "&Tab=3")
         Assert.Contains("Grouped job W16", client.Html.Substring(client.Html.IndexOf("name=""lbChoosen""")))
+    End Sub
+
+    <Fact>
+    Public Sub GroupRunNowRunsItsJobs()
+        Dim jobID As Integer = AddJob(AddReport("W16RunNow.rpt"), "Run now group job")
+        Dim groupID As Integer = ScheduleGroup.InsertScheduleGroup(0, "W16 run now", 0, ScheduleJob.Frequency.Daily, Date.Today, Date.Today.AddYears(1),
+                                                                   9, 0, "AM", 0, 0, 0, 0, Nothing, False, "", "", "", "", "", False, False)
+        ScheduleGroupJob.InsertScheduleGroupJob(groupID, jobID)
+        ScheduleParameter.InsertScheduleParameter(jobID, "FromDate", "[CurrentDate]", True, True)
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/ScheduleGroups.aspx")
+        Dim row As String = Regex.Matches(client.Html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(r) r.Value.Contains(">W16 run now<")).Value
+        client.Post(New Dictionary(Of String, String), "gridScheduledGroups", Regex.Match(row, "btn:btnRun:\d+").Value)
+
+        Assert.Contains("The group has been run.", client.Html)
+        Assert.Equal("Success", ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().Status)
     End Sub
 
     <Fact>

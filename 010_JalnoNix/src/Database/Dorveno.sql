@@ -65,8 +65,11 @@ GO
 CREATE TABLE [dbo].[ReportViewerOptions] ( [ReportViewerOptionsID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [UserID] int NOT NULL,
   [PrintMode] varchar(50) NULL )
 GO
+-- No FolderID column: the restriction lists (011 RestrictedReportCollection) select RestrictedReports.* beside
+-- Folders.FolderID and read "FolderID" by name, which would find this table's column, never written, first. Only
+-- RestrictedReport.New(RestrictedId), which has no caller, joins on it.
 CREATE TABLE [dbo].[RestrictedReports] ( [RestrictedID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [ReportID] int NULL, [UserID] int NULL,
-  [FolderID] int NULL, [EnablePrinting] bit NOT NULL DEFAULT 0, [EnableExport] bit NOT NULL DEFAULT 0 )
+  [EnablePrinting] bit NOT NULL DEFAULT 0, [EnableExport] bit NOT NULL DEFAULT 0 )
 GO
 CREATE TABLE [dbo].[Roles] ( [RoleID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [Role] varchar(255) NULL, [Description] varchar(255) NULL,
   [SuperUser] bit NOT NULL DEFAULT 0, [Administrator] bit NOT NULL DEFAULT 0, [Publisher] bit NOT NULL DEFAULT 0,
