@@ -135,14 +135,17 @@ Public Class CRViewer
 
             If Not IsRSExpressActive() Then
                 Response.Redirect("ApplicationError.aspx?Error=026&Page=CRViewer.aspx")
+                Return
             End If
 
             If UseRSExpressUniqueKey() Then
                 If Request.QueryString("Key") Is Nothing Then
                     Response.Redirect("ApplicationError.aspx?Error=027&Page=CRViewer.aspx")
+                    Return
                 Else
                     If Request.QueryString("Key").ToString.Trim.Length <> 32 Then
                         Response.Redirect("ApplicationError.aspx?Error=028&Page=CRViewer.aspx")
+                        Return
                     End If
                 End If
             End If
@@ -189,6 +192,7 @@ Public Class CRViewer
             If doc.ReportType = "Excel" Then
                 'this looks like it is an excel document instead of crystal report, redirect to Excel Viewer
                 Response.Redirect("ExcelViewer.aspx?DocID=" & _docID, True)
+                Return True
             End If
 
             'Check that the document has not been switched off for this version of Crystal
@@ -196,6 +200,7 @@ Public Class CRViewer
             If Not strOptionValue = String.Empty Then
                 If strOptionValue.ToLower = "no" Then
                     Response.Redirect("ApplicationError.aspx?Error=026&Page=CRViewer.aspx")
+                    Return True
                 End If
             End If
 
@@ -238,6 +243,7 @@ Public Class CRViewer
                 End If
                 If strUserName.Trim.Length = 0 Then
                     Response.Redirect("ApplicationError.aspx?Error=030&Page=CRViewer.aspx", True)
+                    Return True
                 End If
                 objRSUser = FenreNix.User.GetUserByUserName(strUserName)
                 If objRSUser Is Nothing OrElse Not objRSUser.HasBeenAuthenticated Then
