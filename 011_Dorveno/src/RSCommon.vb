@@ -967,7 +967,10 @@ Public Class RSCommon
                                     ' message goes to exactly one address.
                                     mail.To.Clear()
                                     mail.To.Add(FixedEmail)
-                                    For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                    ' Rewind the attachments: an earlier send read them to their end
+                                    For Each a As Attachment In mail.Attachments
+                                        a.ContentStream.Position = 0
+                                    Next
                                     smtpMail.Send(mail)
                                 Catch ex As Exception
                                     Dim log As New EVSATOLog()
@@ -1132,7 +1135,10 @@ Public Class RSCommon
 
                                         mail.To.Clear()
                                         mail.To.Add(MyUser.Email.Trim)
-                                        For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                        ' Rewind the attachments: an earlier send read them to their end
+                                        For Each a As Attachment In mail.Attachments
+                                            a.ContentStream.Position = 0
+                                        Next
                                         smtpMail.Send(mail)
                                     Catch ex As Exception
                                         Dim log As New EVSATOLog()
@@ -1183,7 +1189,10 @@ Public Class RSCommon
                                     ' the same message and attachment are reused.
                                     mail.To.Clear()
                                     mail.To.Add(FixedEmail)
-                                    For Each a As Attachment In mail.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                    ' Rewind the attachments: an earlier send read them to their end
+                                    For Each a As Attachment In mail.Attachments
+                                        a.ContentStream.Position = 0
+                                    Next
                                     smtpMail.Send(mail)
                                 Catch ex As Exception
                                     Dim log As New EVSATOLog()

@@ -937,7 +937,10 @@ Public Class Common
                     message.To.Add(sValue.Trim)
 
                     ''// send e-mail
-                    For Each a As System.Net.Mail.Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                    ' Rewind the attachments: an earlier send read them to their end
+                    For Each a As System.Net.Mail.Attachment In message.Attachments
+                      a.ContentStream.Position = 0
+                    Next
                     client.Send(message)
 
                     ' Log the email send in scheduleLog
@@ -993,7 +996,10 @@ Public Class Common
                   message.To.Add(SendTo)
 
                   ''// send e-mail
-                  For Each a As System.Net.Mail.Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                  ' Rewind the attachments: an earlier send read them to their end
+                  For Each a As System.Net.Mail.Attachment In message.Attachments
+                    a.ContentStream.Position = 0
+                  Next
                   client.Send(message)
 
                   ' Log the email send in scheduleLog

@@ -236,7 +236,10 @@ Public Class ScheduleGroups
                             Try
                                 message.To.Clear()
                                 message.To.Add(sTo)
-                                For Each a As Attachment In message.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                ' Rewind the attachments: an earlier send read them to their end
+                                For Each a As Attachment In message.Attachments
+                                    a.ContentStream.Position = 0
+                                Next
                                 smtp.Send(message)
                             Catch ex As Exception
                                 Dim log As New EVSATOLog

@@ -158,8 +158,8 @@ Partial Public Class AccessProvider
             cmDB.CommandType = CommandType.Text
 
             ' Add Parameters to Command
-            cmDB.Parameters.Add("@ReportID", OleDbType.Integer).Value = reportDatabaseConnection.ReportID
             cmDB.Parameters.Add("@ConnectionID", OleDbType.Integer).Value = reportDatabaseConnection.ConnectionID
+            cmDB.Parameters.Add("@ReportID", OleDbType.Integer).Value = reportDatabaseConnection.ReportID
             cmDB.Parameters.Add("@ConnectionIndex", OleDbType.Integer).Value = reportDatabaseConnection.ConnectionIndex
 
             ' Open Connection

@@ -1032,7 +1032,10 @@ Public Class Service1
                                 Try
                                     mailMessage.To.Clear()
                                     mailMessage.To.Add(potentialEmailAddress)
-                                    For Each a As Attachment In mailMessage.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                    ' Rewind the attachments: an earlier send read them to their end
+                                    For Each a As Attachment In mailMessage.Attachments
+                                        a.ContentStream.Position = 0
+                                    Next
                                     smtpClient.Send(mailMessage)
                                 Catch ex As Exception
                                     Dim msg As New StringBuilder
@@ -1075,7 +1078,10 @@ Public Class Service1
                             Try
                                 mailMessage.To.Clear()
                                 mailMessage.To.Add(sendToAddress)
-                                For Each a As Attachment In mailMessage.Attachments : a.ContentStream.Position = 0 : Next ' an earlier send read it to its end
+                                ' Rewind the attachments: an earlier send read them to their end
+                                For Each a As Attachment In mailMessage.Attachments
+                                    a.ContentStream.Position = 0
+                                Next
                                 smtpClient.Send(mailMessage)
                             Catch ex As Exception
                                 Dim msg As New StringBuilder
