@@ -28,7 +28,7 @@ namespace DevExpress.Web.ASPxRichEdit.Internal {
 					OverrideListLevel overrideListLevel = new OverrideListLevel(DocumentModel);
 					Hashtable paragraphPropertiesInfo = JSONImportHelper.HtValue<Hashtable>(levelHashtable, JSONAddAbstractNumberingListCommandPropery.ParagraphProperties);
 					Hashtable listLevelPropertiesInfo = JSONImportHelper.HtValue<Hashtable>(levelHashtable, JSONAddAbstractNumberingListCommandPropery.ListLevelProperties);
-					Hashtable characterPropertiesInfo = JSONImportHelper.HtValue<Hashtable>(levelHashtable, JSONAddAbstractNumberingListCommandPropery.InnerId);
+					Hashtable characterPropertiesInfo = JSONImportHelper.HtValue<Hashtable>(levelHashtable, JSONAddAbstractNumberingListCommandPropery.CharacterProperties);
 					CharacterFormattingExporter.ApplyHashtableToCharacterProperties(overrideListLevel.CharacterProperties, characterPropertiesInfo, WorkSession.FontInfoCache, DocumentModel);
 					ListLevelPropertiesExporter.FromHashtable(listLevelPropertiesInfo, overrideListLevel.ListLevelProperties);
 					ParagraphFormattingExporter.ApplyHashtableToParagraphProperties(overrideListLevel.ParagraphProperties, paragraphPropertiesInfo);
