@@ -127,7 +127,7 @@ namespace DevExpress.Web.ASPxRichEdit.Export {
                     return FieldExporter.ToHashtable(field);
                 });
                 // Sort by nested level to simplify cell count calculation(in js)
-                result[2] = ExportHelper.ToArrayList(pieceTable.Tables.OrderBy((t) => t.NestedLevel).OrderBy((t) => t.Index),  (Table table) => {
+                result[2] = ExportHelper.ToArrayList(pieceTable.Tables.OrderBy((t) => t.NestedLevel).ThenBy((t) => t.Index),  (Table table) => {
                     return TableExporter.ToHashtable(table, webCache.TableRowPropertiesCache, webCache.TableCellPropertiesCache, webCache);
                 });
                 result[5] = ExportHelper.ToArrayList(pieceTable.RangePermissions,  (RangePermission rangePermission) => {
