@@ -10,7 +10,7 @@ set -uo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
 SITE_PORT=${SITE_PORT:-8080}
-SITE_DIR=${SITE_DIR:-$ROOT/013_MelraVel/src}
+SITE_DIR=${SITE_DIR:-$ROOT/MelraVel}
 DB_PORT=${DB_PORT:-14330}
 DB_FILE=${DB_FILE:-$ROOT/run/Dorveno.db}
 RUN_DIR=${RUN_DIR:-$ROOT/run}
@@ -28,7 +28,7 @@ case "${1:-start}" in
 start)
   mkdir -p "$RUN_DIR" "$SITE_DIR/Data/Mail" "$SITE_DIR/Data/ScheduledOutput" "$SITE_DIR/ReportFolders/Reports" "$SITE_DIR/logs" "$SITE_DIR/Style"
   if [ "$DB_PORT" != none ]; then
-    dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DB_PORT" "$DB_FILE" 010_JalnoNix/src/Database/Dorveno.sql > "$RUN_DIR/sqlserver.log" 2>&1 &
+    dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DB_PORT" "$DB_FILE" JalnoNix/Database/Dorveno.sql > "$RUN_DIR/sqlserver.log" 2>&1 &
     echo $! > "$RUN_DIR/sqlserver.pid"
     for i in $(seq 50); do grep -q listening "$RUN_DIR/sqlserver.log" && break; sleep 0.2; done
     dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll 2525 "$SITE_DIR/Data/Mail" > "$RUN_DIR/smtp.log" 2>&1 &

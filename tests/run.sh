@@ -15,11 +15,11 @@ export ODBCINI="$DORVENO_TEST_BASE/odbc.ini"   # the ODBC DSNs the tests write, 
 run="$DORVENO_TEST_BASE.run"
 chmod 755 "$DORVENO_TEST_BASE"   # nginx workers (nobody) keep large request bodies in $run/body
 mkdir -m 755 "$run"
-cp -r 013_MelraVel/src/. "$DORVENO_TEST_BASE/" && rm -rf "$DORVENO_TEST_BASE/obj" && cp tests/Site.Tests/TestSignOn.aspx "$DORVENO_TEST_BASE/" && cp tests/Site.Tests/bin/Debug/net48/Site.Tests.dll "$DORVENO_TEST_BASE/bin/"
+cp -r MelraVel/. "$DORVENO_TEST_BASE/" && rm -rf "$DORVENO_TEST_BASE/obj" && cp tests/Site.Tests/TestSignOn.aspx "$DORVENO_TEST_BASE/" && cp tests/Site.Tests/bin/Debug/net48/Site.Tests.dll "$DORVENO_TEST_BASE/bin/"
 mkdir -p "$DORVENO_TEST_BASE/ReportFolders/Reports" "$DORVENO_TEST_BASE/logs" "$DORVENO_TEST_BASE/Data/Mail" "$DORVENO_TEST_BASE/Data/ScheduledOutput" "$DORVENO_TEST_BASE/Style"
 export DORVENO_TEST_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DORVENO_TEST_PORT" "$run/Dorveno.db" \
-  010_JalnoNix/src/Database/Dorveno.sql > "$run/sqlserver.log" 2>&1 &
+  JalnoNix/Database/Dorveno.sql > "$run/sqlserver.log" 2>&1 &
 sqlpid=$!
 smtp_port=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 dotnet stubs/Smtp/bin/Debug/net10.0/Smtp.dll "$smtp_port" "$DORVENO_TEST_BASE/Data/Mail" > "$run/smtp.log" 2>&1 &

@@ -1,4 +1,4 @@
-// Stand-in for the DevExpress chart, data-browsing, JSON-conversion and design-mode types the first commit's chart designer files (005) use: a chart is its XML layout, images show that layout as text.
+// Stand-in for the DevExpress chart, data-browsing, JSON-conversion and design-mode types the first commit's chart designer files (DevExpress.XtraCharts.Web.Designer) use: a chart is its XML layout, images show that layout as text.
 using System;
 using System.Collections;
 using System.Collections.Generic;

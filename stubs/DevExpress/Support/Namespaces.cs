@@ -1,4 +1,4 @@
-// Stand-in for DevExpress namespaces that are imported (by 013's VB files or the first commit's C# files) but from which nothing is used: one empty internal class each, so the namespace exists.
+// Stand-in for DevExpress namespaces that are imported (by MelraVel's VB files or the first commit's C# files) but from which nothing is used: one empty internal class each, so the namespace exists.
 namespace DevExpress.Utils { internal static class NamespaceMarker { } }
 namespace DevExpress.XtraSpellChecker { internal static class NamespaceMarker { } }
 namespace DevExpress.XtraSpellChecker.Native { internal static class NamespaceMarker { } }

@@ -3,8 +3,8 @@
 # site's folder as BasePath, as the site has it. Stop it with: kill $(cat run/RSScheduler.lock)
 set -eu
 root="$(cd "$(dirname "$0")/.." && pwd)"
-bin="$root/012_RSSchedulerDorvenoScheduler/src/bin/Debug/net48"
-base="$root/013_MelraVel/src"
+bin="$root/RSScheduler/bin/Debug/net48"
+base="$root/MelraVel"
 mkdir -p "$base/Data/ScheduledOutput" "$base/Data/Mail" "$base/ReportFolders" "$root/run"
 sed -i -E "s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$base\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$base/Data/Mail\"#" "$bin/RSScheduler.exe.config"
 export MONO_IOMAP=all
