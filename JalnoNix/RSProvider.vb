@@ -736,7 +736,7 @@ Public MustInherit Class RSProvider
     Public MustOverride Function InsertReportDatabaseConnection(ByVal reportDatabaseConnection As ReportDatabaseConnectionDetails) As Integer
     Public MustOverride Function UpdateReportDatabaseConnectionByReportID(ByVal reportDatabaseConnection As ReportDatabaseConnectionDetails) As Boolean
     Public MustOverride Function DeleteReportDatabaseConnectionByReportID(ByVal reportID As Integer) As Boolean
-    Public MustOverride Function DeleteReportDatabaseConnectionByConnectionID(ByVal reportID As Integer) As Boolean
+    Public MustOverride Function DeleteReportDatabaseConnectionByConnectionID(ByVal connectionID As Integer) As Boolean
 
     ''' <summary>
     ''' Title comes from the report, so the query must return it; a NULL title becomes an empty
@@ -827,8 +827,8 @@ Public MustInherit Class RSProvider
     ''' included, turn NULL into an empty string through ToString.
     ''' </summary>
     Protected Overridable Function GetDocumentFromReader(ByVal reader As IDataReader) As DocumentDetails
-        Dim Documents As New DocumentDetails
-        With Documents
+        Dim document As New DocumentDetails
+        With document
             .ID = CInt(reader("ReportID"))
             .FolderID = CInt(reader("FolderID"))
             .FileName = reader("FileName").ToString()
@@ -843,7 +843,7 @@ Public MustInherit Class RSProvider
             .ModifiedDate = CDate(reader("ModifiedDate"))
         End With
 
-        Return Documents
+        Return document
     End Function
 
     Protected Overridable Function GetDocumentCollectionFromReader(ByVal reader As IDataReader) As List(Of DocumentDetails)

@@ -363,7 +363,7 @@ Namespace AccessClient
 
         mcnMain.Open()
 
-        retVal = CBool(Me.ExecuteNonQuery(mcmd) = 1)
+        retVal = Me.ExecuteNonQuery(mcmd) = 1
 
       End Using
 

@@ -575,9 +575,8 @@ Namespace AccessClient
                 cmd.Parameters.Add("@UserID", OleDbType.Integer).Value = user.ID
 
                 connection.Open()
-                Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return result
+                Return ExecuteNonQuery(cmd)
             End Using
 
         End Function
@@ -678,9 +677,8 @@ Namespace AccessClient
                 cmd.Parameters.Add("@UserID", OleDbType.Integer).Value = userID
 
                 connection.Open()
-                Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return result
+                Return ExecuteNonQuery(cmd)
             End Using
 
         End Function
@@ -697,9 +695,8 @@ Namespace AccessClient
                 cmd.Parameters.Add("@UserID", OleDbType.Integer).Value = userID
 
                 connection.Open()
-                Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return result
+                Return ExecuteNonQuery(cmd)
             End Using
 
         End Function

@@ -193,21 +193,21 @@ Namespace AccessClient
         ''' </summary>
         Public Overrides Function GetDataSource() As String
 
-            Dim folder As String = SiteProvider.ProviderType
+            Dim providerType As String = SiteProvider.ProviderType
             Dim connection As New OleDbConnection(ConnectionString)
             connection.Open()
-            Dim conString As String = connection.DataSource
+            Dim dataSource As String = connection.DataSource
 
             ' The first test adds nothing. Only the SQL Server ProviderType appends the
             ' database name.
-            If folder <> "JalnoNix.AccessClient.AccessProvider" AndAlso folder = "JalnoNix.SqlClient.SQLProvider" Then
-                conString = conString & "/" & connection.Database
+            If providerType <> "JalnoNix.AccessClient.AccessProvider" AndAlso providerType = "JalnoNix.SqlClient.SQLProvider" Then
+                dataSource = dataSource & "/" & connection.Database
             End If
 
             connection.Close()
             connection.Dispose()
 
-            Return conString
+            Return dataSource
 
         End Function
 

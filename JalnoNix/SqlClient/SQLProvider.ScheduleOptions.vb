@@ -96,8 +96,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -146,8 +145,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -170,8 +168,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -198,8 +195,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -244,8 +240,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -311,8 +306,7 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -343,8 +337,7 @@ Namespace SqlClient
         Dim reader As IDataReader = ExecuteReader(myCommand)
         ' The list is built while the connection is still open. It must be fully read before End
         ' Using closes the connection under the reader.
-        Dim ScheduleOptions As List(Of ScheduleOptionDetails) = GetScheduleOptionCollectionFromReader(reader)
-        Return ScheduleOptions
+        Return GetScheduleOptionCollectionFromReader(reader)
 
       End Using
 
@@ -372,8 +365,7 @@ Namespace SqlClient
         ' SingleRow reads at most one row. When nothing matches, the method returns Nothing, so
         ' callers must check for it.
         If reader.Read() Then
-          Dim ScheduleOption As ScheduleOptionDetails = GetScheduleOptionFromReader(reader)
-          Return ScheduleOption
+          Return GetScheduleOptionFromReader(reader)
         Else
           Return Nothing
         End If
@@ -513,8 +505,7 @@ Namespace SqlClient
 
           myConnection.Open()
           ' Execute the command & return the results
-          Dim result As Integer = ExecuteNonQuery(myCommand)
-          Return result
+          Return ExecuteNonQuery(myCommand)
         End Using
       End If
     End Function
@@ -650,8 +641,7 @@ Namespace SqlClient
         ' Execute the command & return the results
         Dim reader As IDataReader = ExecuteReader(myCommand)
         ' The collection is filled before End Using closes the connection.
-        Dim SchedulePassword As List(Of ScheduleParameterDetails) = GetScheduleParameterCollectionFromReader(reader)
-        Return SchedulePassword
+        Return GetScheduleParameterCollectionFromReader(reader)
 
       End Using
 
@@ -794,8 +784,7 @@ Namespace SqlClient
         ' Execute the command & return the results
         Dim reader As IDataReader = ExecuteReader(myCommand)
         ' The reader is consumed into a list while the connection is still open.
-        Dim SharedDocuments As List(Of SharedDocumentDetails) = GetSharedDocumentCollectionFromReader(reader)
-        Return SharedDocuments
+        Return GetSharedDocumentCollectionFromReader(reader)
 
       End Using
 
@@ -862,8 +851,7 @@ Namespace SqlClient
 
           ' Execute the command & return the results
           myConnection.Open()
-          Dim result As Integer = ExecuteNonQuery(myCommand)
-          Return result
+          Return ExecuteNonQuery(myCommand)
         End Using
       Else
         ' -99 means the DocumentID and FolderID pair is already linked and no row was written.
@@ -891,8 +879,7 @@ Namespace SqlClient
         ' Execute the command & return the results
         Dim reader As IDataReader = ExecuteReader(myCommand)
         ' The reader is consumed into a list while the connection is still open.
-        Dim trustedSystems As List(Of TrustedSystemDetails) = GetTrustedSystemCollectionFromReader(reader)
-        Return trustedSystems
+        Return GetTrustedSystemCollectionFromReader(reader)
 
       End Using
 
@@ -964,9 +951,8 @@ Namespace SqlClient
 
         myConnection.Open()
         ' Execute the command & return the results
-        Dim result As Integer = ExecuteNonQuery(myCommand)
         ' Returns the rows affected (1), not a generated ID.
-        Return result
+        Return ExecuteNonQuery(myCommand)
 
       End Using
 
@@ -1050,8 +1036,7 @@ Namespace SqlClient
         ' Execute the command & return the results
         Dim reader As IDataReader = ExecuteReader(myCommand)
         ' The reader is consumed into a list while the connection is still open.
-        Dim trustedUsers As List(Of TrustedUserDetails) = GetTrustedUserCollectionFromReader(reader)
-        Return trustedUsers
+        Return GetTrustedUserCollectionFromReader(reader)
 
       End Using
 

@@ -149,23 +149,23 @@ Partial Public Class SQLProvider
     Public Overrides Function GetDataSource() As String
 
         Dim type As String = SiteProvider.ProviderType
-        Dim temp As New SqlConnection(Me.connectionString)
+        Dim connection As New SqlConnection(Me.connectionString)
         ' Opening the connection makes Database report the server's current database, which can
         ' differ from the connection string when the string names none. The connection is always
         ' opened as SqlConnection, whatever the provider type is.
-        temp.Open()
-        Dim dataSource As String = temp.DataSource
+        connection.Open()
+        Dim dataSource As String = connection.DataSource
 
         If type <> "JalnoNix.AccessClient.AccessProvider" Then
 
             If type = "JalnoNix.SqlClient.SQLProvider" Then
-                dataSource = dataSource & "/" & temp.Database
+                dataSource = dataSource & "/" & connection.Database
             End If
 
         End If
 
-        temp.Close()
-        temp.Dispose()
+        connection.Close()
+        connection.Dispose()
 
         Return dataSource
 
