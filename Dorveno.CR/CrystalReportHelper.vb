@@ -33,25 +33,25 @@ Public Class CrystalReportHelper
 
             ' Check the datasource connections in the main report and add to an array
             Dim dsIndex As Integer = 0
-            Dim mainReportConnection As DataSourceConnections
-            mainReportConnection = rptDoc.DataSourceConnections
+            Dim sourceConnections As DataSourceConnections
+            sourceConnections = rptDoc.DataSourceConnections
 
-            Dim oParam As CrystalDecisions.Shared.NameValuePairs2
-            For i = 0 To mainReportConnection.Count - 1
-                oParam = mainReportConnection(i).Attributes.Collection
-                For c = 0 To oParam.Count - 1
-                    Dim oTest As CrystalDecisions.Shared.NameValuePair2 = CType(oParam(c), CrystalDecisions.Shared.NameValuePair2)
+            Dim oAttributes As CrystalDecisions.Shared.NameValuePairs2
+            For i = 0 To sourceConnections.Count - 1
+                oAttributes = sourceConnections(i).Attributes.Collection
+                For c = 0 To oAttributes.Count - 1
+                    Dim oAttribute As CrystalDecisions.Shared.NameValuePair2 = CType(oAttributes(c), CrystalDecisions.Shared.NameValuePair2)
                     ' An entry is added only for connections that carry a QE_DatabaseType
                     ' attribute. The trace log below records every attribute, not just this one.
-                    If oTest.Name.ToString = "QE_DatabaseType" Then
+                    If oAttribute.Name.ToString = "QE_DatabaseType" Then
 
-                        Dim value = oTest.Value
+                        Dim value = oAttribute.Value
                         DBConn = New DatabaseConnectionHelper
                         DBConn.DatabaseConnectionIndex = dsIndex
                         DBConn.DatabaseConnectionName = "Main Report"
-                        DBConn.DatabaseConnectionServerName = mainReportConnection(i).ServerName
-                        DBConn.DatabaseConnectionDatabaseName = mainReportConnection(i).DatabaseName
-                        DBConn.DatabaseConnectionUserID = mainReportConnection(i).UserID
+                        DBConn.DatabaseConnectionServerName = sourceConnections(i).ServerName
+                        DBConn.DatabaseConnectionDatabaseName = sourceConnections(i).DatabaseName
+                        DBConn.DatabaseConnectionUserID = sourceConnections(i).UserID
                         ' Only the two names below are shortened, so "ODBC (RDO)" becomes "ODBC".
                         ' Any other type name is passed through unchanged.
                         Select Case value.ToString
@@ -71,8 +71,8 @@ Public Class CrystalReportHelper
 
                     If Utilities.IsTraceLogOn Then
                         Dim oLog As New Log("", "", "")
-                        oLog.WriteComment("ServerName: " & mainReportConnection(i).ServerName)
-                        oLog.WriteComment("DBAttributes: " & oTest.Name.ToString & " - " & oTest.Value.ToString)
+                        oLog.WriteComment("ServerName: " & sourceConnections(i).ServerName)
+                        oLog.WriteComment("DBAttributes: " & oAttribute.Name.ToString & " - " & oAttribute.Value.ToString)
                         oLog.Close()
                     End If
                 Next
@@ -88,22 +88,22 @@ Public Class CrystalReportHelper
                         ' If we find a subreport then add it's connections to the main collection
                         Dim sro As SubreportObject = CType(o, SubreportObject)
                         Dim subDoc As ReportDocument = sro.OpenSubreport(sro.SubreportName)
-                        mainReportConnection = subDoc.DataSourceConnections
-                        For i = 0 To mainReportConnection.Count - 1
-                            oParam = mainReportConnection(i).Attributes.Collection
-                            For c = 0 To oParam.Count - 1
-                                Dim oTest As CrystalDecisions.Shared.NameValuePair2 = CType(oParam(c), CrystalDecisions.Shared.NameValuePair2)
-                                If oTest.Name.ToString = "QE_DatabaseType" Then
+                        sourceConnections = subDoc.DataSourceConnections
+                        For i = 0 To sourceConnections.Count - 1
+                            oAttributes = sourceConnections(i).Attributes.Collection
+                            For c = 0 To oAttributes.Count - 1
+                                Dim oAttribute As CrystalDecisions.Shared.NameValuePair2 = CType(oAttributes(c), CrystalDecisions.Shared.NameValuePair2)
+                                If oAttribute.Name.ToString = "QE_DatabaseType" Then
 
-                                    Dim value = oTest.Value
+                                    Dim value = oAttribute.Value
                                     DBConn = New DatabaseConnectionHelper
                                     DBConn.DatabaseConnectionIndex = dsIndex
                                     ' The subreport object's name is used to label each entry so
                                     ' callers can tell which subreport the connection belongs to.
                                     DBConn.DatabaseConnectionName = "Subreport: " & sro.Name
-                                    DBConn.DatabaseConnectionServerName = mainReportConnection(i).ServerName
-                                    DBConn.DatabaseConnectionDatabaseName = mainReportConnection(i).DatabaseName
-                                    DBConn.DatabaseConnectionUserID = mainReportConnection(i).UserID
+                                    DBConn.DatabaseConnectionServerName = sourceConnections(i).ServerName
+                                    DBConn.DatabaseConnectionDatabaseName = sourceConnections(i).DatabaseName
+                                    DBConn.DatabaseConnectionUserID = sourceConnections(i).UserID
                                     Select Case value.ToString
                                         Case "ODBC (RDO)"
                                             DBConn.DatabaseConnectionType = "ODBC"
@@ -119,8 +119,8 @@ Public Class CrystalReportHelper
 
                                 If Utilities.IsTraceLogOn Then
                                     Dim oLog As New Log("", "", "")
-                                    oLog.WriteComment("Subreport: " & sro.Name & "  ServerName: " & mainReportConnection(i).ServerName)
-                                    oLog.WriteComment("DBAttributes: " & oTest.Name.ToString & " - " & oTest.Value.ToString)
+                                    oLog.WriteComment("Subreport: " & sro.Name & "  ServerName: " & sourceConnections(i).ServerName)
+                                    oLog.WriteComment("DBAttributes: " & oAttribute.Name.ToString & " - " & oAttribute.Value.ToString)
                                     oLog.Close()
                                 End If
                             Next
@@ -501,14 +501,12 @@ Public Class CrystalReportHelper
                 If o.Kind = ReportObjectKind.SubreportObject Then
                     ' If we find a subreport then log its tables on to the database
 
-                    Dim sReport As String
                     Dim sro As SubreportObject = CType(o, SubreportObject)
                     Dim subDoc As ReportDocument = sro.OpenSubreport(sro.SubreportName)
 
                     If Utilities.IsTraceLogOn Then
                         Dim oLog As New Log("", "", "")
-                        sReport = "ReportDBLogin.SetDBLoginForSubReports - Check the DB Login for subreport " & iReportNumber.ToString
-                        oLog.WriteComment(sReport)
+                        oLog.WriteComment("ReportDBLogin.SetDBLoginForSubReports - Check the DB Login for subreport " & iReportNumber.ToString)
                         oLog.Close()
                     End If
 

@@ -29,7 +29,7 @@ Public Class CrystalReportParameter
 
                 Dim tParam As String = Params(p)
 
-                Dim n As String = pf.ParameterFieldName, v As Object
+                Dim n As String = pf.ParameterFieldName
                 Dim aV As Object() = Nothing
 
                 If pf.ReportName = "" Then

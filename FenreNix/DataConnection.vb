@@ -283,8 +283,7 @@ Public Class DataConnection
 
         Dim providerType As String = ""
         Dim dc As DataConnection = GetDatabaseConnectionByID(connectionID)
-        Dim dbtype As String = dc.DatabaseType
-        Select Case dbtype
+        Select Case dc.DatabaseType
             Case "SQLServer", "Access", "Oracle"
                 providerType = "OLEDB"
             Case "DSN"
@@ -358,16 +357,16 @@ Public Class DataConnection
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
      Public Shared Function DatabaseConnectionExistsInDB(ByVal connectionType As String, ByVal serverName As String) As Boolean
         Dim name As String = "dataConnection_Exists_" & connectionType & "_" & serverName
-        Dim record As Boolean
+        Dim exists As Boolean
 
         If Globals.Settings.Report.EnableCaching AndAlso Not IsNothing(BizObject.Cache(name)) Then
-            record = CType(BizObject.Cache(name), Boolean)
+            exists = CType(BizObject.Cache(name), Boolean)
         Else
-            record = SiteProvider.GeneralData.DatabaseConnectionExistsInDB(connectionType, serverName)
-            CacheData(name, record)
+            exists = SiteProvider.GeneralData.DatabaseConnectionExistsInDB(connectionType, serverName)
+            CacheData(name, exists)
         End If
 
-        Return record
+        Return exists
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
@@ -375,16 +374,16 @@ Public Class DataConnection
         ' The three-argument overload adds "_" and the database name to the key, so its results
         ' are cached apart from the two-argument form.
         Dim name As String = "dataConnection_Exists_" & ConnectionType & "_" & ServerName & "_" & DatabaseName
-        Dim record As Boolean
+        Dim exists As Boolean
 
         If Globals.Settings.Report.EnableCaching AndAlso Not IsNothing(BizObject.Cache(name)) Then
-            record = CType(BizObject.Cache(name), Boolean)
+            exists = CType(BizObject.Cache(name), Boolean)
         Else
-            record = SiteProvider.GeneralData.DatabaseConnectionExistsInDB(ConnectionType, ServerName, DatabaseName)
-            CacheData(name, record)
+            exists = SiteProvider.GeneralData.DatabaseConnectionExistsInDB(ConnectionType, ServerName, DatabaseName)
+            CacheData(name, exists)
         End If
 
-        Return record
+        Return exists
     End Function
 
 #End Region
@@ -461,9 +460,8 @@ Public Class DataConnection
             Return Nothing
         End If
 
-        Dim newRecord As New DataConnection(record.ID, record.ServerName, record.DatabaseName, record.UserID, _
+        Return New DataConnection(record.ID, record.ServerName, record.DatabaseName, record.UserID, _
                         record.Password, record.DatabaseType, record.ConnectionType, record.ConnectString, record.UseNewServer, record.NewServerName, record.NewDatabaseName)
-        Return newRecord
     End Function
 
     ''' <summary>

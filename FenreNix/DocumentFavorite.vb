@@ -230,9 +230,8 @@ Public Class DocumentFavorite
             Return Nothing
         End If
 
-        Dim newRecord As New DocumentFavorite(record.ID, record.DocumentID, record.UserID, record.FolderID, record.FileName, _
+        Return New DocumentFavorite(record.ID, record.DocumentID, record.UserID, record.FolderID, record.FileName, _
                             record.DocumentType, record.DocumentTitle, record.DocumentDescription, record.DocumentActive)
-        Return newRecord
     End Function
 
     Private Shared Function GetDocumentFavoriteListFromDocumentFavoriteDetailsList(ByVal recordset As List(Of DocumentFavoriteDetails)) As List(Of DocumentFavorite)

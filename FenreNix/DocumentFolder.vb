@@ -462,11 +462,10 @@ Public Class DocumentFolder
         ' Should we update the security for the current user?
         If oUser.IsAdministrator = True Then
             ' Yes - pull all the roles for the current user
-            Dim UserRoles As New List(Of SecurityRole)
-            UserRoles = SecurityRole.GetAssignedRoles(oUser.ID)
+            Dim assignedRoles As List(Of SecurityRole) = SecurityRole.GetAssignedRoles(oUser.ID)
 
             ' Loop through the roles, where the current user is an administrator, updating the security
-            For Each role As SecurityRole In UserRoles
+            For Each role As SecurityRole In assignedRoles
                 If (role.IsAdministrator = True) Then
                     ' Were updating the parent folder (since it didn't exist until the insert)
                     If FolderSecurity.FolderSecurityExists(role.ID, ParentID) Then
@@ -600,11 +599,10 @@ Public Class DocumentFolder
     <DataObjectMethod(DataObjectMethodType.Delete, True)> _
      Public Shared Function DeleteFromDB(ByVal folderID As Integer, Optional ByVal DeletePhysicalFolder As Boolean = True) As Integer
         ' Check to see if this folderID is the system folder
-        Dim tmpFolder As New DocumentFolder
-        tmpFolder = DocumentFolder.GetFolderByFolderID(folderID)
+        Dim folder As DocumentFolder = DocumentFolder.GetFolderByFolderID(folderID)
         ' The "__System" folder is never deleted. 98 tells the caller why; otherwise 1 means
         ' success and 0 means a disk or database step failed.
-        If tmpFolder.FolderName = "__System" Then
+        If folder.FolderName = "__System" Then
             Return 98
         End If
 
@@ -673,10 +671,9 @@ Public Class DocumentFolder
                 ' Delete the documents
                 Dim docs As List(Of Document) = Document.GetDocumentByFolderID(folderID)
                 For Each docItem As Document In docs
-                    Dim doc As Integer = docItem.ID
-                    Dim myDoc As New Document()
-                    myDoc = Document.GetDocumentByID(doc)
-                    myDoc.DeleteDocumentByDocID(doc)
+                    Dim docID As Integer = docItem.ID
+                    Dim myDoc As Document = Document.GetDocumentByID(docID)
+                    myDoc.DeleteDocumentByDocID(docID)
                 Next
 
                 ' Delete the folder

@@ -191,7 +191,7 @@ Public Class DocumentOption
         If Globals.Settings.Report.EnableCaching AndAlso Not IsNothing(Cache(key)) Then
             ' The cached object is converted back with ToString, so only string values
             ' round-trip through this key.
-            Return CType(Cache(key).ToString, String)
+            Return Cache(key).ToString
         End If
 
         Dim info As String = SiteProvider.GeneralData.GetReportOptionValueByReportIDAndDescription(reportID, optionDescription)

@@ -128,9 +128,7 @@ Public Class DocumentUsage
         Dim details As DAL.DocumentUsageDetails = New DAL.DocumentUsageDetails( _
             0, documentID, userID, runDate)
 
-        Dim retVal As Integer = SiteProvider.GeneralData.InsertDocumentUsage(details)
-
-        Return retVal
+        Return SiteProvider.GeneralData.InsertDocumentUsage(details)
 
     End Function
 
@@ -193,7 +191,6 @@ Public Class DocumentUsage
                     drLastRun(2) = dr(2)
                     drLastRun(3) = dr(3)
                     ds.Tables(0).Rows.Add(drLastRun)
-                    Dim dv As DataView = ds.Tables(0).DefaultView
                 Next
             End If
         End If
@@ -235,7 +232,6 @@ Public Class DocumentUsage
                     drUser(2) = dr(2)
                     drUser(3) = dr(3)
                     ds.Tables(0).Rows.Add(drUser)
-                    Dim dv As DataView = ds.Tables(0).DefaultView
                 Next
             End If
         End If

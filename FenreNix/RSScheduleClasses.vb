@@ -119,42 +119,19 @@ Public Class ScheduleLayout
 
     <DataObjectMethod(DataObjectMethodType.Select, True)> _
     Public Shared Function GetScheduleLayoutByUserID(ByVal userID As Integer) As List(Of ScheduleLayout)
-        Dim typeRecords As List(Of ScheduleLayoutDetails) = Nothing
-
-        typeRecords = _
-            SiteProvider.GeneralData.GetScheduleLayoutByUserID(userID)
-
-        Dim typeList As List(Of ScheduleLayout) = Nothing
-
-        typeList = GetScheduleLayoutListFromScheduleLayoutDetailsList(typeRecords)
-
-        Return typeList
+        Return GetScheduleLayoutListFromScheduleLayoutDetailsList(SiteProvider.GeneralData.GetScheduleLayoutByUserID(userID))
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
     Public Shared Function GetDefaultScheduleLayout(ByVal userID As Integer) As ScheduleLayout
-        Dim record As ScheduleLayoutDetails = Nothing
-
-        record = _
-            SiteProvider.GeneralData.GetDefaultScheduleLayout(userID)
-
-        Dim returnRecord As ScheduleLayout = Nothing
-
         ' Nothing from the provider passes straight through, so callers must check the result.
-        returnRecord = GetScheduleLayoutFromScheduleLayoutDetails(record)
-
-        Return returnRecord
+        Return GetScheduleLayoutFromScheduleLayoutDetails(SiteProvider.GeneralData.GetDefaultScheduleLayout(userID))
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
     Public Shared Function GetGridLayoutbyID(ByVal ID As Integer) As String
-        ' The initial "" is always overwritten by the provider result, so the caller gets
-        ' whatever the provider returns, Nothing included.
-        Dim gridLayout As String = ""
-        gridLayout = _
-            SiteProvider.GeneralData.GetScheduleGridLayout(ID)
-
-        Return gridLayout
+        ' The caller gets whatever the provider returns, Nothing included.
+        Return SiteProvider.GeneralData.GetScheduleGridLayout(ID)
     End Function
 
 #End Region
@@ -167,8 +144,7 @@ Public Class ScheduleLayout
         ' Both dates come from separate DateAndTime.Now calls in local time, so they can
         ' differ by a few ticks.
         Dim record As New ScheduleLayoutDetails(0, userID, layoutName, gridLayout, description, defaultLayout, addedBy, DateAndTime.Now, modifiedBy, DateAndTime.Now)
-        Dim newID As Integer = SiteProvider.GeneralData.InsertScheduleLayout(record)
-        Return newID
+        Return SiteProvider.GeneralData.InsertScheduleLayout(record)
     End Function
 
 #End Region
@@ -180,19 +156,16 @@ Public Class ScheduleLayout
         ' Both dates in this record are set to the current time. Which columns the provider
         ' writes is decided there.
         Dim Record As New ScheduleLayoutDetails(ID, userID, layoutName, gridLayout, description, defaultLayout, addedBy, DateAndTime.Now, modifiedBy, DateAndTime.Now)
-        Dim result As Boolean = SiteProvider.GeneralData.UpdateScheduleLayout(Record)
-        Return result
+        Return SiteProvider.GeneralData.UpdateScheduleLayout(Record)
     End Function
     <DataObjectMethod(DataObjectMethodType.Update, False)> _
     Public Shared Function UpdateDefaultScheduleLayout(ByVal ID As Integer, ByVal userID As Integer) As Boolean
-        Dim result As Boolean = SiteProvider.GeneralData.UpdateDefaultScheduleLayout(ID, userID)
-        Return result
+        Return SiteProvider.GeneralData.UpdateDefaultScheduleLayout(ID, userID)
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Update, False)> _
     Public Shared Function UpdateGridLayout(ByVal ID As Integer, ByVal newGridLayout As String) As Boolean
-        Dim result As Boolean = SiteProvider.GeneralData.UpdateGridLayout(ID, newGridLayout)
-        Return result
+        Return SiteProvider.GeneralData.UpdateGridLayout(ID, newGridLayout)
     End Function
 
 #End Region
@@ -201,8 +174,7 @@ Public Class ScheduleLayout
 
     <DataObjectMethod(DataObjectMethodType.Delete, True)> _
     Public Shared Function DeleteScheduleLayoutByID(ByVal ID As Integer) As Boolean
-        Dim result As Boolean = SiteProvider.GeneralData.DeleteScheduleLayoutByID(ID)
-        Return result
+        Return SiteProvider.GeneralData.DeleteScheduleLayoutByID(ID)
     End Function
 
 #End Region
@@ -323,64 +295,42 @@ Public Class ScheduleLog
     <DataObjectMethod(DataObjectMethodType.Select, True)> _
     Public Shared Function GetScheduleLog() As List(Of ScheduleLog)
 
-        Dim typeRecords As List(Of ScheduleLogDetails) = Nothing
-        typeRecords = SiteProvider.GeneralData.GetScheduleLog()
-
-        Dim typeList As List(Of ScheduleLog) = GetScheduleLogListFromScheduleLogDetailsList(typeRecords)
-        Return typeList
+        Return GetScheduleLogListFromScheduleLogDetailsList(SiteProvider.GeneralData.GetScheduleLog())
 
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
     Public Shared Function GetScheduleLogByJobID(ByVal jobID As Integer) As List(Of ScheduleLog)
 
-        Dim typeRecords As List(Of ScheduleLogDetails) = Nothing
-
-        typeRecords = _
-            SiteProvider.GeneralData.GetScheduleLogByJobID(jobID)
-
-        Dim typeList As List(Of ScheduleLog) = Nothing
-
-        typeList = GetScheduleLogListFromScheduleLogDetailsList(typeRecords)
-
-        Return typeList
+        Return GetScheduleLogListFromScheduleLogDetailsList(SiteProvider.GeneralData.GetScheduleLogByJobID(jobID))
 
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
     Public Shared Function GetScheduleLogByHistoryID(ByVal historyID As String) As List(Of ScheduleLog)
 
-        Dim typeRecords As List(Of ScheduleLogDetails) = Nothing
-
-        typeRecords = _
-            SiteProvider.GeneralData.GetScheduleLogByHistoryID(historyID)
-
-        Dim typeList As List(Of ScheduleLog) = Nothing
-
-        typeList = GetScheduleLogListFromScheduleLogDetailsList(typeRecords)
-
-        Return typeList
+        Return GetScheduleLogListFromScheduleLogDetailsList(SiteProvider.GeneralData.GetScheduleLogByHistoryID(historyID))
 
     End Function
 
     <DataObjectMethod(DataObjectMethodType.Select, False)> _
     Public Shared Function CheckForQueuedOnDemandJob(ByVal historyID As String) As Boolean
 
-        Dim typeRecords As List(Of ScheduleLogDetails) = Nothing
+        Dim records As List(Of ScheduleLogDetails) = Nothing
 
         Dim queued As Boolean = False
 
         ' The provider must return an empty list rather than Nothing, because the conversion
         ' below loops over it and For Each over Nothing throws NullReferenceException.
-        typeRecords = SiteProvider.GeneralData.GetQueuedOnDemandJobByHistoryID(historyID)
+        records = SiteProvider.GeneralData.GetQueuedOnDemandJobByHistoryID(historyID)
 
-        Dim typeList As List(Of ScheduleLog) = Nothing
+        Dim queuedLogs As List(Of ScheduleLog) = Nothing
 
-        typeList = GetScheduleLogListFromScheduleLogDetailsList(typeRecords)
+        queuedLogs = GetScheduleLogListFromScheduleLogDetailsList(records)
 
         ' The rows are only counted. One or more queued rows for the history ID gives True and
         ' none gives False.
-        If typeList.Count > 0 Then
+        If queuedLogs.Count > 0 Then
 
             queued = True
         End If
@@ -401,10 +351,7 @@ Public Class ScheduleLog
         ' the caller.
         Dim record As New ScheduleLogDetails(0, jobID, historyID, status, notes, DateAndTime.Now)
 
-        Dim newID As Integer = _
-            SiteProvider.GeneralData.InsertScheduleLog(record)
-
-        Return newID
+        Return SiteProvider.GeneralData.InsertScheduleLog(record)
 
     End Function
 
@@ -416,28 +363,19 @@ Public Class ScheduleLog
     <DataObjectMethod(DataObjectMethodType.Delete, True)> _
     Public Shared Function DeleteScheduleLogByJobID(ByVal jobID As Integer) As Boolean
 
-        Dim result As Boolean = _
-            SiteProvider.GeneralData.DeleteScheduleLogByJobID(jobID)
-
-        Return result
+        Return SiteProvider.GeneralData.DeleteScheduleLogByJobID(jobID)
 
     End Function
     <DataObjectMethod(DataObjectMethodType.Delete, False)> _
     Public Shared Function DeleteScheduleLogByHistoryID(ByVal historyID As String) As Boolean
 
-        Dim result As Boolean = _
-            SiteProvider.GeneralData.DeleteScheduleLogByHistoryID(historyID)
-
-        Return result
+        Return SiteProvider.GeneralData.DeleteScheduleLogByHistoryID(historyID)
 
     End Function
     <DataObjectMethod(DataObjectMethodType.Delete, False)> _
     Public Shared Function DeleteScheduleLogByDate(ByVal logDate As DateTime) As Boolean
 
-        Dim result As Boolean = _
-            SiteProvider.GeneralData.DeleteScheduleLogByDate(logDate)
-
-        Return result
+        Return SiteProvider.GeneralData.DeleteScheduleLogByDate(logDate)
 
     End Function
 #End Region
@@ -549,7 +487,7 @@ Public Class ScheduleOption
 
         Dim newCacheKey As String = "scheduleOption_ID" & scheduleOptionID.ToString
 
-        Dim typeRecords As ScheduleOption = Nothing
+        Dim jobOption As ScheduleOption = Nothing
 
         ' A cached Nothing counts as a miss, so a lookup whose record does not exist goes back
         ' to the provider on every call. When EnableCaching is off the cache is never read,
@@ -558,18 +496,18 @@ Public Class ScheduleOption
 
             ' DirectCast throws InvalidCastException if something other than a ScheduleOption
             ' sits under this key.
-            typeRecords = DirectCast(BizObject.Cache(newCacheKey), ScheduleOption)
+            jobOption = DirectCast(BizObject.Cache(newCacheKey), ScheduleOption)
 
         Else
 
-            typeRecords = _
+            jobOption = _
                 GetScheduleOptionFromScheduleOptionDetails(SiteProvider.GeneralData.GetScheduleOptionByID(scheduleOptionID))
 
-            CacheData(newCacheKey, typeRecords)
+            CacheData(newCacheKey, jobOption)
 
         End If
 
-        Return typeRecords
+        Return jobOption
 
     End Function
 
@@ -581,22 +519,22 @@ Public Class ScheduleOption
         ' use it as well, so change all of them together.
         Dim newCacheKey As String = "scheduleOption_JobID" & jobID.ToString
 
-        Dim typeList As List(Of ScheduleOption) = Nothing
+        Dim jobOptions As List(Of ScheduleOption) = Nothing
 
         If Settings.Report.EnableCaching AndAlso Not (IsNothing(BizObject.Cache(newCacheKey))) Then
 
-            typeList = DirectCast(BizObject.Cache(newCacheKey), List(Of ScheduleOption))
+            jobOptions = DirectCast(BizObject.Cache(newCacheKey), List(Of ScheduleOption))
 
         Else
 
-            typeList = _
+            jobOptions = _
                 GetScheduleOptionListFromScheduleOptionDetailsList(SiteProvider.GeneralData.GetScheduleOptionsByJobID(jobID))
 
-            CacheData(newCacheKey, typeList)
+            CacheData(newCacheKey, jobOptions)
 
         End If
 
-        Return typeList
+        Return jobOptions
 
     End Function
 
@@ -840,22 +778,22 @@ Public Class ScheduleParameter
         ' "scheduleParameterJobID_42". The insert and delete purges must build the same text.
         Dim newCacheKey As String = "scheduleParameterJobID_" & jobID.ToString
 
-        Dim typeRecords As List(Of ScheduleParameter) = Nothing
+        Dim parameters As List(Of ScheduleParameter) = Nothing
 
         If Settings.Report.EnableCaching AndAlso Not (IsNothing(BizObject.Cache(newCacheKey))) Then
 
-            typeRecords = DirectCast(BizObject.Cache(newCacheKey), List(Of ScheduleParameter))
+            parameters = DirectCast(BizObject.Cache(newCacheKey), List(Of ScheduleParameter))
 
         Else
 
-            typeRecords = _
+            parameters = _
                 GetScheduleParameterListFromScheduleParameterDetailsList(SiteProvider.GeneralData.GetScheduleParameterByJobID(jobID))
 
-            CacheData(newCacheKey, typeRecords)
+            CacheData(newCacheKey, parameters)
 
         End If
 
-        Return typeRecords
+        Return parameters
 
     End Function
 

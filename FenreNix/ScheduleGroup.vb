@@ -370,7 +370,7 @@ Public Class ScheduleGroup
             If Date.Parse(Me.ActualStartDate.ToShortDateString) < Date.Parse(previousDate.ToShortDateString) Then Return False
 
             Select Case Me._Frequency
-                Case 1 'Frequency.Daily 
+                Case Frequency.Daily
                     Dim foundDayToRun As Boolean = False
                     If Me.DaysToRun.Length > 0 Then
                         Dim daysToRunArray() As String = Split(Me.DaysToRun, ",")
@@ -398,39 +398,39 @@ Public Class ScheduleGroup
                     If foundDayToRun AndAlso Me.IsCorrectTime() Then
                         results = True
                     End If
-                Case 2 'Frequency.Hourly
+                Case Frequency.Hourly
                     ' Hourly compares only the minute. The hour and any hourly interval play
                     ' no part in whether the job is due.
                     If Me.ActualStartDate.Minute = Me.StartTimeMinute Then
                         results = True
                     End If
-                Case 4 'Frequency.Weekly
+                Case Frequency.Weekly
                     If Me.ActualStartDate.DayOfWeek = previousDate.DayOfWeek Then
                         'If true, then make sure today is the day of the week the job should be run each week
                         If Me.IsCorrectTime Then
                             results = True
                         End If
                     End If
-                Case 5 'Frequency.Monthly
+                Case Frequency.Monthly
                     If Me.IsTimeToRunMonthly() Then
                         results = True
                     End If
-                Case 6 'Frequency.Quarterly
+                Case Frequency.Quarterly
                     If Me.IsTimeToRunQuarterly() Then
                         results = True
                     End If
-                Case 7 'Frequency.Yearly
+                Case Frequency.Yearly
                     If Me.IsTimeToRunYearly() Then
                         results = True
                     End If
-                Case 3 'Frequency.OneTime
+                Case Frequency.OneTime
                     ' A one-time job is due only when no execution has been recorded and the
                     ' clock matches the start time.
                     Me.SetIsFirstRun()
                     If Me._IsFirstRun AndAlso Me.IsCorrectTime() Then
                         results = True
                     End If
-                Case 0 'Frequency.Inactive
+                Case Frequency.Inactive
                     results = False
             End Select
             Return results
@@ -983,22 +983,22 @@ Public Class ScheduleGroup
 
         'get an int version of the enum.
         Select Case Me.FrequencyID
-            Case 1
-                Me._Frequency = 1
-            Case 2
-                Me._Frequency = 2
-            Case 3
-                Me._Frequency = 3
-            Case 4
-                Me._Frequency = 4
-            Case 5
-                Me._Frequency = 5
-            Case 6
-                Me._Frequency = 6
-            Case 7
-                Me._Frequency = 7
+            Case Frequency.Daily
+                Me._Frequency = Frequency.Daily
+            Case Frequency.Hourly
+                Me._Frequency = Frequency.Hourly
+            Case Frequency.OneTime
+                Me._Frequency = Frequency.OneTime
+            Case Frequency.Weekly
+                Me._Frequency = Frequency.Weekly
+            Case Frequency.Monthly
+                Me._Frequency = Frequency.Monthly
+            Case Frequency.Quarterly
+                Me._Frequency = Frequency.Quarterly
+            Case Frequency.Yearly
+                Me._Frequency = Frequency.Yearly
             Case Else
-                Me._Frequency = 0
+                Me._Frequency = Frequency.Inactive
         End Select
 
     End Sub

@@ -132,8 +132,7 @@ Public ReadOnly Property CreatedByText() As String
         ' The name is only used when CreatedBy is positive, the user is found and the name is
         ' not blank. Otherwise only the creation date and time are shown.
         If Me.CreatedBy > 0 Then
-            Dim us As New User
-            us = User.GetUserByID(Me.CreatedBy)
+            Dim us As User = User.GetUserByID(Me.CreatedBy)
             If us IsNot Nothing Then
                 UserName = us.FullName
             End If
@@ -1094,7 +1093,7 @@ Private Shared Function GetScheduleJobFromScheduleJobDetails(ByVal record As Jal
         Return Nothing
     Else
 
-        Dim SO As New ScheduleJob( _
+        Return New ScheduleJob( _
         record.ID, _
              record.JobDescription, _
              record.ReportID, _
@@ -1139,7 +1138,6 @@ Private Shared Function GetScheduleJobFromScheduleJobDetails(ByVal record As Jal
              record.AddedDate, _
              record.ModifiedBy, _
              record.ModifiedDate)
-        Return SO
 
     End If
 

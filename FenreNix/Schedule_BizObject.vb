@@ -541,10 +541,7 @@ Public Class ScheduleHistory
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, True)> _
 	Public Shared Function GetScheduleHistoryByHistoryID(ByVal historyID As String) As ScheduleHistory
 
-		Dim record As ScheduleHistoryDetails = SiteProvider.GeneralData.GetScheduleHistoryByID(historyID)
-		Dim history As ScheduleHistory = GetScheduleHistoryFromScheduleHistoryDetails(record)
-
-		Return history
+		Return GetScheduleHistoryFromScheduleHistoryDetails(SiteProvider.GeneralData.GetScheduleHistoryByID(historyID))
 	End Function
 
 	''' <summary>
@@ -555,96 +552,66 @@ Public Class ScheduleHistory
 	Public Shared Function GetScheduleHistoryByJobID(ByVal jobID As Integer) As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetScheduleHistoryByJobID(jobID)
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetScheduleHistoryByJobID(jobID))
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.[Select], False)> _
 	Public Shared Function GetScheduleHistoryByFilename(ByVal fileName As String) As ScheduleHistory
 		' Not cached.
-		Dim record As ScheduleHistoryDetails = SiteProvider.GeneralData.GetScheduleHistoryByFilename(fileName)
-		Dim history As ScheduleHistory = GetScheduleHistoryFromScheduleHistoryDetails(record)
-
-		Return history
+		Return GetScheduleHistoryFromScheduleHistoryDetails(SiteProvider.GeneralData.GetScheduleHistoryByFilename(fileName))
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetFailedScheduleHistory() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetFailedScheduleHistory()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetFailedScheduleHistory())
 	End Function
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetScheduleJobQueue() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetScheduleJobQueue()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetScheduleJobQueue())
 	End Function
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetQueuedJobs() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetQueuedJobs()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetQueuedJobs())
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetRunningJobsByJobID(ByVal jobID As Integer) As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetRunningJobsByJobID(jobID)
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetRunningJobsByJobID(jobID))
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetRecentlyRunJobsByJobID(ByVal jobID As Integer) As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetRecentlyRunJobsByJobID(jobID)
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetRecentlyRunJobsByJobID(jobID))
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetQueuedOnDemandJobs() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetQueuedOnDemandJobs()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetQueuedOnDemandJobs())
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetScheduleLastJobsRun() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetScheduleLastJobsRun()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetScheduleLastJobsRun())
 	End Function
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
 	Public Shared Function GetScheduleJobsRunToday() As List(Of ScheduleHistory)
 
 		' Not cached.
-		Dim recordset As List(Of ScheduleHistoryDetails) = SiteProvider.GeneralData.GetScheduleJobsRunToday()
-		Dim bizObjects As List(Of ScheduleHistory) = GetScheduleHistoryListFromScheduleHistoryDetailsList(recordset)
-
-		Return bizObjects
+		Return GetScheduleHistoryListFromScheduleHistoryDetailsList(SiteProvider.GeneralData.GetScheduleJobsRunToday())
 	End Function
 
 	<DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
@@ -842,7 +809,7 @@ Public Shared Function UpdateCurrentInstance(ByVal historyID As String, ByVal jo
 		' literal supplies the separator after BasePath. For example, BasePath "C:\Site" and
 		' file "r.pdf" give "C:\Site\Data\ScheduledOutput\r.pdf".
 		Dim fileLocation As String = System.Configuration.ConfigurationManager.AppSettings("BasePath") & "\Data\ScheduledOutput\" & FileName
-		Dim scheduleFile As IO.FileInfo = New IO.FileInfo(fileLocation.ToString())
+		Dim scheduleFile As IO.FileInfo = New IO.FileInfo(fileLocation)
 		' A missing file is skipped without error, so deleting an already removed output does
 		' not throw.
 		If scheduleFile.Exists Then

@@ -36,7 +36,7 @@ Public Class TraceLog
         ' Data folder.
         Dim _filePath As String = GetDataFilePath(traceLogFileName)
 
-        Dim _file As FileInfo = New FileInfo(_filePath.ToString)
+        Dim _file As FileInfo = New FileInfo(_filePath)
 
         FileName = traceLogFileName
         FileSize = _file.Length
@@ -83,7 +83,7 @@ Public Class TraceLog
         Return _filePath
     End Function
 
-    Private Shared Function GetTraceLogFromTraceLogDetails(ByVal logFile As FileInfo) As TraceLog
+    Private Shared Function GetTraceLogFromFileInfo(ByVal logFile As FileInfo) As TraceLog
         If IsNothing(logFile) Then Return Nothing
 
         Return New TraceLog(logFile.Name, logFile.Length, logFile.LastWriteTime, logFile.FullName, logFile.Exists)
@@ -96,7 +96,7 @@ Public Class TraceLog
             ' Extension includes the dot. Only ".txt" files count as logs, so "a.txt.bak" is
             ' skipped.
             If _file.Extension = ".txt" Then
-                _result.Add(GetTraceLogFromTraceLogDetails(_file))
+                _result.Add(GetTraceLogFromFileInfo(_file))
             End If
         Next
 
@@ -133,11 +133,11 @@ Public Class TraceLog
     End Function
 
     <DataObjectMethodAttribute(DataObjectMethodType.Select, False)> _
-    Public Shared Function GetAllTraceLogByFileName(ByVal fileName As String) As TraceLog
+    Public Shared Function GetTraceLogByFileName(ByVal fileName As String) As TraceLog
         Dim _filePath As String = GetDataFilePath(fileName)
-        Dim _file As FileInfo = New FileInfo(_filePath.ToString)
+        Dim _file As FileInfo = New FileInfo(_filePath)
 
-        Return GetTraceLogFromTraceLogDetails(_file)
+        Return GetTraceLogFromFileInfo(_file)
     End Function
 
     <DataObjectMethodAttribute(DataObjectMethodType.Delete, False)> _
@@ -145,7 +145,7 @@ Public Class TraceLog
         ' Same path check as the constructor, so a name outside Data throws before anything is
         ' deleted.
         Dim _filePath As String = GetDataFilePath(fileName)
-        Dim _file As FileInfo = New FileInfo(_filePath.ToString)
+        Dim _file As FileInfo = New FileInfo(_filePath)
 
         If _file.Exists Then _file.Delete()
     End Sub

@@ -59,8 +59,7 @@ Public Class TrustedUsers
         Get
             Dim retVal As String = Nothing
 
-            Dim rsUser = New User
-            rsUser = User.GetUserByID(DorvenoUserID)
+            Dim rsUser As User = User.GetUserByID(DorvenoUserID)
 
             '-- SEVERE: If the corresponding Dorveno user has been removed
             '--   remove the trusted user record

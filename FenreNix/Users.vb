@@ -348,9 +348,8 @@ Public Class User
         If Not IsNothing(output) Then
 
 
-            Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
+            Dim userRolesList As List(Of SecurityRole) = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -395,9 +394,8 @@ Public Class User
         If Not IsNothing(output) Then
 
 
-            Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
+            Dim userRolesList As List(Of SecurityRole) = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -429,7 +427,7 @@ Public Class User
         ' Optimization: Check to see if it exists in the cache first
         Dim cacheKey As String = "user_UserName" & userName & "Password" & password
 
-        Dim output As User = New User
+        Dim output As User
         If Globals.Settings.Report.EnableCaching AndAlso Not IsNothing(Cache(cacheKey)) Then
             output = DirectCast(Cache(cacheKey), User)
         Else
@@ -447,9 +445,8 @@ Public Class User
         If Not IsNothing(output) Then
 
 
-            Dim userRolesList As New List(Of SecurityRole)
             ' Query for the data from the DAL
-            userRolesList = SecurityRole.GetAssignedRoles(output.ID)
+            Dim userRolesList As List(Of SecurityRole) = SecurityRole.GetAssignedRoles(output.ID)
 
             For Each roleRecord As SecurityRole In userRolesList
                 If roleRecord.IsSuperUser Then output._IsSuperUser = True
@@ -582,7 +579,7 @@ Public Class User
         ' Get the UserLogin so that we can delete logged in user
 
 
-        Dim deletedUser As New User
+        Dim deletedUser As User
         Dim loginName As String
 
 
@@ -805,12 +802,12 @@ Public Class UserDocumentSecurity
         Dim record As New JalnoNix.UserDocumentSecurityDetails(userID, reportID, userName, Now)
 
         ' Call the DAL to insert the record
-        Dim modificationIdentifier As Integer = JalnoNix.SiteProvider.GeneralData.InsertUserDocumentSecurity(record)
+        Dim newID As Integer = JalnoNix.SiteProvider.GeneralData.InsertUserDocumentSecurity(record)
 
         ' Purge cache items
         BizObject.PurgeCacheItems("userDocumentSecurity_User" & userID.ToString())
 
-        Return modificationIdentifier
+        Return newID
 
     End Function
 #End Region
