@@ -70,12 +70,12 @@ Public Class CrystalReportColumnCollection
             oDoc.Load(Report.FilePath, CrystalDecisions.Shared.OpenReportMethod.OpenReportByDefault)
 
             Dim oTable As CrystalDecisions.CrystalReports.Engine.Table
-            Dim oDBTable As CrystalDecisions.CrystalReports.Engine.DatabaseFieldDefinition
+            Dim oField As CrystalDecisions.CrystalReports.Engine.DatabaseFieldDefinition
             For Each oTable In oDoc.Database.Tables
-                For Each oDBTable In oTable.Fields
+                For Each oField In oTable.Fields
                     ' Each entry uses Crystal formula field syntax, so table Orders with field
                     ' Total is stored as "{Orders.Total}".
-                    m_Columns.Add("{" & oDBTable.TableName & "." & oDBTable.Name & "}")
+                    m_Columns.Add("{" & oField.TableName & "." & oField.Name & "}")
                 Next
             Next
 

@@ -602,23 +602,23 @@ Public Class CrystalReportExport
                 If ReportConstant.UseRowSecurity Then
                     'Apply row security to existing selection criteria
                     If IsTraceLogOn() Then
-                        Dim LogHolder4 As New EVSATOLog()
-                        LogHolder4.WriteComment("Apply Row Security")
-                        LogHolder4.WriteComment("Current Formula: " & oCrystalReport.RecordSelectionFormula)
-                        LogHolder4.Close()
+                        Dim Logger As New EVSATOLog()
+                        Logger.WriteComment("Apply Row Security")
+                        Logger.WriteComment("Current Formula: " & oCrystalReport.RecordSelectionFormula)
+                        Logger.Close()
                     End If
 
                     'UserIDFromReport from Role Statement is replacing the query from the report in ds
-                    Dim UserIDFromRoleNew As User
+                    Dim roleUser As User
                     ' In each-user mode the caller must set UserIDFromRole before DoExport. Row
                     ' security is then built from that user's ID and login, and the user must
                     ' exist because UserLogin is read without a check. Otherwise the role ID
                     ' decides which rows are visible.
                     If m_ScheduledJob.UseEachUserInRole = True Then
-                        UserIDFromRoleNew = New User
-                        UserIDFromRoleNew = User.GetUserByID(UserIDFromRole)
+                        roleUser = New User
+                        roleUser = User.GetUserByID(UserIDFromRole)
 
-                        Dim rowSecurity As New ReportRowSecurity(oCrystalReport.Database.Tables, Folder, UserIDFromRole, oCrystalReport.RecordSelectionFormula, UserIDFromRoleNew.UserLogin)
+                        Dim rowSecurity As New ReportRowSecurity(oCrystalReport.Database.Tables, Folder, UserIDFromRole, oCrystalReport.RecordSelectionFormula, roleUser.UserLogin)
                         ' The current formula is handed to ReportRowSecurity, and its result
                         ' replaces the report's formula.
                         oCrystalReport.RecordSelectionFormula = rowSecurity.GetRowSecurity()
@@ -637,11 +637,11 @@ Public Class CrystalReportExport
                     AlertReportCriteria = ""
 
                     If IsTraceLogOn() Then
-                        Dim LogHolder5 As New EVSATOLog()
-                        LogHolder5.WriteComment("Add selection criteria for alert report.")
-                        LogHolder5.WriteEntry("CrystalReportExport()", "ExistingSelectionCriteria", oCrystalReport.RecordSelectionFormula)
-                        LogHolder5.WriteEntry("CrystalReportExport()", "AlertReportCriteria", AlertReportCriteria)
-                        LogHolder5.Close()
+                        Dim Logger As New EVSATOLog()
+                        Logger.WriteComment("Add selection criteria for alert report.")
+                        Logger.WriteEntry("CrystalReportExport()", "ExistingSelectionCriteria", oCrystalReport.RecordSelectionFormula)
+                        Logger.WriteEntry("CrystalReportExport()", "AlertReportCriteria", AlertReportCriteria)
+                        Logger.Close()
                     End If
                     'Add the condition
                     If oCrystalReport.RecordSelectionFormula.Length > 0 Then
@@ -651,9 +651,9 @@ Public Class CrystalReportExport
                     End If
 
                     If IsTraceLogOn() Then
-                        Dim LogHolder4 As New EVSATOLog()
-                        LogHolder4.WriteEntry("CrystalReportExport()", "CombinedSelectionCriteria", oCrystalReport.RecordSelectionFormula)
-                        LogHolder4.Close()
+                        Dim Logger As New EVSATOLog()
+                        Logger.WriteEntry("CrystalReportExport()", "CombinedSelectionCriteria", oCrystalReport.RecordSelectionFormula)
+                        Logger.Close()
                     End If
 
                 End If
@@ -739,11 +739,11 @@ Public Class CrystalReportExport
                     End Try
 
                     If IsTraceLogOn() Then
-                        Dim LogHolder06 As New EVSATOLog()
-                        LogHolder06.WriteEntry("CrystalReportExport.DoExport()", "Was Exported", m_WasExported)
-                        LogHolder06.WriteEntry("CrystalReportExport.DoExport()", "Is Unmanaged Report", m_IsUnManagedReport)
-                        LogHolder06.WriteEntry("CrystalReportExport.DoExport()", "Output File Name", m_DestinationFileName)
-                        LogHolder06.Close()
+                        Dim Logger As New EVSATOLog()
+                        Logger.WriteEntry("CrystalReportExport.DoExport()", "Was Exported", m_WasExported)
+                        Logger.WriteEntry("CrystalReportExport.DoExport()", "Is Unmanaged Report", m_IsUnManagedReport)
+                        Logger.WriteEntry("CrystalReportExport.DoExport()", "Output File Name", m_DestinationFileName)
+                        Logger.Close()
                     End If
 
                     'Place the file in the correct folder. Not being done through the Datalayer.
@@ -767,10 +767,10 @@ Public Class CrystalReportExport
                             End If
 
                             If IsTraceLogOn() Then
-                                Dim Log08 As New EVSATOLog()
-                                Log08.WriteComment("Begin Unmanaged Output ")
-                                Log08.WriteEntry("CrystalReportExport.DoExport()", "Unmanaged Output File Name", m_UnmanagedOutputFileName)
-                                Log08.Close()
+                                Dim Logger As New EVSATOLog()
+                                Logger.WriteComment("Begin Unmanaged Output ")
+                                Logger.WriteEntry("CrystalReportExport.DoExport()", "Unmanaged Output File Name", m_UnmanagedOutputFileName)
+                                Logger.Close()
                             End If
                             Try
                                 ' Overwrite is on, so a fixed unmanaged name is replaced on each
@@ -801,9 +801,9 @@ Public Class CrystalReportExport
                             Try
 
                                 If IsTraceLogOn() Then
-                                    Dim Log06_01 As New EVSATOLog()
-                                    Log06_01.WriteComment("Before FTP Connect")
-                                    Log06_01.Close()
+                                    Dim Logger As New EVSATOLog()
+                                    Logger.WriteComment("Before FTP Connect")
+                                    Logger.Close()
                                 End If
 
                                 Dim scftp As New EnterpriseDT.Net.Ftp.SecureFTPConnection()
@@ -864,8 +864,8 @@ Public Class CrystalReportExport
                                 scftp.UploadFile(m_DestinationFileName, strFTPFileName)
 
                                 If IsTraceLogOn() Then
-                                    Dim Log08 As New EVSATOLog()
-                                    Log08.Close()
+                                    Dim Logger As New EVSATOLog()
+                                    Logger.Close()
                                 End If
 
                                 scftp.Close()
@@ -881,9 +881,9 @@ Public Class CrystalReportExport
                         ' Printing runs for any export format whenever a printer name is set.
                         If Len(m_PrinterName) > 0 Then
                             If IsTraceLogOn() Then
-                                Dim Log09 As New EVSATOLog()
-                                Log09.WriteComment("Printing to - " & m_PrinterName)
-                                Log09.Close()
+                                Dim Logger As New EVSATOLog()
+                                Logger.WriteComment("Printing to - " & m_PrinterName)
+                                Logger.Close()
                             End If
                             ' Any PrintMethod other than exactly CrystalReportsEngine goes through
                             ' the external PDF reader.
@@ -906,9 +906,9 @@ Public Class CrystalReportExport
                                     ' A missing reader is only logged here. Process.Start then
                                     ' fails, and the catch below records the error.
                                     If Not My.Computer.FileSystem.FileExists(pdfReader) Then
-                                        Dim Log10 As New EVSATOLog()
-                                        Log10.WriteComment("The Adobe Reader was NOT found.  Location: (" & pdfReader & ")")
-                                        Log10.Close()
+                                        Dim Logger As New EVSATOLog()
+                                        Logger.WriteComment("The Adobe Reader was NOT found.  Location: (" & pdfReader & ")")
+                                        Logger.Close()
                                     End If
                                     ' The file and printer names are quoted so that spaces in
                                     ' either survive the command line.
@@ -935,11 +935,11 @@ Public Class CrystalReportExport
                         ' EmailOutput lets a caller export without mailing.
                         If EmailOutput Then
                             If IsTraceLogOn() Then
-                                Dim Log08 As New EVSATOLog()
-                                Log08.WriteComment("Begin Email ")
-                                Log08.WriteEntry("CrystalReportExport.DoExport()", "Output File Name", m_DestinationFileName)
-                                Log08.WriteEntry("CrystalReportExport.DoExport()", "Each User In Role", m_ScheduledJob.UseEachUserInRole.ToString)
-                                Log08.Close()
+                                Dim Logger As New EVSATOLog()
+                                Logger.WriteComment("Begin Email ")
+                                Logger.WriteEntry("CrystalReportExport.DoExport()", "Output File Name", m_DestinationFileName)
+                                Logger.WriteEntry("CrystalReportExport.DoExport()", "Each User In Role", m_ScheduledJob.UseEachUserInRole.ToString)
+                                Logger.Close()
                             End If
                             'Alerting (WithAlertDetail Constructor)
                             If m_IsAlertReport Then
@@ -1100,12 +1100,12 @@ Public Class CrystalReportExport
             'Trace logging
             Dim innerErr As Exception
             Dim innerExceptions As String = ""
-            Dim Log01 As New EVSATOLog()
-            Log01.WriteComment(Comment)
+            Dim Logger As New EVSATOLog()
+            Logger.WriteComment(Comment)
             ' Each call appends the comment and the message, separated by two spaces.
             ' ScheduleJobMessage therefore lists every failure of the run in order.
             CrystalReportExport._exportErrorMsg &= Comment & "  "
-            Log01.WriteEntry("CrystalReportExport.DoExport()", "Exception", MyException.Message)
+            Logger.WriteEntry("CrystalReportExport.DoExport()", "Exception", MyException.Message)
             CrystalReportExport._exportErrorMsg &= "Exception: " & MyException.Message & "  "
 
             innerErr = MyException.InnerException
@@ -1115,12 +1115,12 @@ Public Class CrystalReportExport
                 innerExceptions &= String.Format("{0}{0}Inner Exception: {1}{0}{0}Source: {2}", vbCrLf, innerErr.Message, innerErr.Source)
                 innerErr = innerErr.InnerException
             Loop
-            Log01.WriteEntry("CrystalReportExport.DoExport()", "Inner Exception", innerExceptions)
+            Logger.WriteEntry("CrystalReportExport.DoExport()", "Inner Exception", innerExceptions)
             If innerExceptions.Trim.Length > 0 Then
                 CrystalReportExport._exportErrorMsg &= "Inner Exception: " & innerExceptions & "  "
             End If
-            Log01.WriteEntry("CrystalReportExport.DoExport()", "StackTrace", MyException.StackTrace)
-            Log01.Close()
+            Logger.WriteEntry("CrystalReportExport.DoExport()", "StackTrace", MyException.StackTrace)
+            Logger.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1379,29 +1379,29 @@ Public Class CrystalReportExport
     ''' Trace Parameter Value
     ''' </summary>
     Private Shared Sub TraceSetParameterValue(ByVal Value As String)
-        Dim LogHolder8 As New EVSATOLog()
-        LogHolder8.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "ParameterValue", Value)
-        LogHolder8.Close()
+        Dim Logger As New EVSATOLog()
+        Logger.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "ParameterValue", Value)
+        Logger.Close()
     End Sub
     ''' <summary>
     ''' Trace Parameter Name
     ''' </summary>
     ''' <param name="Parameter">Parameter Definition</param>
     Private Shared Sub TraceParameterName(ByVal Parameter As ParameterFieldDefinition)
-        Dim LogHolder7 As New EVSATOLog()
-        LogHolder7.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "ParameterName", Parameter.Name)
-        LogHolder7.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "CrystalDataType", CInt(Parameter.ValueType))
-        LogHolder7.Close()
+        Dim Logger As New EVSATOLog()
+        Logger.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "ParameterName", Parameter.Name)
+        Logger.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "CrystalDataType", CInt(Parameter.ValueType))
+        Logger.Close()
     End Sub
     ''' <summary>
     ''' Trace Exception
     ''' </summary>
     ''' <param name="MyException">Exception to be traced</param>
     Private Shared Sub TraceWriteException(ByVal MyException As Exception)
-        Dim LogHolder6 As New EVSATOLog()
-        LogHolder6.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "Exception", MyException.Message)
-        LogHolder6.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "StackTrace", MyException.StackTrace)
-        LogHolder6.Close()
+        Dim Logger As New EVSATOLog()
+        Logger.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "Exception", MyException.Message)
+        Logger.WriteEntry("CrystalReportExport.SetParameterValues(CrystalReport)", "StackTrace", MyException.StackTrace)
+        Logger.Close()
     End Sub
     ''' <summary>
     ''' Trace Parameter Range Values

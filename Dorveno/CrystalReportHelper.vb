@@ -11,7 +11,7 @@ Public Class CrystalReportHelper : Inherits RSComponentBase
         Dim j As Integer
         Dim props As NameValuePairs2
         Dim dsc As DataSourceConnections
-        Dim sObj As Object
+        Dim databaseTypeValue As Object
         Dim connection As DatabaseConnectionHelper
 
         Try
@@ -30,17 +30,17 @@ Public Class CrystalReportHelper : Inherits RSComponentBase
                 props = dsc.Item(i).Attributes.Collection
                 For propIndex As Integer = 0 To props.Count - 1
                     If props.Item(propIndex).Name.ToString = "QE_DatabaseType" Then
-                        sObj = props.Item(propIndex).Value
+                        databaseTypeValue = props.Item(propIndex).Value
                         connection = New DatabaseConnectionHelper
                         connection.DatabaseConnectionIndex = j
                         connection.DatabaseConnectionName = dsc.Item(i).ServerName
-                        Select Case sObj.ToString
+                        Select Case databaseTypeValue.ToString
                             Case "ODBC (RDO)"
                                 connection.DatabaseConnectionType = "ODBC"
                             Case "Access/Excel (DAO)"
                                 connection.DatabaseConnectionType = "Access/Excel"
                             Case Else
-                                connection.DatabaseConnectionType = sObj.ToString
+                                connection.DatabaseConnectionType = databaseTypeValue.ToString
                         End Select
                         j = j + 1
                         reportConnections.Add((connection))

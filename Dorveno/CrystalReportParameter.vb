@@ -120,23 +120,23 @@ Public Class CrystalReportParameter
 
 
             'Iterates through the array of parameters assigned to the range value 
-            Dim oParameterFieldDefinition As CrystalDecisions.Shared.ParameterRangeValue
+            Dim oParameterRangeValue As CrystalDecisions.Shared.ParameterRangeValue
             For i As Integer = 0 To RangeValues.Length - 1
                 ' One value for each range
                 Dim strVals() As String = RangeValues(i).ToString.Split(Convert.ToChar("~"))
                 Dim objLower As Object = strVals(0)
                 Dim objUpper As Object = strVals(1)
                 'get value from array and assign to the value range
-                oParameterFieldDefinition = New CrystalDecisions.Shared.ParameterRangeValue
+                oParameterRangeValue = New CrystalDecisions.Shared.ParameterRangeValue
                 ' Bounds are passed as strings, not converted to the parameter's type.
-                oParameterFieldDefinition.StartValue = objLower
-                oParameterFieldDefinition.EndValue = objUpper
-                oParameterFieldDefinition.LowerBoundType = LowerBoundType
-                oParameterFieldDefinition.UpperBoundType = UpperBoundType
+                oParameterRangeValue.StartValue = objLower
+                oParameterRangeValue.EndValue = objUpper
+                oParameterRangeValue.LowerBoundType = LowerBoundType
+                oParameterRangeValue.UpperBoundType = UpperBoundType
                 If SubreportName.Length > 0 Then
-                    oReport.SetParameterValue(ParameterName, oParameterFieldDefinition, SubreportName)
+                    oReport.SetParameterValue(ParameterName, oParameterRangeValue, SubreportName)
                 Else
-                    oReport.SetParameterValue(ParameterName, oParameterFieldDefinition)
+                    oReport.SetParameterValue(ParameterName, oParameterRangeValue)
                 End If
             Next i
         End If

@@ -9,8 +9,8 @@ Public Class CrystalViewerCollection : Implements ICollection
     End Sub
 
     Public Sub Add(ByVal ViewerType As String)
-        Dim newCurrentValue As New CrystalViewer(ViewerType)
-        m_ViewerList.Add(newCurrentValue)
+        Dim newViewer As New CrystalViewer(ViewerType)
+        m_ViewerList.Add(newViewer)
     End Sub
 
     Public Sub GetAllFromDB()

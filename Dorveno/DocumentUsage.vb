@@ -61,7 +61,6 @@ Public Class DocumentUsage
     ''' appear several times.
     ''' </summary>
     Public Shared Function GetLastRunList(ByVal documentID As Integer) As OleDb.OleDbDataReader
-        Dim rsData As OleDb.OleDbDataReader
         Dim strSQL As String
 
         strSQL = String.Format("SELECT TOP 10 Users.FirstName, Users.LastName, Users.Email, DocumentUsage.RunDate " + _
@@ -69,16 +68,13 @@ Public Class DocumentUsage
                                "WHERE DocumentID = {0} ORDER BY DocumentUsage.RunDate DESC", documentID)
 
         Debug.WriteLine(strSQL)
-        rsData = SQLHelper.GetDataReader(strSQL)
-
-        Return rsData
+        Return SQLHelper.GetDataReader(strSQL)
       End Function
       ''' <summary>
       ''' Runs are grouped by first name, last name and e-mail. Users who share all three are
       ''' counted together. Ties in run count are ordered by the most recent run.
       ''' </summary>
       Public Shared Function GetTopUserList(ByVal documentID As Integer) As OleDb.OleDbDataReader
-          Dim rsData As OleDb.OleDbDataReader
           Dim strSQL As String
 
           strSQL = "SELECT TOP 10 Users.FirstName, Users.LastName, Users.Email, Count(RunDate) AS CountOfRunDate, Max(RunDate) AS MaxOfRunDate " + _
@@ -87,9 +83,7 @@ Public Class DocumentUsage
                                " ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
 
           Debug.WriteLine(strSQL)
-          rsData = SQLHelper.GetDataReader(strSQL)
-
-          Return rsData
+          Return SQLHelper.GetDataReader(strSQL)
       End Function
 
       ''' <summary>
@@ -101,9 +95,7 @@ Public Class DocumentUsage
                        "WHERE DocumentUsage.UserID = " & userID & _
                        " ORDER BY DocumentUsage.RunDate DESC"
           Debug.WriteLine(strSQL)
-          Dim rsData As OleDb.OleDbDataReader = SQLHelper.GetDataReader(strSQL)
-
-          Return rsData
+          Return SQLHelper.GetDataReader(strSQL)
       End Function
 
       ''' <summary>
@@ -116,9 +108,7 @@ Public Class DocumentUsage
                        "WHERE DocumentUsage.UserID = " + userID.ToString() + " GROUP BY DocumentUsage.DocumentID, Reports.Title, Reports.ReportType" + _
                        " ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
           Debug.WriteLine(strSQL)
-          Dim rsData As OleDb.OleDbDataReader = SQLHelper.GetDataReader(strSQL)
-
-          Return rsData
+          Return SQLHelper.GetDataReader(strSQL)
       End Function
 
 

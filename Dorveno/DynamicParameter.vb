@@ -96,8 +96,7 @@ Public Class DynamicParameter
 
   Public ReadOnly Property EditHref() As String
       Get
-          Dim strReturn As String = "EditDynamicParameter.aspx?ParameterId=" & _ParameterID & "&ReportId=" & _ReportID
-          Return strReturn
+          Return "EditDynamicParameter.aspx?ParameterId=" & _ParameterID & "&ReportId=" & _ReportID
       End Get
   End Property
 
@@ -106,8 +105,7 @@ Public Class DynamicParameter
   ''' </summary>
   Public ReadOnly Property DeleteHref() As String
       Get
-          Dim strReturn As String = ""
-          Return strReturn
+          Return ""
       End Get
   End Property
 
@@ -310,7 +308,7 @@ Public Class DynamicParameter
     strSQL = strSQL & "LookupSQL = " & DBColumnData.FormatStringForSQL(_LookupSQL) & " "
     strSQL = strSQL & "WHERE ParameterID = " & _ParameterID
 
-    SQLHelper.ExecuteSQLCommand(strSQL.ToString)
+    SQLHelper.ExecuteSQLCommand(strSQL)
 
   End Sub
 

@@ -291,7 +291,7 @@ Public Class EVSATOConnection
     ''' </summary>
     Public Sub UpdatePassword(ByVal ConnectionID As Integer, ByVal Password As String)
         Dim sqlUpdate As String = "UPDATE Connections SET [Password] = '" & Replace(Password, "'", "''") & "' WHERE ConnectionID = " & ConnectionID
-        SQLHelper.ExecuteSQLCommand(sqlUpdate.ToString())
+        SQLHelper.ExecuteSQLCommand(sqlUpdate)
     End Sub
 
     ''' <summary>
@@ -299,7 +299,7 @@ Public Class EVSATOConnection
     ''' </summary>
     Public Sub UpdateConnectionString(ByVal ConnectionID As Integer, ByVal ConnectionString As String)
         Dim sqlUpdate As String = "UPDATE Connections SET ConnectString = '" & Replace(ConnectionString, "'", "''") & "' WHERE ConnectionID = " & ConnectionID
-        SQLHelper.ExecuteSQLCommand(sqlUpdate.ToString())
+        SQLHelper.ExecuteSQLCommand(sqlUpdate)
     End Sub
 
     ''' <summary>
@@ -355,7 +355,7 @@ Public Class EVSATOConnection
 
     Public Shared Sub DeleteFromDB(ByVal ConnectionID As Integer)
         Dim sqlDeleteClause As String = "DELETE FROM Connections WHERE ConnectionID = " & ConnectionID
-        SQLHelper.ExecuteSQLCommand(sqlDeleteClause.ToString())
+        SQLHelper.ExecuteSQLCommand(sqlDeleteClause)
     End Sub
 
     ''' <summary>
@@ -384,7 +384,7 @@ Public Class EVSATOConnection
         Dim sqlSelect As String = "SELECT ConnectionID FROM Connections WHERE ServerName = '" & Replace(ServerName, "'", "''") & "' AND ConnectionType = '" & Replace(ConnectionType, "'", "''") & "' AND DatabaseName = '" & Replace(DatabaseName, "'", "''") & "'"
         Dim found As Boolean = False
 
-        dr = SQLHelper.GetDataReader(sqlSelect.ToString())
+        dr = SQLHelper.GetDataReader(sqlSelect)
         ' Only whether a row exists matters; duplicate rows still give True.
         If dr.HasRows Then
             found = True

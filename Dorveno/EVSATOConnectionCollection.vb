@@ -20,9 +20,9 @@ Public Class EVSATOConnectionCollection
     ''' Takes a full hash key, not a bare server name. An unknown key returns Nothing, and a Nothing
     ''' key throws on ToUpper.
     ''' </summary>
-    Default Public ReadOnly Property Connection(ByVal ServerName As String) As EVSATOConnection
+    Default Public ReadOnly Property Connection(ByVal HashKey As String) As EVSATOConnection
         Get
-            Return CType(Me.m_Connections.Item(ServerName.ToUpper()), EVSATOConnection)
+            Return CType(Me.m_Connections.Item(HashKey.ToUpper()), EVSATOConnection)
         End Get
     End Property
 

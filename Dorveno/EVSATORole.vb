@@ -79,19 +79,19 @@ Public Class EVSATORole
     ''' </summary>
     Public ReadOnly Property EditHref() As String
         Get
-            Dim sqlHref As New System.Text.StringBuilder
-            sqlHref.Append("EditRole.aspx?Mode=C&Role=")
-            sqlHref.Append(Role)
-            Return (sqlHref.ToString())
+            Dim href As New System.Text.StringBuilder
+            href.Append("EditRole.aspx?Mode=C&Role=")
+            href.Append(Role)
+            Return (href.ToString())
         End Get
     End Property
 
     Public ReadOnly Property DeleteHref() As String
         Get
-            Dim sqlHref As New System.Text.StringBuilder("javascript:confirmDelete('")
-            sqlHref.Append(Role)
-            sqlHref.Append("')")
-            Return (sqlHref.ToString())
+            Dim href As New System.Text.StringBuilder("javascript:confirmDelete('")
+            href.Append(Role)
+            href.Append("')")
+            Return (href.ToString())
         End Get
     End Property
 
@@ -190,7 +190,6 @@ Public Class EVSATORole
     ''' </summary>
     Public Function InsertIntoDB() As Integer
         Dim sqlInsert As New System.Text.StringBuilder
-        Dim insertId As Integer
         sqlInsert.Append("INSERT INTO Roles (Role, Description, SuperUser, Administrator, Publisher, Scheduler)")
         sqlInsert.Append("VALUES(")
         sqlInsert.Append("'")
@@ -214,8 +213,7 @@ Public Class EVSATORole
         sqlInsert.Append(DBColumnData.FormatBoolean(Me.IsScheduler))
         sqlInsert.Append(")")
 
-        insertId = SQLHelper.ExecuteInsert(sqlInsert.ToString())
-        Return insertId
+        Return SQLHelper.ExecuteInsert(sqlInsert.ToString())
     End Function
 
     Public Shared Sub DeleteFromDB(ByVal RoleID As Integer)

@@ -41,10 +41,10 @@ Public Class EVSATOStyleSheetCollection
         m_StyleList = New ArrayList
 
         Dim StylePath As String = System.Configuration.ConfigurationManager.AppSettings("BasePath") & "\Style"
-        Dim FileList As New System.IO.DirectoryInfo(StylePath)
+        Dim StyleFolder As New System.IO.DirectoryInfo(StylePath)
         Dim fi As System.IO.FileInfo
         ' GetFiles throws if the Style folder does not exist.
-        For Each fi In FileList.GetFiles
+        For Each fi In StyleFolder.GetFiles
             ' The extension match is case-sensitive, so only lowercase ".css" is listed.
             Select Case fi.Extension
                 Case ".css"

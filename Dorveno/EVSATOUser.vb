@@ -335,7 +335,7 @@ Public Class EVSATOUser
         Dim strQuery As String = "SELECT Users.* FROM Users WHERE Users.UserID = " & UserID
 
         ' Execute the DB Query
-        Dim oDataReader As OleDbDataReader = SQLHelper.GetDataReader(strQuery.ToString)
+        Dim oDataReader As OleDbDataReader = SQLHelper.GetDataReader(strQuery)
 
         ' Get the values from the DataReader
         Do While oDataReader.Read
@@ -450,9 +450,7 @@ Public Class EVSATOUser
         sqlBuilder.Append(DBColumnData.FormatStringForSQL(UserID5))
         sqlBuilder.Append(")")
 
-        Dim Identity As Integer
-        Identity = SQLHelper.ExecuteInsert(sqlBuilder.ToString)
-        Return Identity
+        Return SQLHelper.ExecuteInsert(sqlBuilder.ToString)
 
     End Function
 
@@ -494,9 +492,7 @@ Public Class EVSATOUser
         sqlBuilder.Append(DBColumnData.FormatStringForSQL(UserID5))
         sqlBuilder.Append(")")
 
-        Dim Identity As Integer
-        Identity = SQLHelper.ExecuteInsert(sqlBuilder.ToString)
-        Return Identity
+        Return SQLHelper.ExecuteInsert(sqlBuilder.ToString)
 
     End Function
 
@@ -861,7 +857,7 @@ Public Class EVSATOUser
         Dim strSQLQuery As String = "SELECT Users.* FROM Users WHERE Users.[User] = '" & Replace(UserLogin, "'", "''") & "' AND Password = '" & Replace(Password, "'", "''") & "'"
 
         'Executes the DB Query
-        Dim oDataReader As OleDbDataReader = SQLHelper.GetDataReader(strSQLQuery.ToString)
+        Dim oDataReader As OleDbDataReader = SQLHelper.GetDataReader(strSQLQuery)
 
         Dim Count As Integer = 0
 

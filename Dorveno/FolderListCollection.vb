@@ -171,15 +171,15 @@ Public Class FolderListCollection
         Dim dt As DataTable = ds.Tables(0)
 
         Dim fullPath As String = ""
-        Dim SelectedFolderID As Integer
+        Dim RootFolderID As Integer
 
 
         'If the property BuilFolderHierarchy is set to TRUE then load the root folders first and recursively call LoadChildFolders
         If (Me.BuildFolderHierarchy) Then
             ' The root folder itself is not added, only the folders under it.
-            SelectedFolderID = FenreNix.DocumentFolder.GetRootFolderID
+            RootFolderID = FenreNix.DocumentFolder.GetRootFolderID
 
-            For Each oRow As DataRow In dt.Select("ParentID = " & SelectedFolderID, "Folder")
+            For Each oRow As DataRow In dt.Select("ParentID = " & RootFolderID, "Folder")
                 ' Get the full path name
                 fullPath = FenreNix.DocumentFolder.GetFullFolderPath(oRow("FolderID"), True, "/")
 

@@ -67,11 +67,8 @@ Public Class FolderSecurity
                            "FROM " & _
                            "Folders INNER JOIN (FolderSecurity INNER JOIN UserRoles ON FolderSecurity.RoleID = UserRoles.RoleID) ON Folders.FolderID = FolderSecurity.FolderID " & _
                            "WHERE UserRoles.UserID = " & UserID.ToString
-    Dim rsData As New DataSet
 
-    rsData = SQLHelper.GetDataset(strSQL)
-
-    Return rsData
+    Return SQLHelper.GetDataset(strSQL)
   End Function
 
 End Class

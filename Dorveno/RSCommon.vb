@@ -115,26 +115,26 @@ Public Class RSCommon
         ' Read Dorveno config file to see if user security should be active.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "EnableUserSecurity" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
         ' The default is persisted so later reads find the key, and it is returned directly
         ' without re-reading the file.
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("EnableUserSecurity", "1")
-            TraceSetting = "1"
+            myConfig = "1"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -152,24 +152,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if the date should be included.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "IncludeDate" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("IncludeDate", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -187,24 +187,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if emails should be sent one at a time.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "eMailOneAtATime" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("eMailOneAtATime", "1")
-            TraceSetting = "1"
+            myConfig = "1"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -222,24 +222,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if all parameters should be shown.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "ShowAllParameters" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("ShowAllParameters", "1")
-            TraceSetting = "1"
+            myConfig = "1"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -256,25 +256,25 @@ Public Class RSCommon
         ' Read Dorveno config file to see if global print security should be active.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "GlobalPrintSecurity" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("GlobalPrintSecurity", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -292,25 +292,25 @@ Public Class RSCommon
         ' Read Dorveno config file to see if global export security should be active.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "GlobalExportSecurity" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("GlobalExportSecurity", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -328,24 +328,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if hyperlinks should be opened.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "OpenHyperlinks" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("OpenHyperlinks", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -363,24 +363,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if passwords should be encrypted.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "EncryptPasswords" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("EncryptPasswords", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -399,24 +399,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if RS Express is active.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "RSExpressActive" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("RSExpressActive", "1")
-            TraceSetting = "1"
+            myConfig = "1"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False
@@ -435,24 +435,24 @@ Public Class RSCommon
         ' Read Dorveno config file to see if RS Express should use a unique key.
         Dim DorvenoDS As New DataSet("RSConfigDataSet")
         Dim DorvenoDoc As String = ConfigurationManager.AppSettings("BasePath") + "\Data\Dorveno.config"
-        Dim TraceSetting As String = ""
-        Dim TraceSettingFound As Boolean = False
+        Dim myConfig As String = ""
+        Dim configFound As Boolean = False
         DorvenoDS.ReadXml(DorvenoDoc)
         For Each row As System.Data.DataRow In DorvenoDS.Tables(0).Rows
             If row(0).ToString = "RSExpressUseUniqueKey" Then
-                TraceSetting = row(1).ToString
-                TraceSettingFound = True
+                myConfig = row(1).ToString
+                configFound = True
                 Exit For
             End If
         Next
 
-        If TraceSettingFound = False Then
+        If configFound = False Then
             UpdateDorvenoConfig("RSExpressUseUniqueKey", "0")
-            TraceSetting = "0"
+            myConfig = "0"
         End If
 
-        If TraceSetting.Length > 0 Then
-            If TraceSetting = "1" Then
+        If myConfig.Length > 0 Then
+            If myConfig = "1" Then
                 Return True
             Else
                 Return False

@@ -452,9 +452,8 @@ Public Class Report
         Dim folder As String = ReportFolder.GetFullFolderPath(FolderID, False, "\")
         Dim path As String = String.Format("{0}\ReportFolders\{1}\{2}", ConfigurationManager.AppSettings("BasePath"), folder, FileName)
         Dim File As New IO.FileInfo(path)
-        Dim fileExists As Boolean = File.Exists
 
-        Return fileExists
+        Return File.Exists
     End Function
 
     ''' <summary>
@@ -482,7 +481,6 @@ Public Class Report
 
     Public Shared Function UpdateDocumentFolder(ByVal DocumentID As Integer, ByVal FolderID As Integer, ByVal NewFolderID As Integer, ByVal DocName As String) As Integer
         Dim SQL As String = String.Format("UPDATE Reports SET FolderID = {0} WHERE ReportID = {1}", NewFolderID, DocumentID)
-        Dim retVal As Integer = 0
 
         Dim originalPath As String = ""
         Dim newPath As String = ""
@@ -510,9 +508,7 @@ Public Class Report
 
             ' This runs only after a successful move, so a failed move leaves the record in its
             ' old folder.
-            retVal = SQLHelper.ExecuteSQLCommand(SQL)
-
-            Return retVal
+            Return SQLHelper.ExecuteSQLCommand(SQL)
         Catch ex As Exception
             Dim Log As New EVSATOLog
 

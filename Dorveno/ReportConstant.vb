@@ -222,18 +222,18 @@ Public Class ReportConstant
     ''' <summary>
     ''' Retrieves data from the database.
     ''' </summary>
-    ''' <param name="IsSqlHelper">
+    ''' <param name="UseOwnConnection">
     ''' When true, opens its own connection; otherwise uses the SQL helper.
     ''' </param>
     ''' <remarks>
     ''' This constructor overload opens a connection directly and is intended for use
     ''' at application start-up time before connection pooling is enabled.
     ''' </remarks>
-    Sub New(ByVal IsSqlHelper As Boolean)
+    Sub New(ByVal UseOwnConnection As Boolean)
         ' The reader is opened with CloseConnection and LoadFromDataReader closes it, which also
         ' closes the connection. The later Close and Dispose act on an already closed connection.
         ' A failure to open propagates out of the constructor.
-        If IsSqlHelper Then
+        If UseOwnConnection Then
             Dim dr As OleDbDataReader
             Dim connref As OleDbConnection
             Dim cmdref As OleDbCommand

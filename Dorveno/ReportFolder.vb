@@ -146,7 +146,7 @@ Public Class ReportDBLogIn
 
         Dim subobj As CrystalDecisions.CrystalReports.Engine.SubreportObject
         Dim subreport As CrystalDecisions.CrystalReports.Engine.ReportDocument
-        Dim boolok As Integer = 0
+        Dim loginResult As Integer = 0
 
         Dim SubReportCount As Integer = 1
 
@@ -165,9 +165,9 @@ Public Class ReportDBLogIn
 
                     End If
 
-                    boolok = DoDBLogIn(subreport.Database.Tables)
-                    If boolok <> 0 Then
-                        Return boolok
+                    loginResult = DoDBLogIn(subreport.Database.Tables)
+                    If loginResult <> 0 Then
+                        Return loginResult
                     End If
 
                     ' The counter only labels trace entries; it advances after each successful
@@ -177,7 +177,7 @@ Public Class ReportDBLogIn
             Next obj
         Next Sec
 
-        Return boolok
+        Return loginResult
     End Function
 
 End Class
@@ -523,7 +523,6 @@ Public Class ReportFolder
             ' ParentID values would keep this loop running forever. Example: Invoices2008 under
             ' Invoices under root Reports gives "Reports/Invoices/Invoices2008".
             Do While ParentID > 0
-                Dim objParentReportFolder As ReportFolder
                 Dim objReportFolder As ReportFolder
                 objReportFolder = GetFolderByParentID(ParentID)
 
@@ -533,15 +532,12 @@ Public Class ReportFolder
                     ' and an empty path is returned. This read can therefore write to the
                     ' database.
                     DeleteFromDBByParentID(ParentID)
-                    FolderPath = ""
-                    Return FolderPath
+                    Return ""
                 End If
 
-                objParentReportFolder = objReportFolder
+                ParentID = objReportFolder.ParentID
 
-                ParentID = objParentReportFolder.ParentID
-
-                FolderPath = objParentReportFolder.FolderName & SlashType & FolderPath
+                FolderPath = objReportFolder.FolderName & SlashType & FolderPath
             Loop
         End If
 
@@ -562,7 +558,6 @@ Public Class ReportFolder
 
         If ParentID > 0 Then
             Do While ParentID > 0
-                Dim objParentReportFolder As ReportFolder
                 Dim objReportFolder As ReportFolder
                 objReportFolder = GetFolderByParentID(ParentID)
 
@@ -570,15 +565,12 @@ Public Class ReportFolder
                     ' Same orphan cleanup as the shorter overload: rows under the missing ID are
                     ' deleted from the database and an empty path is returned.
                     DeleteFromDBByParentID(ParentID)
-                    FolderPath = ""
-                    Return FolderPath
+                    Return ""
                 End If
 
-                objParentReportFolder = objReportFolder
+                ParentID = objReportFolder.ParentID
 
-                ParentID = objParentReportFolder.ParentID
-
-                FolderPath = objParentReportFolder.FolderName & SlashType & FolderPath
+                FolderPath = objReportFolder.FolderName & SlashType & FolderPath
             Loop
         End If
 
@@ -798,7 +790,7 @@ Public Class ReportFolder
         ' New folders are never created as the shared folder.
         Dim sqlCmd As String = String.Format("INSERT INTO Folders (ParentID, Folder, FolderDescription, SharedFolder) VALUES ({0}, {1}, {2}, {3})", ParentID, DBColumnData.FormatStringForSQL(FolderName), DBColumnData.FormatStringForSQL(FolderDescription), DBColumnData.FormatBoolean(False))
 
-        Dim intFolderID As Integer = SQLHelper.ExecuteInsert(sqlCmd.ToString())
+        Dim intFolderID As Integer = SQLHelper.ExecuteInsert(sqlCmd)
 
         'Add the SuperUser Role to the newly created Folder
         Dim objRoles As EVSATORoleCollection = New EVSATORoleCollection()
@@ -950,18 +942,18 @@ Public Class ReportFolder
         ' Deletes descendants first, then this folder's directory and rows. Errors are logged and
         ' never thrown to the caller.
         Dim sql As String
-        Dim cmdReports2 As OleDbDataReader
+        Dim cmdChildFolders As OleDbDataReader
 
         'Delete the folders that are contained in this folder
         sql = "SELECT FolderID FROM Folders WHERE ParentID = " & FolderId
-        cmdReports2 = SQLHelper.GetDataReader(sql)
+        cmdChildFolders = SQLHelper.GetDataReader(sql)
 
         'Flag to determine if the folder deletion was successful
         Dim folderDeleteError As Boolean = False
         Dim childFolderId As Integer
 
-        While (cmdReports2.Read())
-            childFolderId = System.Convert.ToInt32(cmdReports2.Item("FolderID"))
+        While (cmdChildFolders.Read())
+            childFolderId = System.Convert.ToInt32(cmdChildFolders.Item("FolderID"))
 
             ' Children are removed from the database only, because the recursive delete of this
             ' folder's directory below also removes their directories. Their rows are gone even if
@@ -1072,18 +1064,18 @@ Public Class ReportFolder
     ''' </summary>
     Public Shared Sub DeleteFromDBByParentID(ByVal ParentID As Integer)
         Dim sql As String
-        Dim cmdReports As OleDbDataReader
+        Dim cmdChildFolders As OleDbDataReader
 
         'Delete the folders that are contained in this folder
         sql = "SELECT FolderID FROM Folders WHERE ParentID = " & ParentID
-        cmdReports = SQLHelper.GetDataReader(sql)
+        cmdChildFolders = SQLHelper.GetDataReader(sql)
 
-        Dim reportId As Integer
+        Dim childFolderId As Integer
 
-        While (cmdReports.Read())
-            reportId = System.Convert.ToInt32(cmdReports.Item("FolderID"))
+        While (cmdChildFolders.Read())
+            childFolderId = System.Convert.ToInt32(cmdChildFolders.Item("FolderID"))
 
-            ReportFolder.DeleteFromDB(reportId, False)
+            ReportFolder.DeleteFromDB(childFolderId, False)
         End While
     End Sub
 

@@ -341,7 +341,7 @@ Public Class ReportFolderCollection
             sSQL = "SELECT * FROM Folders ORDER BY Folder"
         End If
 
-        Reader = SQLHelper.GetDataReader(sSQL.ToString)
+        Reader = SQLHelper.GetDataReader(sSQL)
 
         ParentID = 0
         Description = ""
@@ -390,7 +390,7 @@ Public Class ReportFolderCollection
     ''' throw InvalidOperationException.
     ''' </summary>
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.ICollection.GetEnumerator
-        GetEnumerator = CType(m_FolderList, System.Collections.ArrayList).GetEnumerator
+        GetEnumerator = m_FolderList.GetEnumerator
     End Function
 
     ''' <summary>
@@ -769,16 +769,16 @@ Public Class ReportFolderCollection
     ''' one pass over the list.
     ''' </summary>
     Private Function FolderExists(ByVal FolderName As String) As Boolean
-        Dim bFileFound As Boolean = False
+        Dim bFolderFound As Boolean = False
         For lCount As Integer = 0 To m_FolderList.Count - 1
             Dim CheckFolder As ReportFolder
             CheckFolder = CType(m_FolderList.Item(lCount), ReportFolder)
             If FolderName = CheckFolder.FolderName Then
-                bFileFound = True
+                bFolderFound = True
                 Exit For
             End If
         Next
-        Return bFileFound
+        Return bFolderFound
     End Function
 
 End Class

@@ -128,8 +128,7 @@ Public Class RestrictedReport
             ' The link carries only ReportId, not RestrictedId, so every entry for the same report
             ' opens the same page. For example, ReportId 42 gives
             ' "EditPublishedReport.aspx?Mode=C&ReportId=42&PrintExport=True".
-            Dim str As String = "EditPublishedReport.aspx?Mode=C&" & "ReportId=" & m_ReportID & "&PrintExport=True"
-            Return str
+            Return "EditPublishedReport.aspx?Mode=C&" & "ReportId=" & m_ReportID & "&PrintExport=True"
         End Get
     End Property
 

@@ -107,13 +107,13 @@ Public Class RowSecurity
 
     Public ReadOnly Property EditHref() As String
         Get
-            Dim strSql As New StringBuilder()
+            Dim href As New StringBuilder()
 
             ' Example: with RSRowId 12, the pop style flag on and the role flag on, this gives
             ' EditRowSecurity.aspx?Mode=C&RSRowId=12&Style=1&Folder=<folder>&Role=<role>.
-            strSql.Append("EditRowSecurity.aspx?Mode=C&RSRowId=")
-            strSql.Append(m_RSRowId)
-            strSql.Append("&Style=")
+            href.Append("EditRowSecurity.aspx?Mode=C&RSRowId=")
+            href.Append(m_RSRowId)
+            href.Append("&Style=")
 
             ' NB - If you use the 0 option ( and the dynamic editrow.asp form) you will need to realise that the RoleId will also need to be passed as with the folder
             '      by this stage I just thought I would leave it how it is and make the other process work.
@@ -121,56 +121,56 @@ Public Class RowSecurity
             If (m_UsePopStyleHref) Then
                 ' Folder is added only with Style=1. A Style=0 link carries only the id, plus Role
                 ' if that flag is set.
-                strSql.Append("1")
-                strSql.Append("&Folder=")
-                strSql.Append(m_Folder)
+                href.Append("1")
+                href.Append("&Folder=")
+                href.Append(m_Folder)
             Else
-                strSql.Append("0")
+                href.Append("0")
             End If
 
             ' This check is independent of the style flag, so Role can appear with either style.
             If (m_IncludeRoleInEditHref) Then
-                strSql.Append("&Role=")
-                strSql.Append(m_Role)
+                href.Append("&Role=")
+                href.Append(m_Role)
             End If
 
-            Return strSql.ToString()
+            Return href.ToString()
 
         End Get
     End Property
 
     Public ReadOnly Property DeleteHref() As String
         Get
-            Dim strSql As New StringBuilder()
+            Dim href As New StringBuilder()
 
             ' confirmDelete receives five quoted strings in this order: folder, role, id, style
             ' ('1' or '0') and role flag ('Y' or 'N'). Example: javascript:confirmDelete('Sales',
             ' 'Admin', '12', '1', 'N').
-            strSql.Append("javascript:confirmDelete('")
-            strSql.Append(m_Folder)
-            strSql.Append("', '")
-            strSql.Append(m_Role)
-            strSql.Append("', '")
-            strSql.Append(m_RSRowId)
-            strSql.Append("', '")
+            href.Append("javascript:confirmDelete('")
+            href.Append(m_Folder)
+            href.Append("', '")
+            href.Append(m_Role)
+            href.Append("', '")
+            href.Append(m_RSRowId)
+            href.Append("', '")
 
             If (m_UsePopStyleHref) Then
-                strSql.Append("1")
+                href.Append("1")
             Else
-                strSql.Append("0")
+                href.Append("0")
             End If
 
-            strSql.Append("', '")
+            href.Append("', '")
 
             If (m_IncludeRoleInEditHref) Then
-                strSql.Append("Y")
+                href.Append("Y")
             Else
-                strSql.Append("N")
+                href.Append("N")
             End If
 
-            strSql.Append("')")
+            href.Append("')")
 
-            Return strSql.ToString()
+            Return href.ToString()
         End Get
     End Property
 

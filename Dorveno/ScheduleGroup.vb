@@ -161,21 +161,21 @@ Public Class ScheduleGroup
         Get
             ' The names follow the Frequency enum values; IDs outside 0 to 7 show as Unknown.
             Select Case _FrequencyID
-                Case 0
+                Case Frequency.Inactive
                     Return "Inactive"
-                Case 1
+                Case Frequency.Daily
                     Return "Daily"
-                Case 2
+                Case Frequency.Hourly
                     Return "Hourly"
-                Case 4
+                Case Frequency.Weekly
                     Return "Weekly"
-                Case 5
+                Case Frequency.Monthly
                     Return "Monthly"
-                Case 3
+                Case Frequency.OneTime
                     Return "Onetime"
-                Case 6
+                Case Frequency.Quarterly
                     Return "Quarterly"
-                Case 7
+                Case Frequency.Yearly
                     Return "Yearly"
                 Case Else
                     Return "Unknown"
@@ -748,9 +748,8 @@ Public Class ScheduleGroup
     Private Function IsCorrectTime() As Boolean
         Dim CurrentMeridian As String = ""
         Dim intHour As Integer = 0
-        'STEP 3
         'Check If It Is The Correct Time
-        '3a.  Change the time to 12 hour.
+        'Change the time to 12 hour.
         If DBWatchDate.Hour > 12 Then
             intHour = DBWatchDate.Hour - 12
             CurrentMeridian = "PM"
@@ -762,7 +761,7 @@ Public Class ScheduleGroup
             CurrentMeridian = "AM"
         End If
 
-        '3b: Determine if the Hour is OK.
+        'Determine if the Hour is OK.
         If intHour = StartTimeHour Then
             ' Minutes must match exactly and seconds are ignored. The check therefore has to
             ' happen during that very minute, and a run is missed if no check falls inside it.
@@ -773,7 +772,6 @@ Public Class ScheduleGroup
             End If
         End If
 
-        'DONE Check If It Is The Correct Time
         '===============
         Return False
     End Function

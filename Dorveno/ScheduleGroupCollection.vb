@@ -92,7 +92,7 @@ Public Class ScheduleGroupCollection
                 ' The monthly fields are read only for FrequencyID 5 or 6. For those rows,
                 ' MonthlyType, MonthlyDay, VariableInterval and VariableTarget must not be null,
                 ' since CInt and the Integer assignment throw on DBNull.
-                If SG.FrequencyID = 5 Or SG.FrequencyID = 6 Then
+                If SG.FrequencyID = ScheduleGroup.Frequency.Monthly Or SG.FrequencyID = ScheduleGroup.Frequency.Quarterly Then
                     SG.MonthlyTypeID = CInt(DataReader.Item("MonthlyType"))
                     SG.MonthlyDay = DataReader.Item("MonthlyDay")
                     SG.VariableIntervalID = CInt(DataReader.Item("VariableInterval"))

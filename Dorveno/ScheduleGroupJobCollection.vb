@@ -73,12 +73,12 @@ Public Class ScheduleGroupJobCollection
 
     Private Sub LoadFromDataReader(ByVal DataReader As OleDbDataReader)
         While (DataReader.Read())
-            Dim SjgJob As New ScheduleGroupJob()
+            Dim groupJob As New ScheduleGroupJob()
             ' A null GroupID or JobID cannot convert to Integer and would throw here.
-            SjgJob.GroupID = DataReader.Item("GroupID")
-            SjgJob.JobID = DataReader.Item("JobID")
-            SjgJob.JobDescription = DataReader.Item("JobDescription").ToString
-            Me.Add(SjgJob)
+            groupJob.GroupID = DataReader.Item("GroupID")
+            groupJob.JobID = DataReader.Item("JobID")
+            groupJob.JobDescription = DataReader.Item("JobDescription").ToString
+            Me.Add(groupJob)
         End While
     End Sub
 End Class

@@ -348,21 +348,21 @@ Public Class ScheduleJob
     Public ReadOnly Property ReportFrequency() As String
         Get
             Select Case FrequencyId
-                Case 0
+                Case Frequency.Inactive
                     Return "Inactive"
-                Case 1
+                Case Frequency.Daily
                     Return "Daily"
-                Case 2
+                Case Frequency.Hourly
                     Return "Hourly"
-                Case 4
+                Case Frequency.Weekly
                     Return "Weekly"
-                Case 5
+                Case Frequency.Monthly
                     Return "Monthly"
-                Case 3
+                Case Frequency.OneTime
                     Return "Onetime"
-                Case 6
+                Case Frequency.Quarterly
                     Return "Quarterly"
-                Case 7
+                Case Frequency.Yearly
                     Return "Yearly"
             End Select
             Return "Unknown"
@@ -701,9 +701,7 @@ Public Class ScheduleJob
             sb.Append("', '")
             sb.Append(JobId.ToString())
             sb.Append("')")
-            Dim href As String
-            href = sb.ToString()
-            Return href
+            Return sb.ToString()
         End Get
     End Property
 
@@ -903,7 +901,7 @@ Public Class ScheduleJob
 
             Dim RunDate As Date
             Dim DateStr As String = ""
-            Dim DoWhile As Boolean
+            Dim DateFound As Boolean
             Dim CorrectDayOfWeek As Boolean
             Dim DayOfWeek As Integer
             Dim DayOfWeekAr() As String
@@ -916,9 +914,9 @@ Public Class ScheduleJob
             Dim endOfMonth As System.DateTime
             Dim fromTime As Integer
             Dim currentQuarter As Integer
-            Dim firstMonth As Integer
+            Dim quarterNumber As Integer
             Dim StartMonth As System.DateTime
-            Dim currentDate As System.DateTime
+            Dim lastDayOfQuarter As System.DateTime
 
             ' Sets the initial date/time for when the job will run
             If Date.Compare(LastExecutionDate, Date.MinValue) = 0 Then
@@ -967,7 +965,7 @@ Public Class ScheduleJob
 
 
                     ' If set to only run during specific hours, move forward to the next correct hour
-                    DoWhile = False
+                    DateFound = False
                     If HourlyStartTime <> 0 AndAlso HourlyEndTime <> 0 Then
 
 
@@ -975,17 +973,17 @@ Public Class ScheduleJob
                         ' ends only if some hour 0-23 lies between HourlyStartTime and
                         ' HourlyEndTime. For example, a start of 18 and an end of 6 never
                         ' qualifies.
-                        While Not DoWhile
+                        While Not DateFound
                             If HourlyStartTime <= RunDate.Hour AndAlso _
                                 HourlyEndTime >= RunDate.Hour Then
-                                DoWhile = True
+                                DateFound = True
                             Else
                                 RunDate = RunDate.AddHours(1)
-                                DoWhile = False
+                                DateFound = False
                             End If
                         End While
                     Else
-                        DoWhile = True
+                        DateFound = True
                     End If
 
                     ' When Scheduled job ends, return MinValue so that scheduled job does not run
@@ -1001,12 +999,12 @@ Public Class ScheduleJob
                     Loop
 
                     ' Check to see whether the schedule is set to run on a specific day
-                    DoWhile = False
+                    DateFound = False
                     ' Steps a day at a time until the weekday is listed in DaysToRun, where 7
                     ' stands for Sunday. The list must contain at least one value from 1 to 7, or
                     ' no day ever matches and the loop does not end.
                     If DaysToRun.Length > 0 Then
-                        While Not DoWhile
+                        While Not DateFound
                             ' Breaks the DaysToRun string property into an array
                             DayOfWeekAr = Split(DaysToRun, ",")
 
@@ -1035,7 +1033,7 @@ Public Class ScheduleJob
                                 RunDate = RunDate.AddDays(1)
 
                             Else
-                                DoWhile = True
+                                DateFound = True
                             End If
                         End While
                     End If
@@ -1053,15 +1051,15 @@ Public Class ScheduleJob
                     Loop
 
                     ' Sets the RunDate to the same day of the week as the Start Date
-                    DoWhile = False
+                    DateFound = False
                     ' Weekly runs fall on StartDate's weekday. At most six extra days are added.
-                    While DoWhile = False
+                    While DateFound = False
                         If RunDate.DayOfWeek = StartDate.DayOfWeek Then
-                            DoWhile = True
+                            DateFound = True
 
                         Else
                             RunDate = RunDate.AddDays(1)
-                            DoWhile = False
+                            DateFound = False
                         End If
                     End While
 
@@ -1084,18 +1082,18 @@ Public Class ScheduleJob
                         Case MonthlyType.SpecificDay
 
                             ' Moves forward to the next day that the schedule will run
-                            DoWhile = False
+                            DateFound = False
                             ' Steps a day at a time until the day of the month equals MonthlyDay.
                             ' A MonthlyDay of 31 passes over shorter months to the next month that
                             ' has a 31st. A value outside 1-31 never matches and the loop does not
                             ' end.
-                            While DoWhile = False
+                            While DateFound = False
                                 If (RunDate.Day = MonthlyDay) Then
-                                    DoWhile = True
+                                    DateFound = True
 
                                 Else
                                     RunDate = RunDate.AddDays(1)
-                                    DoWhile = False
+                                    DateFound = False
                                 End If
                             End While
 
@@ -1110,13 +1108,13 @@ Public Class ScheduleJob
                                         Case VariableTarget.Day
 
                                             ' Moves forward to the next day that the schedule will run
-                                            DoWhile = False
-                                            While DoWhile = False
+                                            DateFound = False
+                                            While DateFound = False
                                                 If (RunDate.Day = 1) Then
-                                                    DoWhile = True
+                                                    DateFound = True
                                                 Else
                                                     RunDate = RunDate.AddDays(1)
-                                                    DoWhile = False
+                                                    DateFound = False
                                                 End If
                                             End While
                                         ' Finds the first TargetWeekDay of RunDate's month. The
@@ -1262,34 +1260,34 @@ Public Class ScheduleJob
                     End If
 
                     ' Sets the starting month of the quarter
-                    firstMonth = 0
-                    ' firstMonth is the quarter number 1-4 of today's date, not of RunDate. The
+                    quarterNumber = 0
+                    ' quarterNumber is the quarter 1-4 of today's date, not of RunDate. The
                     ' quarter's first month is 3 × quarter − 2, so quarter 3 gives month 7.
                     Select Case Date.Today.Month
                         Case 1, 2, 3
-                            firstMonth = 1
+                            quarterNumber = 1
                         Case 4, 5, 6
-                            firstMonth = 2
+                            quarterNumber = 2
                         Case 7, 8, 9
-                            firstMonth = 3
+                            quarterNumber = 3
                         Case 10, 11, 12
-                            firstMonth = 4
+                            quarterNumber = 4
                     End Select
 
                     ' Sets the quarter's DateTime start datetime
-                    StartMonth = New Date(Date.Today.Year, ((3 * firstMonth) - 2), 1, fromTime, StartTimeMinute, 0)
+                    StartMonth = New Date(Date.Today.Year, ((3 * quarterNumber) - 2), 1, fromTime, StartTimeMinute, 0)
 
                     ' Sets the quarter's DateTime end datetime
                     endOfMonth = New Date(StartMonth.Year, StartMonth.Month + 2, 1, fromTime, StartTimeMinute, 0)
 
                     ' Sets the end date of scheduled job execution
-                    currentDate = endOfMonth.AddMonths(1)
+                    lastDayOfQuarter = endOfMonth.AddMonths(1)
 
                     ' The third month of the quarter plus one month, minus one day, gives the
                     ' quarter's last day. For example, quarter 3 gives month 9, then the 1st of
                     ' month 10, then the 30th of month 9. Quarter 4 crosses into January of the
                     ' next year before stepping back.
-                    currentDate = currentDate.AddDays(-1) ' last day of quarter
+                    lastDayOfQuarter = lastDayOfQuarter.AddDays(-1) ' last day of quarter
 
 
                     ' Sets the date of scheduled job execution
@@ -1304,10 +1302,10 @@ Public Class ScheduleJob
                                 Case VariableTarget.Day
 
                                     ' First day of quarter
-                                    RunDate = currentDate.AddDays(1)
+                                    RunDate = lastDayOfQuarter.AddDays(1)
 
                                 Case Else
-                                    RunDate = currentDate.AddDays(1)
+                                    RunDate = lastDayOfQuarter.AddDays(1)
 
                                     ' First week of quarter
                                     Do Until CInt(VariableTargetID) = CInt(RunDate.DayOfWeek)
@@ -1326,10 +1324,10 @@ Public Class ScheduleJob
                                 ' plays no part.
                                 Case VariableTarget.Day
                                     ' Last day of quarter
-                                    RunDate = currentDate
+                                    RunDate = lastDayOfQuarter
 
                                 Case Else
-                                    RunDate = currentDate
+                                    RunDate = lastDayOfQuarter
 
                                     ' Last week of quarter
                                     Do Until CInt(VariableTargetID) = CInt(RunDate.DayOfWeek)
@@ -1513,7 +1511,7 @@ Public Class ScheduleJob
     End Function
 
     Private Function IsTimeToRunQuarterly() As Boolean
-        Dim ThirdMonth As Integer
+        Dim WatchMonth As Integer
 
         If Active = False Then
             Return False
@@ -1522,11 +1520,11 @@ Public Class ScheduleJob
         Dim returnVal As Boolean
 
         returnVal = False
-        ThirdMonth = DBWatchDate.Month
+        WatchMonth = DBWatchDate.Month
 
         ' Only the first month of a quarter (1, 4, 7 or 10) can be due, on its first day or its
         ' first target weekday.
-        Select Case ThirdMonth
+        Select Case WatchMonth
 
             Case 1, 4, 7, 10
 
@@ -1659,17 +1657,17 @@ Public Class ScheduleJob
         DBWatchDateHour = 0
         DBWatchDateAmPm = ""
         If DBWatchDate.Hour > 12 Then
-            DBWatchDateHour = CInt(DBWatchDate.Hour) - 12
+            DBWatchDateHour = DBWatchDate.Hour - 12
             DBWatchDateAmPm = "PM"
         ElseIf DBWatchDate.Hour = 12 Then
-            DBWatchDateHour = CInt(DBWatchDate.Hour)
+            DBWatchDateHour = DBWatchDate.Hour
             DBWatchDateAmPm = "PM"
         ElseIf DBWatchDate.Hour = 0 Then
             DBWatchDateHour = 12
             DBWatchDateAmPm = "AM"
 
         Else
-            DBWatchDateHour = CInt(DBWatchDate.Hour)
+            DBWatchDateHour = DBWatchDate.Hour
             DBWatchDateAmPm = "AM"
         End If
 
@@ -1691,21 +1689,21 @@ Public Class ScheduleJob
     ''' four start at 0. The columns must hold non-null integers for GetInt32.
     ''' </summary>
     Private Sub GetMonthlyScheduleFromDb(ByVal JobId As Integer)
-        Dim comm As System.Data.OleDb.OleDbDataReader
+        Dim dr As System.Data.OleDb.OleDbDataReader
 
         Dim sql As String = "SELECT * FROM MonthlySchedule WHERE JobID = " & JobId
 
-        comm = SQLHelper.GetDataReader(sql)
+        dr = SQLHelper.GetDataReader(sql)
 
         ' Determines whether the job is a monthly report
-        If comm.Read() Then
+        If dr.Read() Then
             ' Sole record containing the job's monthly report settings
-            MonthlyTypeId = comm.GetInt32(comm.GetOrdinal("MonthlyType"))
-            MonthlyDay = comm.GetInt32(comm.GetOrdinal("MonthlyDay"))
-            VariableIntervalId = comm.GetInt32(comm.GetOrdinal("VariableInterval"))
-            VariableTargetID = comm.GetInt32(comm.GetOrdinal("VariableTarget"))
+            MonthlyTypeId = dr.GetInt32(dr.GetOrdinal("MonthlyType"))
+            MonthlyDay = dr.GetInt32(dr.GetOrdinal("MonthlyDay"))
+            VariableIntervalId = dr.GetInt32(dr.GetOrdinal("VariableInterval"))
+            VariableTargetID = dr.GetInt32(dr.GetOrdinal("VariableTarget"))
         End If
-        comm.Close()
+        dr.Close()
     End Sub
 
     ''' <summary>
@@ -1861,7 +1859,7 @@ Public Class ScheduleJob
                 SetFrequency()
 
                 ' Retrieves the job's monthly schedule if the job is a monthly report
-                If m_FrequencyId = 5 Or m_FrequencyId = 6 Then
+                If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
                     ' FrequencyIDs 5 (Monthly) and 6 (Quarterly) both keep their interval and
                     ' target settings in MonthlySchedule.
                     GetMonthlyScheduleFromDb(JobId)
@@ -2225,7 +2223,7 @@ Public Class ScheduleJob
         Dim rowsAffected As Integer = SQLHelper.ExecuteSQLCommand(sb.ToString())
 
         ' Updates the job's monthly schedule if the job is a monthly report
-        If m_FrequencyId = 5 Or m_FrequencyId = 6 Then
+        If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
             ' A job saved with any frequency other than Monthly or Quarterly has its
             ' MonthlySchedule row removed, so stale settings are not read back.
             UpdateMonthlyScheduleDb()
@@ -2394,15 +2392,15 @@ Public Class ScheduleJob
     Public Sub DeleteFromDb()
         ' Deletes scheduled job's files from the ScheduleOutput directory and deletes table rows
         ' in other tables associated with the scheduled job
-        Dim comm As System.Data.OleDb.OleDbDataReader
+        Dim dr As System.Data.OleDb.OleDbDataReader
         Dim sql As String = "SELECT FileName FROM ScheduleHistory WHERE JobID = " & JobId
         Dim rowsAffected As Integer
 
         ' Deletes scheduled job's files and deletes its history
-        comm = SQLHelper.GetDataReader(sql)
-        While comm.Read()
-            If Not IsDBNull(comm("FileName")) Then
-                Dim fileToDelete As String = comm("FileName").ToString()
+        dr = SQLHelper.GetDataReader(sql)
+        While dr.Read()
+            If Not IsDBNull(dr("FileName")) Then
+                Dim fileToDelete As String = dr("FileName").ToString()
                 ' Output files live under the BasePath app setting, in Data\ScheduledOutput.
                 Dim fullPath As String = ConfigurationManager.AppSettings("BasePath") & "\Data\ScheduledOutput\" & fileToDelete
                 Dim f As New FileInfo(fullPath)
@@ -2413,7 +2411,7 @@ Public Class ScheduleJob
 
             End If
         End While
-        comm.Close()
+        dr.Close()
 
         ' Cascades delete to ScheduleHistory table
         sql = "DELETE FROM ScheduleHistory WHERE JobID = " & JobId
@@ -2460,8 +2458,7 @@ Public Class ScheduleJob
     ''' </summary>
     Public Shared Function GetHistoryHref(ByVal JobId As Integer) As String
         Dim job As New ScheduleJob(JobId)
-        Dim href As String = String.Format("ScheduleHistory.aspx?JobId={0}&Folder={1}&RptTitle={2}&nodeValue=D{3}", JobId, job.Folder, job.Report, job.ReportID)
-        Return href
+        Return String.Format("ScheduleHistory.aspx?JobId={0}&Folder={1}&RptTitle={2}&nodeValue=D{3}", JobId, job.Folder, job.Report, job.ReportID)
     End Function
 #End Region
 

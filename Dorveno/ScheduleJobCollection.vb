@@ -243,7 +243,7 @@ Public Class ScheduleJobCollection
                     ' Frequencies 5 and 6 need a MonthlySchedule row with all four columns filled.
                     ' The LEFT JOIN yields DBNull when that row is missing, and GetInt32 throws on
                     ' DBNull. Other frequencies leave the monthly fields at their defaults.
-                    If .FrequencyId = 5 Or .FrequencyId = 6 Then
+                    If .FrequencyId = ScheduleJob.Frequency.Monthly Or .FrequencyId = ScheduleJob.Frequency.Quarterly Then
                         .MonthlyTypeId = DataReader.GetInt32(DataReader.GetOrdinal("MonthlyType"))
                         .MonthlyDay = DataReader.GetInt32(DataReader.GetOrdinal("MonthlyDay"))
                         .VariableIntervalId = DataReader.GetInt32(DataReader.GetOrdinal("VariableInterval"))

@@ -129,8 +129,7 @@ Public Class ParameterCollection
 
     Default Public ReadOnly Property Item(ByVal Name As String) As Parameter
         Get
-            Dim ParameterValue As Parameter = CType(m_ParameterList.Item(Name), Parameter)
-            Return ParameterValue
+            Return CType(m_ParameterList.Item(Name), Parameter)
         End Get
     End Property
 
@@ -155,7 +154,7 @@ Public Class ParameterCollection
         m_JobId = JobId
 
         If m_ParameterList.ContainsKey(Name) Then
-            Dim ParamValue As Parameter = CType(Item(Name), Parameter)
+            Dim ParamValue As Parameter = Item(Name)
             ParamValue.AddValue(Value)
             ParamValue.AddIncludeValue(IncludeValue)
         Else

@@ -83,7 +83,6 @@ Public Class SharedDocument
 
     Shared Function GetUserDocumentSecurityDS(ByVal UserID As Integer) As DataSet
         ' Return a dataset with all Folders and child files the User has rights to
-        Dim ds As New DataSet
         Dim SQL As String
 
         ' Returns one row per shared report, so a folder appears once for each of its reports
@@ -92,9 +91,7 @@ Public Class SharedDocument
                 "FROM Folders INNER JOIN (UserDocumentSecurity INNER JOIN Reports ON UserDocumentSecurity.ReportID = Reports.ReportID) ON Folders.FolderID = Reports.FolderID " & _
                 "WHERE UserDocumentSecurity.UserID = " & UserID.ToString
         ' GetDataset returns a DataSet with no tables when the query fails.
-        ds = SQLHelper.GetDataset(SQL)
-
-        Return ds
+        Return SQLHelper.GetDataset(SQL)
     End Function
 #End Region
 
