@@ -56,7 +56,7 @@ Public Class AdminDashboard
         Dim value As String = CType(sender, ASPxGridView).GetRowValues(e.VisibleIndex, "ID").ToString()
         If (e.ButtonID = "btnEditUser") Then
             ' The chosen user's ID is passed through session, not the URL.
-            Session.Add("editUserID", value.ToString())
+            Session.Add("editUserID", value)
             ' A plain redirect does not navigate the browser during a grid callback, so
             ' RedirectOnCallback is used.
             ASPxWebControl.RedirectOnCallback("EditUser.aspx")

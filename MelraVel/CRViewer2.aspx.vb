@@ -193,8 +193,7 @@ Public Class CRViewer2
 
             Case 1, 2 'report not found or login error
 
-                Dim strLocation As String = "ApplicationError.aspx?Error=012&Page=CRViewer2.aspx&Report=" & strReportName
-                Response.Redirect(strLocation)
+                Response.Redirect("ApplicationError.aspx?Error=012&Page=CRViewer2.aspx&Report=" & strReportName)
 
         End Select
     End Function

@@ -83,8 +83,7 @@ Public Class Connections
         Dim objReportID As Object = CType(sender, ASPxGridView).GetRowValues(e.VisibleIndex, "ReportID")
         Select Case e.ButtonID
             Case "btnGoTo"
-                Dim url = "Home.aspx?nodeValue=D" & objReportID.ToString
-                ASPxWebControl.RedirectOnCallback(url)
+                ASPxWebControl.RedirectOnCallback("Home.aspx?nodeValue=D" & objReportID.ToString)
                 Exit Select
         End Select
     End Sub

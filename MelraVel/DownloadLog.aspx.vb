@@ -31,7 +31,7 @@ Public Class DownloadLog
         Response.AppendHeader("content-disposition", "attachment; filename=" & strFileName)
 
         Dim traceLogItem As New TraceLog
-        traceLogItem = TraceLog.GetAllTraceLogByFileName(strFileName)
+        traceLogItem = TraceLog.GetTraceLogByFileName(strFileName)
         Response.WriteFile(traceLogItem.FullPath)
         ' Ending here keeps the page markup out of the downloaded log text.
         Response.End()

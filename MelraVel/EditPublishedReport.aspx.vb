@@ -483,27 +483,27 @@ Public Class EditPublishedReport
 
     Private Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         Dim folderID As Integer = 0
-        Dim sNodeValue As String = ""
+        Dim validationErrors As String = ""
 
         ' Check to make sure that document is not being saved in the root folder
         For Each docNode As RadTreeNode In RadTreeFolders.CheckedNodes
             folderID = CInt(docNode.Value.Substring(1))
         Next
         If DocumentFolder.GetRootFolderID = folderID Then
-            sNodeValue = sNodeValue & "The document cannot be saved in the root folder<br />"
+            validationErrors = validationErrors & "The document cannot be saved in the root folder<br />"
         End If
 
         ' Check to see that there are not special characters (/ ? < > \ : * | ")
         Dim sTitle As String = txtTitle.Text.Trim
         If sTitle.Contains("/") OrElse sTitle.Contains("?") OrElse sTitle.Contains("<") OrElse sTitle.Contains(">") OrElse sTitle.Contains("\") OrElse sTitle.Contains(":") OrElse sTitle.Contains("*") OrElse sTitle.Contains("|") OrElse sTitle.Contains("""") Then
-            sNodeValue = sNodeValue & "The title name cannot contain any special characters (/ ? < > \ : * | "")"
+            validationErrors = validationErrors & "The title name cannot contain any special characters (/ ? < > \ : * | "")"
         End If
 
         ' Exit if there are any errors in the validation
-        If sNodeValue.Trim.Length > 0 Then
-            lblValidationSummary.Text = sNodeValue
+        If validationErrors.Trim.Length > 0 Then
+            lblValidationSummary.Text = validationErrors
             lblValidationSummary.Visible = True
-            lblValidationSummaryTop.Text = sNodeValue
+            lblValidationSummaryTop.Text = validationErrors
             lblValidationSummaryTop.Visible = True
             Exit Sub
         End If
@@ -601,8 +601,7 @@ Public Class EditPublishedReport
                     End If
 
                     If lblRSExpressKey.Text.Trim.Length > 0 Then
-                        Dim QueryValue As String = lblRSExpressKey.Text
-                        DocumentOption.InsertDocumentOption(CInt(txtReportId.Text), "RSExpressUniqueKey", QueryValue)
+                        DocumentOption.InsertDocumentOption(CInt(txtReportId.Text), "RSExpressUniqueKey", lblRSExpressKey.Text)
                     End If
 
                 Else
@@ -853,7 +852,7 @@ Public Class EditPublishedReport
                 Dim fileTypes As String() = fileType.Split(",".ToCharArray)
 
                 For i As Integer = 0 To fileTypes.GetUpperBound(0)
-                    If txtUploadedReport.Value.ToLower.EndsWith(CStr(fileTypes(i))) Then
+                    If txtUploadedReport.Value.ToLower.EndsWith(fileTypes(i)) Then
                         Valid = True
                         Exit For
                     Else
@@ -866,7 +865,7 @@ Public Class EditPublishedReport
                 Dim fileTypes As String() = fileType.Split(",".ToCharArray)
 
                 For i As Integer = 0 To fileTypes.GetUpperBound(0)
-                    If txtUploadedReport.Value.ToLower.EndsWith(CStr(fileTypes(i))) Then
+                    If txtUploadedReport.Value.ToLower.EndsWith(fileTypes(i)) Then
                         Valid = True
                         Exit For
                     Else
@@ -995,7 +994,7 @@ Public Class EditPublishedReport
 
                     Dim tabIndex As String = Request.QueryString("Tab")
                     If tabIndex = Nothing Then
-                        ASPxPageControl1.ActiveTabIndex = 0
+                        ASPxPageControl1.ActiveTabIndex = TabNames.Description
                         WebUIHelper.SetFocus(txtTitle)
                     Else
                         ASPxPageControl1.ActiveTabIndex = CInt(tabIndex)
@@ -1220,8 +1219,7 @@ Public Class EditPublishedReport
 #Region " Dynamic Parameters "
     Private Sub gridDynamicParameters_CustomButtonCallback(sender As Object, e As ASPxGridViewCustomButtonCallbackEventArgs) Handles gridDynamicParameters.CustomButtonCallback
         Dim id As String = (CType(sender, ASPxGridView).GetRowValues(e.VisibleIndex, "ID")).ToString()
-        Dim url As String = "EditDynamicParameter.aspx?ParameterId=" & id
-        Response.Redirect(url)
+        Response.Redirect("EditDynamicParameter.aspx?ParameterId=" & id)
     End Sub
 #End Region
 

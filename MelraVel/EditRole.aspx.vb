@@ -391,9 +391,9 @@ Partial Public Class EditRole
         If listUserRoles IsNot Nothing AndAlso listUserRoles.Count > 0 Then
             For Each userRole As UserRoles In listUserRoles
 
-                Dim lstItemUser As ListEditItem = Me.lbAssignedRolesAvailable.Items.FindByValue(userRole.AssignedRoleID.ToString)
-                If lstItemUser IsNot Nothing Then
-                    Me.lbAssignedRolesSelected.Items.Add(lstItemUser)
+                Dim lstItemRole As ListEditItem = Me.lbAssignedRolesAvailable.Items.FindByValue(userRole.AssignedRoleID.ToString)
+                If lstItemRole IsNot Nothing Then
+                    Me.lbAssignedRolesSelected.Items.Add(lstItemRole)
                 End If
             Next
         End If

@@ -135,10 +135,10 @@ Partial Public Class EditSchedule
 
     Private Sub Page_Load(ByVal Sender As Object, ByVal Args As System.EventArgs) Handles Me.Load
         ''Set the browser page title based on the product label
-        Dim Label As String = FenreNix.ReportConstant.GetReportConstantProductName()
+        Dim productName As String = FenreNix.ReportConstant.GetReportConstantProductName()
         ' The product name is prefixed to the title only when it is not blank.
-        If Label.Trim.Length > 0 Then
-            Page.Title = Label & " :: " & Page.Title
+        If productName.Trim.Length > 0 Then
+            Page.Title = productName & " :: " & Page.Title
         End If
         ''Add on click event hadler to hide password entries
         btnSave.Attributes("onclick") = "prepareForm();"

@@ -70,10 +70,10 @@ Partial Public Class EditSchedule
                 panelEmailOptions.Collapsed = True
             End If
             If scheduleOptions.Contains("EmailRole") Then
-                Dim email As String = ""
-                email = scheduleOptions("EmailRole").ToString
-                If IsNumeric(email) Then
-                    PopulateEmailRoles(objScheduleJob.Report.FolderID, email)
+                Dim emailRoleID As String = ""
+                emailRoleID = scheduleOptions("EmailRole").ToString
+                If IsNumeric(emailRoleID) Then
+                    PopulateEmailRoles(objScheduleJob.Report.FolderID, emailRoleID)
                 Else
                     PopulateEmailRoles(objScheduleJob.Report.FolderID, 0)
                 End If
@@ -81,10 +81,10 @@ Partial Public Class EditSchedule
                 PopulateEmailRoles(objScheduleJob.Report.FolderID, 0)
             End If
             If scheduleOptions.Contains("EmailDataConnection") Then
-                Dim email As String = ""
-                email = scheduleOptions("EmailDataConnection").ToString
-                If IsNumeric(email) Then
-                    PopulateEmailDataConnections(email)
+                Dim emailConnectionID As String = ""
+                emailConnectionID = scheduleOptions("EmailDataConnection").ToString
+                If IsNumeric(emailConnectionID) Then
+                    PopulateEmailDataConnections(emailConnectionID)
                 Else
                     PopulateEmailDataConnections(0)
                 End If
@@ -96,7 +96,7 @@ Partial Public Class EditSchedule
             End If
             chkUseEachUserInRole.Checked = objScheduleJob.UseEachUserInRole
             'set the defaults for the month section -assume monthly
-            If objScheduleJob.FrequencyID = 5 Or objScheduleJob.FrequencyID = 6 Then
+            If objScheduleJob.FrequencyID = ScheduleJob.Frequency.Monthly Or objScheduleJob.FrequencyID = ScheduleJob.Frequency.Quarterly Then
                 If Not objScheduleJob.MonthlySchedule Is Nothing Then
                     If objScheduleJob.MonthlySchedule.MonthlyType = ScheduleJob.MonthlyType.SpecificDay Then
                         ASPxrdoSpecificDay.Checked = True
@@ -125,7 +125,7 @@ Partial Public Class EditSchedule
                         End If
                     End If
                 End If
-            ElseIf objScheduleJob.FrequencyID = 1 Then
+            ElseIf objScheduleJob.FrequencyID = ScheduleJob.Frequency.Daily Then
                 If objScheduleJob.DaysToRun.Length > 0 Then
                     Dim vdays() As String = Split(objScheduleJob.DaysToRun, ",")
                     For intColumn = 0 To vdays.Length - 1
@@ -134,7 +134,7 @@ Partial Public Class EditSchedule
                         ASPxchklstDaily.Items(CInt(vdays(intColumn)) - 1).Selected = True
                     Next
                 End If
-            ElseIf objScheduleJob.FrequencyID = 4 Then
+            ElseIf objScheduleJob.FrequencyID = ScheduleJob.Frequency.Weekly Then
                 If scheduleOptions.Contains("WeeklyRecurrence") Then
                     Dim weekRecurrence As String = "1"
                     weekRecurrence = scheduleOptions("WeeklyRecurrence").ToString()
@@ -147,7 +147,7 @@ Partial Public Class EditSchedule
                     ASPxspinWeeklyRecurrence.Value = 1
                 End If
             End If
-            If objScheduleJob.FrequencyID = 2 Then
+            If objScheduleJob.FrequencyID = ScheduleJob.Frequency.Hourly Then
                 If objScheduleJob.HourlyStartTime <> Nothing Then
                     ASPxcboHourlyStartTime.ClientEnabled = True
                     ASPxcboHourlyStartTime.Items.FindByValue(objScheduleJob.HourlyStartTime).Selected = True

@@ -379,25 +379,25 @@ Partial Public Class EditSchedule
 
         ' Attributes.Add replaces any earlier class, so each branch sets every panel to keep
         ' exactly one visible.
-        If FrequencyId = 1 Then 'Daily
+        If FrequencyId = FenreNix.ScheduleJob.Frequency.Daily Then
             ctlMonthOptions.Attributes.Add("class", "HideMonth")
             DailyOptions.Attributes.Add("class", "ShowMonth")
             HourlyOptions.Attributes.Add("class", "HideMonth")
             WeeklyOptions.Attributes.Add("class", "HideMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 5 Then
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Monthly Then
             ctlMonthOptions.Attributes.Add("class", "ShowMonth")
             DailyOptions.Attributes.Add("class", "HideMonth")
             HourlyOptions.Attributes.Add("class", "HideMonth")
             WeeklyOptions.Attributes.Add("class", "HideMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 4 Then 'Weekly
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Weekly Then
             ctlMonthOptions.Attributes.Add("class", "HideMonth")
             HourlyOptions.Attributes.Add("class", "HideMonth")
             DailyOptions.Attributes.Add("class", "HideMonth")
             WeeklyOptions.Attributes.Add("class", "ShowMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 6 Then 'Monthly
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Quarterly Then
             ctlMonthOptions.Attributes.Add("class", "ShowMonth")
             ' These inline styles are never removed by any other branch.
             rowDay.Attributes.Add("style", "display: none;")
@@ -406,19 +406,19 @@ Partial Public Class EditSchedule
             HourlyOptions.Attributes.Add("class", "HideMonth")
             WeeklyOptions.Attributes.Add("class", "HideMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 2 Then 'Hourly
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Hourly Then
             ctlMonthOptions.Attributes.Add("class", "HideMonth")
             DailyOptions.Attributes.Add("class", "HideMonth")
             HourlyOptions.Attributes.Add("class", "ShowMonth")
             WeeklyOptions.Attributes.Add("class", "HideMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 7 Then 'Event Based
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Yearly Then
             ctlMonthOptions.Attributes.Add("class", "HideMonth")
             HourlyOptions.Attributes.Add("class", "HideMonth")
             DailyOptions.Attributes.Add("class", "HideMonth")
             WeeklyOptions.Attributes.Add("class", "HideMonth")
             MinuteOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 8 Then 'Minutely
+        ElseIf FrequencyId = FenreNix.ScheduleJob.Frequency.Minute Then
             ctlMonthOptions.Attributes.Add("class", "HideMonth")
             HourlyOptions.Attributes.Add("class", "HideMonth")
             DailyOptions.Attributes.Add("class", "HideMonth")

@@ -56,9 +56,9 @@ Partial Class EditSchedule
                 myScheduleJob.FrequencyID = Convert.ToInt32(ASPxcboFrequency.SelectedItem.Value)
             End If
 
-            ' The custom hour window is stored only for FrequencyID 2 with the checkbox on. In
+            ' The custom hour window is stored only for Frequency.Hourly with the checkbox on. In
             ' every other case both ends are reset to 0.
-            If myScheduleJob.FrequencyID = 2 Then
+            If myScheduleJob.FrequencyID = FenreNix.ScheduleJob.Frequency.Hourly Then
                 If (ASPxchkUseCustomHours.Checked = True) Then
                     myScheduleJob.HourlyStartTime = CType(ASPxcboHourlyStartTime.SelectedItem.Value, Integer)
                     myScheduleJob.HourlyEndTime = CType(ASPxcboHourlyEndTime.SelectedItem.Value, Integer)
@@ -73,10 +73,10 @@ Partial Class EditSchedule
             myScheduleJob.EndDate = ASPxDateEnd.Date
 
             ' Set the days to run
-            If (myScheduleJob.FrequencyID = 1) Then
+            If (myScheduleJob.FrequencyID = FenreNix.ScheduleJob.Frequency.Daily) Then
 
                 ' Builds a comma-separated list of the checked day values, e.g. 1, 3 and 5 give
-                ' "1,3,5". For frequencies other than 1, DaysToRun is not touched.
+                ' "1,3,5". For frequencies other than Daily, DaysToRun is not touched.
                 Dim sDaysToRun As String = ""
                 Dim dleLI As DevExpress.Web.ListEditItem
                 For Each dleLI In ASPxchklstDaily.SelectedItems
@@ -235,17 +235,17 @@ Partial Class EditSchedule
 
             'Update scheduleparameters and options
             SaveParameters(myScheduleJob)
-            ' The monthly row shares the job's ID. MonthlyType is 0 when the specific-day option
-            ' is checked, otherwise 1. Combo boxes with no selection leave their fields at the
-            ' object's defaults.
-            If (myScheduleJob.FrequencyID = 5) Then
+            ' The monthly row shares the job's ID. MonthlyType is SpecificDay when the specific-day
+            ' option is checked, otherwise Variable. Combo boxes with no selection leave their
+            ' fields at the object's defaults.
+            If (myScheduleJob.FrequencyID = FenreNix.ScheduleJob.Frequency.Monthly) Then
                 ' we have to save the monthly data
                 Dim myMonthly As New MonthlySchedule
                 myMonthly.ID = intScheduleJobID
                 If (ASPxrdoSpecificDay.Checked = True) Then
-                    myMonthly.MonthlyType = 0
+                    myMonthly.MonthlyType = FenreNix.ScheduleJob.MonthlyType.SpecificDay
                 Else
-                    myMonthly.MonthlyType = 1
+                    myMonthly.MonthlyType = FenreNix.ScheduleJob.MonthlyType.Variable
                 End If
                 If (Not ASPxcboDay.SelectedItem Is Nothing) Then myMonthly.MonthlyDay = CType(ASPxcboDay.SelectedItem.Value, Integer)
 
@@ -259,12 +259,12 @@ Partial Class EditSchedule
                     MonthlySchedule.InsertMonthlySchedule(myMonthly)
                 End If
 
-            ElseIf (myScheduleJob.FrequencyID = 6) Then
+            ElseIf (myScheduleJob.FrequencyID = FenreNix.ScheduleJob.Frequency.Quarterly) Then
                 'save the V1 occurence data
                 Dim myMonthly As New MonthlySchedule
                 myMonthly.ID = intScheduleJobID
-                ' FrequencyID 6 always uses MonthlyType 1, and MonthlyDay is never set.
-                myMonthly.MonthlyType = 1
+                ' Quarterly always uses MonthlyType.Variable, and MonthlyDay is never set.
+                myMonthly.MonthlyType = FenreNix.ScheduleJob.MonthlyType.Variable
 
                 If (Not ASPxcboVariableInterval.SelectedItem Is Nothing) Then myMonthly.VariableInterval = CType(ASPxcboVariableInterval.SelectedItem.Value, Integer)
                 If (Not ASPxcboVariableTarget.SelectedItem Is Nothing) Then myMonthly.VariableTarget = CType(ASPxcboVariableTarget.SelectedItem.Value, Integer)
@@ -276,7 +276,7 @@ Partial Class EditSchedule
                     MonthlySchedule.InsertMonthlySchedule(myMonthly)
                 End If
 
-            ElseIf (myScheduleJob.FrequencyID = 4) Then
+            ElseIf (myScheduleJob.FrequencyID = FenreNix.ScheduleJob.Frequency.Weekly) Then
                 ' we have to save the weekly data
                 If (Not ASPxspinWeeklyRecurrence.Value Is Nothing) Then
                     ' The weekly recurrence is written only when the spin editor has a value.

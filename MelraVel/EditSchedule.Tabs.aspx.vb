@@ -217,8 +217,8 @@ Partial Public Class EditSchedule : Inherits System.Web.UI.Page
         ' Only Crystal reports supply alert columns; other types leave the list unbound here.
         Select Case myDoc.ReportType.ToLower
             Case "crystal report"
-                Dim ccc As New CrystalReportColumnCollection(myDoc)
-                cboAlertColumnList.DataSource = ccc.Columns
+                Dim reportColumns As New CrystalReportColumnCollection(myDoc)
+                cboAlertColumnList.DataSource = reportColumns.Columns
                 cboAlertColumnList.DataBind()
         End Select
     End Sub

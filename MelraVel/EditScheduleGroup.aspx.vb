@@ -148,8 +148,8 @@ Public Class EditScheduleGroup
         End If
 
         'Set monthly options if appropriate
-        If objScheduleGroup.FrequencyID = 5 Or objScheduleGroup.FrequencyID = 6 Then
-            If objScheduleGroup.MonthlyType = 0 Then        'specific
+        If objScheduleGroup.FrequencyID = ScheduleGroup.Frequency.Monthly Or objScheduleGroup.FrequencyID = ScheduleGroup.Frequency.Quarterly Then
+            If objScheduleGroup.MonthlyType = ScheduleGroup.MonthlyTypeEnum.SpecificDay Then
                 Me.ASPxrdoSpecificDay.Checked = True
                 Me.ASPxrdoVariable.Checked = False
                 If objScheduleGroup.MonthlyDay > 0 AndAlso objScheduleGroup.MonthlyDay < 32 Then
@@ -174,7 +174,7 @@ Public Class EditScheduleGroup
             End If
         End If
 
-        If objScheduleGroup.FrequencyID = 1 Then        'daily
+        If objScheduleGroup.FrequencyID = ScheduleGroup.Frequency.Daily Then
             'if they selected any days, set those checkboxes
             If objScheduleGroup.DaysToRun.Length > 0 Then
                 Dim astrDays() As String
@@ -339,15 +339,15 @@ Public Class EditScheduleGroup
             objNextItem.Selected = True
         End If
 
-        If FrequencyId = 1 Then     'daily
+        If FrequencyId = ScheduleGroup.Frequency.Daily Then
             Call ctlMonthOptions.Attributes.Add("class", "HideMonth")
             Call DailyOptions.Attributes.Add("class", "ShowMonth")
-        ElseIf FrequencyId = 5 Then 'monthly - specific day
+        ElseIf FrequencyId = ScheduleGroup.Frequency.Monthly Then
             Call ctlMonthOptions.Attributes.Add("class", "ShowMonth")
             Me.rowDay.Visible = True
             Me.ASPxrdoVariable.Text = "The"
             Call DailyOptions.Attributes.Add("class", "HideMonth")
-        ElseIf FrequencyId = 6 Then 'monthly - firstLast
+        ElseIf FrequencyId = ScheduleGroup.Frequency.Quarterly Then
             Call ctlMonthOptions.Attributes.Add("class", "ShowMonth")
             Me.ASPxrdoVariable.Visible = False
             Me.ASPxcboVariableTarget.Visible = True
@@ -388,19 +388,19 @@ Public Class EditScheduleGroup
             End If
 
             intFrequencyId = CType(Me.ASPxcboFrequency.SelectedItem.Value, Integer)
-            intMonthlyType = 0
+            intMonthlyType = ScheduleGroup.MonthlyTypeEnum.SpecificDay
             intMonthlyDay = 1
             intVariableInterval = 1
             intVariableTarget = 0
 
-            If intFrequencyId = 5 Then  'monthly specific
+            If intFrequencyId = ScheduleGroup.Frequency.Monthly Then
                 If Me.ASPxrdoSpecificDay.Checked = True Then
-                    intMonthlyType = 0
+                    intMonthlyType = ScheduleGroup.MonthlyTypeEnum.SpecificDay
                     If Not Me.ASPxcboDay.SelectedItem.Value Is Nothing Then
                         intMonthlyDay = CType(Me.ASPxcboDay.SelectedItem.Value, Integer)
                     End If
                 Else
-                    intMonthlyType = 1
+                    intMonthlyType = ScheduleGroup.MonthlyTypeEnum.Variable
                     If Not Me.ASPxcboVariableInterval.SelectedItem.Value Is Nothing Then
                         intVariableInterval = CType(Me.ASPxcboVariableInterval.SelectedItem.Value, Integer)
                     End If
@@ -408,10 +408,10 @@ Public Class EditScheduleGroup
                         intVariableTarget = CType(Me.ASPxcboVariableTarget.SelectedItem.Value, Integer)
                     End If
                 End If
-            ElseIf intFrequencyId = 6 Then  'monthly firstLast
+            ElseIf intFrequencyId = ScheduleGroup.Frequency.Quarterly Then
                 ' Frequency 6 is always stored as the variable type, whatever the radio buttons
                 ' say.
-                intMonthlyType = 1
+                intMonthlyType = ScheduleGroup.MonthlyTypeEnum.Variable
                 If Not Me.ASPxcboVariableInterval.SelectedItem.Value Is Nothing Then
                     intVariableInterval = CType(Me.ASPxcboVariableInterval.SelectedItem.Value, Integer)
                 End If
@@ -424,7 +424,7 @@ Public Class EditScheduleGroup
             strDaysToRun = ""
             ' Days are stored only for the daily frequency; every other frequency saves an empty
             ' string. Items with values 2 and 4 checked give "2,4".
-            If intFrequencyId = 1 Then
+            If intFrequencyId = ScheduleGroup.Frequency.Daily Then
                 Dim objItem As ListEditItem
 
                 For Each objItem In Me.ASPxchklstDaily.Items

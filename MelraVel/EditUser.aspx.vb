@@ -306,7 +306,7 @@ Partial Public Class EditUser
                                 End If
                             Next
 
-                            UserRoles.InsertUserRole(role.ID, 0, 0, CInt(_UserID), SessionUser.UserLogin)
+                            UserRoles.InsertUserRole(role.ID, 0, 0, _UserID, SessionUser.UserLogin)
                         End If
                     Next
                 End If
@@ -519,13 +519,13 @@ Partial Public Class EditUser
 
         If selectedNode.Category = "Folder" Then
             parentID = CInt(selectedNode.Value.Substring(1))
-            Dim bln As Boolean = selectedNode.Checked
+            Dim isChecked As Boolean = selectedNode.Checked
 
             If chkSelectChildNodes.Checked = True Then
-                TreeFunctions.LoadChildNodes(selectedNode, parentID, bln, True, False)
-            ElseIf chkSelectChildNodes.Checked = False AndAlso bln = True Then
+                TreeFunctions.LoadChildNodes(selectedNode, parentID, isChecked, True, False)
+            ElseIf chkSelectChildNodes.Checked = False AndAlso isChecked = True Then
                 TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False)
-            ElseIf chkSelectChildNodes.Checked = False AndAlso bln = False Then
+            ElseIf chkSelectChildNodes.Checked = False AndAlso isChecked = False Then
                 TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False)
             End If
 

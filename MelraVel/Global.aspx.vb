@@ -98,12 +98,12 @@ Partial Public Class Home
     ''' </summary>
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
 
-        Dim lblTitle As String = ""
+        Dim productName As String = ""
 
-        lblTitle = FenreNix.ReportConstant.GetReportConstantProductName()
+        productName = FenreNix.ReportConstant.GetReportConstantProductName()
 
-        If lblTitle.Trim.Length > 0 Then
-            Me.Page.Title = lblTitle & " :: " & Me.Page.Title
+        If productName.Trim.Length > 0 Then
+            Me.Page.Title = productName & " :: " & Me.Page.Title
         End If
 
         'Get the User object from the Session object.

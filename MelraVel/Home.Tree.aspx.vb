@@ -138,10 +138,10 @@ Partial Public Class Home
 
 
 		If objNode.Category = "Document" Then
-			Dim lv As Integer
+			Dim parentFolderId As Integer
 			Dim reportId As Integer
 			Dim dt As DataTable
-			lv = CInt(objNode.ParentNode.Value.Substring(1))
+			parentFolderId = CInt(objNode.ParentNode.Value.Substring(1))
 			reportId = CInt(objNode.Value.Substring(1))
 
 			Dim ds As PublishedReportsDataSet
@@ -236,8 +236,8 @@ Partial Public Class Home
 				End If
 
 
-				imgbtnDocMaintPublish.PostBackUrl = "EditPublishedReport.aspx?Mode=A&folderNode=F" & lv.ToString
-				linkDocumentPublish.NavigateUrl = "EditPublishedReport.aspx?Mode=A&folderNode=F" & lv.ToString
+				imgbtnDocMaintPublish.PostBackUrl = "EditPublishedReport.aspx?Mode=A&folderNode=F" & parentFolderId.ToString
+				linkDocumentPublish.NavigateUrl = "EditPublishedReport.aspx?Mode=A&folderNode=F" & parentFolderId.ToString
 
 				linkEdit.NavigateUrl = dr("EditHref").ToString
 				imgbtnEdit.PostBackUrl = dr("EditHref").ToString
@@ -339,7 +339,7 @@ Partial Public Class Home
 								resultsText += "<a href=""" & scheduleRow("EditHref").ToString & """>Edit Schedule</a><br /><br />"
 							Else
 								If (_objUser.IsAdministrator Or _objUser.IsScheduler) _
-									AndAlso FenreNix.SecurityRole.CheckPermissionsForSchedule(_objUser.ID, lv) = True Then
+									AndAlso FenreNix.SecurityRole.CheckPermissionsForSchedule(_objUser.ID, parentFolderId) = True Then
 									resultsText += "<a class='scheduleEditButton' href=""" & scheduleRow("EditHref").ToString & """><img src='Images/Edit.gif' border='0'></a>"
 									resultsText += "<a href=""" & scheduleRow("EditHref").ToString & """>Edit Schedule</a><br /><br />"
 								End If
@@ -363,7 +363,7 @@ Partial Public Class Home
 				imgbtnDocumentSchedule.Attributes.Add("style", "display: inline;")
 			Else
 				If _objUser.IsAdministrator Or _objUser.IsScheduler Then
-					If FenreNix.SecurityRole.CheckPermissionsForSchedule(_objUser.ID, lv) Then
+					If FenreNix.SecurityRole.CheckPermissionsForSchedule(_objUser.ID, parentFolderId) Then
 						linkDocumentSchedule.NavigateUrl = "EditSchedule.aspx?Mode=A&nodeValue=" & objNode.Value
 						linkDocumentSchedule.Attributes.Add("style", "display: inline;")
 						imgbtnDocumentSchedule.PostBackUrl = "EditSchedule.aspx?Mode=A&nodeValue=" & objNode.Value
@@ -385,7 +385,7 @@ Partial Public Class Home
 			If _objUser.IsSuperUser Then
 				documentMaintenance.Attributes.Add("style", "display: block;")
 			Else
-				If FenreNix.SecurityRole.CheckPermissionsForPublish(_objUser.ID, lv) Then
+				If FenreNix.SecurityRole.CheckPermissionsForPublish(_objUser.ID, parentFolderId) Then
 					documentMaintenance.Attributes.Add("style", "display: block;")
 				Else
 					documentMaintenance.Attributes.Add("style", "display: none;")
@@ -579,15 +579,15 @@ Partial Public Class Home
 				Exit Select
 
 			Case "New Document"
-				Dim lv As String = ""
+				Dim folderNodeValue As String = ""
 
 				If e.Node.Value.StartsWith("F") Then
-					lv = e.Node.Value
+					folderNodeValue = e.Node.Value
 				ElseIf e.Node.Value.StartsWith("D") Then
-					lv = e.Node.ParentNode.Value
+					folderNodeValue = e.Node.ParentNode.Value
 
 				End If
-				Response.Redirect("EditPublishedReport.aspx?Mode=A&folderNode=" & lv, True)
+				Response.Redirect("EditPublishedReport.aspx?Mode=A&folderNode=" & folderNodeValue, True)
 				Exit Select
 
 		End Select 'itemText
@@ -604,10 +604,7 @@ Partial Public Class Home
 	' ************************************************************************************************
 	Private Sub RadTreeFolders_NodeExpand(ByVal o As Object, ByVal e As Telerik.Web.UI.RadTreeNodeEventArgs) Handles RadTreeFolders.NodeExpand
 		' handles both click and expand, but GUI should only expand on click on the plus/minus sign
-		Dim node As RadTreeNode
-
-		node = e.Node
-		LoadTreeNode(node)
+		LoadTreeNode(e.Node)
 
 	End Sub
 

@@ -38,7 +38,7 @@ Partial Public Class MoveDocument
     End If
 
     If Not (Request.QueryString("DocName") Is Nothing) Then
-      _DocName = Request.QueryString("DocName").ToString
+      _DocName = Request.QueryString("DocName")
       lblDocName.Text = Server.HtmlEncode(_DocName)
     End If
 

@@ -76,7 +76,7 @@ Partial Public Class ReportParameters
     End Sub
     Private Function BuildHtml() As String
         Dim sbHTML As New StringBuilder
-        Dim strDefaultValue As String
+        Dim strElementName As String
         Dim objDocument As Document = Document.GetDocumentByID(_ReportID)
         Dim objReportDocument As ReportDocument
         Try
@@ -165,21 +165,21 @@ Partial Public Class ReportParameters
                                     sbHTML.Append(AddLegend(objParameter) & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<br />" & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<table class=""RSTable"" border=""0"" cellpadding=""0"" cellspacing=""0"" width=""100%"">" & vbNewLine)
-                                    strDefaultValue = "P" & intCounter
+                                    strElementName = "P" & intCounter
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & "<tr>" & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<td>" & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<div class=""group"">" & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<input type=""radio""")
                                     If blnValue Then sbHTML.Append(" checked")
                                     sbHTML.Append(" value=""true"" name=""")
-                                    sbHTML.Append(strDefaultValue)
+                                    sbHTML.Append(strElementName)
                                     sbHTML.Append(""">Yes</input>" & vbNewLine)
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "<input type=""radio""")
                                     If Not blnValue Then sbHTML.Append(" checked")
                                     sbHTML.Append(" value=""false"" name=""")
-                                    sbHTML.Append(strDefaultValue)
+                                    sbHTML.Append(strElementName)
                                     sbHTML.Append(""">No</input>" & vbNewLine)
-                                    sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & GetParameterNameElement(strDefaultValue, objParameter))
+                                    sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & GetParameterNameElement(strElementName, objParameter))
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & GetParameterTypeHtml(ParameterType.Discrete, intCounter))
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & GetHTMLElementType("Radio", intCounter))
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "</div>" & vbNewLine)
@@ -203,25 +203,25 @@ Partial Public Class ReportParameters
                                             sbHTML.Append(vbTab & "<tr>" & vbNewLine)
                                             sbHTML.Append(GetRangeLabel("S"))
                                             sbHTML.Append(vbTab & "</tr>" & vbNewLine)
-                                            strDefaultValue = "P" & intCounter & "A"
-                                            sbHTML.Append(GetDatePromptHtml(strDefaultValue, objParameter, ValueType.BeginRange))
+                                            strElementName = "P" & intCounter & "A"
+                                            sbHTML.Append(GetDatePromptHtml(strElementName, objParameter, ValueType.BeginRange))
                                             sbHTML.Append(vbTab & "</tr>" & vbNewLine)
                                             'Range End
                                             sbHTML.Append(vbTab & "<tr>" & vbNewLine)
                                             sbHTML.Append(GetRangeLabel("E"))
                                             sbHTML.Append(vbTab & "</tr>" & vbNewLine)
-                                            strDefaultValue = "P" & intCounter & "B"
-                                            sbHTML.Append(GetDatePromptHtml(strDefaultValue, objParameter, ValueType.EndRange))
+                                            strElementName = "P" & intCounter & "B"
+                                            sbHTML.Append(GetDatePromptHtml(strElementName, objParameter, ValueType.EndRange))
                                             sbHTML.Append(GetParameterTypeHtml(ParameterType.Range, intCounter))
                                             sbHTML.Append(vbTab & vbTab & GetHTMLElementType("Date", intCounter))
                                         Case DiscreteOrRangeKind.DiscreteValue
-                                            strDefaultValue = "P" & intCounter
+                                            strElementName = "P" & intCounter
                                             Dim objDynamicParameter As DynamicParameter
                                             objDynamicParameter = DynamicParameter.GetDynamicParameterByReportIDAndParameterName(_ReportID, objParameter.Name)
                                             If (objParameter.EnableAllowMultipleValue = False) AndAlso (objParameter.DefaultValues.Count = 0) Then
-                                                sbHTML.Append(GetDatePromptHtml(strDefaultValue, objParameter, ValueType.Discrete))
+                                                sbHTML.Append(GetDatePromptHtml(strElementName, objParameter, ValueType.Discrete))
                                             Else
-                                                sbHTML.Append(GetSelectListHtml(objParameter, strDefaultValue, ValueType.Discrete, objDynamicParameter))
+                                                sbHTML.Append(GetSelectListHtml(objParameter, strElementName, ValueType.Discrete, objDynamicParameter))
                                             End If
                                             If objParameter.EnableAllowMultipleValue Then
                                                 sbHTML.Append(vbTab & GetParameterTypeHtml(ParameterType.MultiValuedSelect, intCounter))
@@ -237,8 +237,8 @@ Partial Public Class ReportParameters
                                     sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<br />")
                                     sbHTML.Append(vbTab & vbTab & vbTab & "</fieldset></td></tr>" & vbNewLine)
                                 Case Else
-                                    Dim blnData As Boolean = objParameter.EnableAllowEditingDefaultValue
-                                    Dim blnProtected As Boolean = objParameter.EnableAllowMultipleValue
+                                    Dim blnAllowEditingDefault As Boolean = objParameter.EnableAllowEditingDefaultValue
+                                    Dim blnAllowMultipleValue As Boolean = objParameter.EnableAllowMultipleValue
                                     Dim objDynamicParameter As DynamicParameter
                                     objDynamicParameter = DynamicParameter.GetDynamicParameterByReportIDAndParameterName(_ReportID, objParameter.Name)
                                     If objDynamicParameter IsNot Nothing Then
@@ -290,15 +290,15 @@ Partial Public Class ReportParameters
                                     End If
                                     Select Case objParameter.DiscreteOrRangeKind
                                         Case DiscreteOrRangeKind.DiscreteValue
-                                            strDefaultValue = "P" & intCounter
+                                            strElementName = "P" & intCounter
                                             sbHTML.Append(vbTab & "<tr><td><fieldset>" & vbNewLine)
                                             sbHTML.Append(AddLegend(objParameter))
                                             sbHTML.Append("<br />")
                                             sbHTML.Append(vbTab & vbTab & "<table class=""RSTable"" border=""0"" cellpadding=""0"" cellspacing=""0"" width=""100%"">" & vbNewLine)
                                             If (objParameter.EnableAllowMultipleValue = False) AndAlso (objParameter.DefaultValues.Count = 0) Then
-                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strDefaultValue, ValueType.Discrete))
+                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strElementName, ValueType.Discrete))
                                             Else
-                                                sbHTML.Append(GetSelectListHtml(objParameter, strDefaultValue, ValueType.Discrete, objDynamicParameter))
+                                                sbHTML.Append(GetSelectListHtml(objParameter, strElementName, ValueType.Discrete, objDynamicParameter))
                                             End If
                                             If objParameter.EnableAllowMultipleValue Then
                                                 sbHTML.Append(vbTab & GetParameterTypeHtml(ParameterType.MultiValuedSelect, intCounter))
@@ -321,13 +321,13 @@ Partial Public Class ReportParameters
                                             sbHTML.Append(vbTab & vbTab & vbTab & "<table class=""RSTable"" cellspacing='0' cellpadding='0' border='0' width='50%'>" & vbNewLine)
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<tr>" & vbNewLine)
                                             sbHTML.Append(GetRangeLabel("S"))
-                                            strDefaultValue = "P" & intCounter & "A"
+                                            strElementName = "P" & intCounter & "A"
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "</tr>" & vbNewLine)
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<tr>" & vbNewLine)
                                             If objParameter.DiscreteOrRangeKind = DiscreteOrRangeKind.DiscreteAndRangeValue Then
-                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strDefaultValue, ValueType.BeginRange))
+                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strElementName, ValueType.BeginRange))
                                             Else
-                                                sbHTML.Append(GetSelectListHtml(objParameter, strDefaultValue, ValueType.BeginRange, objDynamicParameter))
+                                                sbHTML.Append(GetSelectListHtml(objParameter, strElementName, ValueType.BeginRange, objDynamicParameter))
                                             End If
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "</tr>" & vbNewLine)
                                             sbHTML.Append(vbTab & vbTab & vbTab & "</table>" & vbNewLine)
@@ -336,13 +336,13 @@ Partial Public Class ReportParameters
                                             sbHTML.Append(vbTab & vbTab & vbTab & "<table class=""RSTable"" cellspacing='0' cellpadding='0' border='0' width='50%'>" & vbNewLine)
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<tr>" & vbNewLine)
                                             sbHTML.Append(GetRangeLabel("E"))
-                                            strDefaultValue = "P" & intCounter & "B"
+                                            strElementName = "P" & intCounter & "B"
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "</tr>" & vbNewLine)
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "<tr>" & vbNewLine)
                                             If objParameter.DiscreteOrRangeKind = DiscreteOrRangeKind.DiscreteAndRangeValue Then
-                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strDefaultValue, ValueType.EndRange))
+                                                sbHTML.Append(GetTextBoxWithDefault(objParameter, strElementName, ValueType.EndRange))
                                             Else
-                                                sbHTML.Append(GetSelectListHtml(objParameter, strDefaultValue, ValueType.EndRange, objDynamicParameter))
+                                                sbHTML.Append(GetSelectListHtml(objParameter, strElementName, ValueType.EndRange, objDynamicParameter))
                                             End If
                                             sbHTML.Append(GetParameterTypeHtml(ParameterType.Range, intCounter))
                                             sbHTML.Append(vbTab & vbTab & vbTab & vbTab & "</tr>" & vbNewLine)
@@ -373,18 +373,18 @@ Partial Public Class ReportParameters
                                                 sbHTML.Append(vbTab & vbTab & vbTab & "<select class='ParameterSelectElement' style='width: 200px' multiple size='7' id='lstRangeValues" & strCounter & "' name='lstRangeValues" & strCounter & "'>" & vbNewLine)
                                                 If ParameterDataSource = ParameterValueSource.ScheduledJob Then
                                                     Dim intIteration As Integer = 2
-                                                    Dim strRangeStart As String = ""
-                                                    Dim strControlID As String = ""
+                                                    Dim strOptionText As String = ""
+                                                    Dim strOptionValue As String = ""
                                                     For Each objParam As ScheduleParameter In RSParameterCollection
                                                         If objParam.ParameterValue = objParameter.Name Then
                                                             If intIteration Mod 2 = 0 Then
-                                                                strRangeStart = "[" & objParam.ParameterValue & " .. "
-                                                                strControlID = objParam.ParameterValue & "~"
+                                                                strOptionText = "[" & objParam.ParameterValue & " .. "
+                                                                strOptionValue = objParam.ParameterValue & "~"
                                                             Else
-                                                                strRangeStart &= objParam.ParameterValue & "]"
-                                                                strControlID &= objParam.ParameterValue
-                                                                sbHTML.Append(vbTab & vbTab & "<option value=""" & System.Web.HttpUtility.HtmlEncode(strControlID) & """>")
-                                                                sbHTML.Append(System.Web.HttpUtility.HtmlEncode(strRangeStart))
+                                                                strOptionText &= objParam.ParameterValue & "]"
+                                                                strOptionValue &= objParam.ParameterValue
+                                                                sbHTML.Append(vbTab & vbTab & "<option value=""" & System.Web.HttpUtility.HtmlEncode(strOptionValue) & """>")
+                                                                sbHTML.Append(System.Web.HttpUtility.HtmlEncode(strOptionText))
                                                                 sbHTML.Append(vbTab & vbTab & "</option>" & vbNewLine)
                                                             End If
                                                             intIteration = 1
@@ -666,23 +666,17 @@ Partial Public Class ReportParameters
     End Function
 
     Private Shared Function GetParameterNameElement(Name As String, Parameter As ParameterFieldDefinition) As String
-        Dim strParameterName As String = ""
-        strParameterName = vbTab & vbTab & "<input type='hidden' runat='server' id='" & Name & "N' name='" & Name & "N' value='" & Parameter.Name & "' />" & vbNewLine
-        Return strParameterName
+        Return vbTab & vbTab & "<input type='hidden' runat='server' id='" & Name & "N' name='" & Name & "N' value='" & Parameter.Name & "' />" & vbNewLine
     End Function
 
     Private Shared Function GetParameterTypeHtml(ParameterType As ParameterType, Counter As Integer) As String
-        Dim strReturn As String
         Dim strName As String = "P" & Counter & "T"
-        strReturn = vbTab & vbTab & "<input type='hidden' runat='server' id='" & strName & "' name='" & strName & "' value='" & ParameterType.ToString & "'>" & vbNewLine
-        Return strReturn
+        Return vbTab & vbTab & "<input type='hidden' runat='server' id='" & strName & "' name='" & strName & "' value='" & ParameterType.ToString & "'>" & vbNewLine
     End Function
 
     Private Shared Function GetHTMLElementType(ElementType As String, Counter As Integer) As String
-        Dim strReturn As String
         Dim strName As String = "P" & Counter & "ElementType"
-        strReturn = vbTab & vbTab & "<input type='hidden' runat='server' id='" & strName & "' name='" & strName & "' value='" & ElementType & "'>" & vbNewLine
-        Return strReturn
+        Return vbTab & vbTab & "<input type='hidden' runat='server' id='" & strName & "' name='" & strName & "' value='" & ElementType & "'>" & vbNewLine
     End Function
     Private Shared Function GetRangeLabel(Type As String) As String
         Dim strRangeLabel As String = ""
@@ -857,21 +851,21 @@ Partial Public Class ReportParameters
                 sbOptionList.Append(""">" & vbNewLine)
             End If
         End If
-        Dim objDynamicParameter As ScheduleParameter = Nothing
+        Dim objScheduleParameter As ScheduleParameter = Nothing
         Dim blnFound As Boolean = False
         If ParameterDataSource = ParameterValueSource.ScheduledJob Then
-            For Each objDynamicParameter In RSParameterCollection
-                If objDynamicParameter.ParameterName = Parameter.Name Then
+            For Each objScheduleParameter In RSParameterCollection
+                If objScheduleParameter.ParameterName = Parameter.Name Then
 
                     blnFound = True
                     Exit For
                 End If
             Next
         Else
-            objDynamicParameter = Nothing
+            objScheduleParameter = Nothing
         End If
         If blnFound = False Then
-            objDynamicParameter = Nothing
+            objScheduleParameter = Nothing
         End If
         Dim objDataSet As DataSet
         Dim objDataRow As DataRow
@@ -883,13 +877,13 @@ Partial Public Class ReportParameters
             End If
             For Each objDataRow In objDataSet.Tables(0).Rows
                 blnIncludeItemInList = True
-                If objDynamicParameter IsNot Nothing Then
+                If objScheduleParameter IsNot Nothing Then
                     If ParameterDataSource = ParameterValueSource.ScheduledJob Then
                         Select Case ValueType
                             Case ValueType.Discrete
                                 If Parameter.EnableAllowMultipleValue Then
                                     Dim blnMatch As Boolean = False
-                                    If objDataRow.Item("ValueColumn").ToString = objDynamicParameter.ParameterValue Then
+                                    If objDataRow.Item("ValueColumn").ToString = objScheduleParameter.ParameterValue Then
                                         blnIncludeItemInList = False
                                         blnMatch = True
                                     End If
@@ -898,21 +892,21 @@ Partial Public Class ReportParameters
                                     End If
                                 Else
                                     sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
-                                    If objDataRow.Item("ValueColumn").ToString = objDynamicParameter.ParameterValue Then
-                                        strDefaultValue = objDynamicParameter.ParameterValue
+                                    If objDataRow.Item("ValueColumn").ToString = objScheduleParameter.ParameterValue Then
+                                        strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If
                                 End If
                             Case ValueType.BeginRange
                                 sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
-                                If objDataRow.Item("ValueColumn").ToString = objDynamicParameter.ParameterValue Then
-                                    strDefaultValue = objDynamicParameter.ParameterValue
+                                If objDataRow.Item("ValueColumn").ToString = objScheduleParameter.ParameterValue Then
+                                    strDefaultValue = objScheduleParameter.ParameterValue
                                     sbOptionList.Append("selected")
                                 End If
                             Case ValueType.EndRange
                                 sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
-                                If objDataRow.Item("ValueColumn").ToString = objDynamicParameter.ParameterValue Then
-                                    strDefaultValue = objDynamicParameter.ParameterValue
+                                If objDataRow.Item("ValueColumn").ToString = objScheduleParameter.ParameterValue Then
+                                    strDefaultValue = objScheduleParameter.ParameterValue
                                     sbOptionList.Append("selected")
                                 End If
                         End Select
@@ -935,7 +929,7 @@ Partial Public Class ReportParameters
             ' Standard Crystal Report Prompt
             For Each objParameterValueBase In Parameter.DefaultValues
                 blnIncludeItemInList = True
-                If objDynamicParameter IsNot Nothing Then
+                If objScheduleParameter IsNot Nothing Then
                     If ParameterDataSource = ParameterValueSource.ScheduledJob Then
                         Select Case ValueType
                             Case ValueType.Discrete
@@ -957,8 +951,8 @@ Partial Public Class ReportParameters
                                     sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                     If TypeOf (objParameterValueBase) Is ParameterDiscreteValue Then
                                         objParameterValueDiscrete = CType(objParameterValueBase, ParameterDiscreteValue)
-                                        If objParameterValueDiscrete.Value.ToString = objDynamicParameter.ParameterValue Then
-                                            strDefaultValue = objDynamicParameter.ParameterValue
+                                        If objParameterValueDiscrete.Value.ToString = objScheduleParameter.ParameterValue Then
+                                            strDefaultValue = objScheduleParameter.ParameterValue
                                             sbOptionList.Append("selected")
                                         End If
                                     End If
@@ -967,14 +961,14 @@ Partial Public Class ReportParameters
                                 sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                 If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                     Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                    If objParameterValueRange.StartValue.ToString = objDynamicParameter.ParameterValue Then
-                                        strDefaultValue = objDynamicParameter.ParameterValue
+                                    If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                        strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If
                                 ElseIf TypeOf (objParameterValueBase) Is ParameterDiscreteValue Then
                                     objParameterValueDiscrete = CType(objParameterValueBase, ParameterDiscreteValue)
-                                    If objParameterValueDiscrete.Value.ToString = objDynamicParameter.ParameterValue Then
-                                        strDefaultValue = objDynamicParameter.ParameterValue
+                                    If objParameterValueDiscrete.Value.ToString = objScheduleParameter.ParameterValue Then
+                                        strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If
                                 End If
@@ -982,14 +976,14 @@ Partial Public Class ReportParameters
                                 sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                 If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                     Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                    If objParameterValueRange.StartValue.ToString = objDynamicParameter.ParameterValue Then
-                                        strDefaultValue = objDynamicParameter.ParameterValue
+                                    If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                        strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If
                                 ElseIf TypeOf (objParameterValueBase) Is ParameterDiscreteValue Then
                                     objParameterValueDiscrete = CType(objParameterValueBase, ParameterDiscreteValue)
-                                    If objParameterValueDiscrete.Value.ToString = objDynamicParameter.ParameterValue Then
-                                        strDefaultValue = objDynamicParameter.ParameterValue
+                                    If objParameterValueDiscrete.Value.ToString = objScheduleParameter.ParameterValue Then
+                                        strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If
                                 End If
@@ -1073,18 +1067,18 @@ Partial Public Class ReportParameters
             sbOptionList.Append(Name)
             sbOptionList.Append(""" multiple size=""7"" ")
             sbOptionList.Append("ondblclick=""moveSelectedOptions(this.form['" & Name & "'],this.form['" & Name & "Available'],false)"">" & vbNewLine)
-            If objDynamicParameter IsNot Nothing AndAlso ParameterDataSource = ParameterValueSource.ScheduledJob Then
+            If objScheduleParameter IsNot Nothing AndAlso ParameterDataSource = ParameterValueSource.ScheduledJob Then
                 Dim blnFound2 As Boolean = False
-                Dim objDynamicParameterMultiple As ScheduleParameter = Nothing
-                For Each objDynamicParameterMultiple In RSParameterCollection
-                    If objDynamicParameterMultiple.ParameterName = Parameter.Name Then
+                Dim objScheduleParameterMultiple As ScheduleParameter = Nothing
+                For Each objScheduleParameterMultiple In RSParameterCollection
+                    If objScheduleParameterMultiple.ParameterName = Parameter.Name Then
                         blnFound2 = False
                         Select Case ValueType
                             Case ValueType.Discrete
                                 For Each objParameterValueBase In Parameter.DefaultValues
                                     If TypeOf (objParameterValueBase) Is ParameterDiscreteValue Then
                                         objParameterValueDiscrete = CType(objParameterValueBase, ParameterDiscreteValue)
-                                        If objParameterValueDiscrete.Value.ToString = objDynamicParameterMultiple.ParameterValue Then
+                                        If objParameterValueDiscrete.Value.ToString = objScheduleParameterMultiple.ParameterValue Then
                                             sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                             sbOptionList.Append(" value=""")
                                             sbOptionList.Append(objParameterValueDiscrete.Value.ToString)
@@ -1111,17 +1105,17 @@ Partial Public Class ReportParameters
                                 If blnFound2 = False AndAlso Parameter.EnableAllowEditingDefaultValue Then
                                     sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                     sbOptionList.Append(" value=""")
-                                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDynamicParameterMultiple.ParameterValue))
+                                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objScheduleParameterMultiple.ParameterValue))
                                     sbOptionList.Append(""">")
-                                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDynamicParameterMultiple.ParameterValue))
+                                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objScheduleParameterMultiple.ParameterValue))
                                     sbOptionList.Append("</option>" & vbNewLine)
                                 Else
                                     If blnFound2 = False Then
                                         sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                         sbOptionList.Append(" value=""")
-                                        sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDynamicParameterMultiple.ParameterValue))
+                                        sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objScheduleParameterMultiple.ParameterValue))
                                         sbOptionList.Append(""">")
-                                        sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDynamicParameterMultiple.ParameterValue))
+                                        sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objScheduleParameterMultiple.ParameterValue))
                                         sbOptionList.Append("</option>" & vbNewLine)
                                     End If
                                 End If
@@ -1132,8 +1126,8 @@ Partial Public Class ReportParameters
                                 For Each objParameterValueBase In Parameter.DefaultValues
                                     If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                         Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                        If objParameterValueRange.StartValue.ToString = objDynamicParameter.ParameterValue Then
-                                            strDefaultValue = objDynamicParameter.ParameterValue
+                                        If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                            strDefaultValue = objScheduleParameter.ParameterValue
                                             sbOptionList.Append("selected")
                                         End If
                                     End If
@@ -1170,8 +1164,8 @@ Partial Public Class ReportParameters
                                 For Each objParameterValueBase In Parameter.DefaultValues
                                     If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                         Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                        If objParameterValueRange.StartValue.ToString = objDynamicParameter.ParameterValue Then
-                                            strDefaultValue = objDynamicParameter.ParameterValue
+                                        If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                            strDefaultValue = objScheduleParameter.ParameterValue
                                             sbOptionList.Append("selected")
                                         End If
                                     End If
@@ -1222,14 +1216,14 @@ Partial Public Class ReportParameters
             If Parameter.EnableAllowMultipleValue = False Then
                 sbOptionList.Append(vbTab & vbTab & vbTab & "<input type=""text"" class=""ParameterInputElement"" style=""width: 200px"" id=""" & Name & """ name=""" & Name & """ ")
                 If ParameterDataSource = ParameterValueSource.ScheduledJob Then
-                    If objDynamicParameter IsNot Nothing Then
+                    If objScheduleParameter IsNot Nothing Then
                         Select Case ValueType
                             Case ValueType.Discrete
-                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objDynamicParameter.ParameterValue) & """ />" & vbNewLine)
+                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objScheduleParameter.ParameterValue) & """ />" & vbNewLine)
                             Case ValueType.BeginRange
-                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objDynamicParameter.ParameterValue) & """ />" & vbNewLine)
+                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objScheduleParameter.ParameterValue) & """ />" & vbNewLine)
                             Case ValueType.EndRange
-                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objDynamicParameter.ParameterValue) & """ />" & vbNewLine)
+                                sbOptionList.Append(" value=""" & System.Web.HttpUtility.HtmlEncode(objScheduleParameter.ParameterValue) & """ />" & vbNewLine)
                         End Select
                     End If
                 Else
@@ -1251,17 +1245,17 @@ Partial Public Class ReportParameters
                 sbOptionList.Append(vbTab & vbTab & "<td>" & vbNewLine)
                 sbOptionList.Append(vbTab & vbTab & vbTab & "<input type=""checkbox"" class=""ParameterInputElement"" value=""ON""")
                 If ParameterDataSource = ParameterValueSource.ScheduledJob Then
-                    If objDynamicParameter IsNot Nothing Then
+                    If objScheduleParameter IsNot Nothing Then
                         If ValueType = ValueType.BeginRange Then
-                            If CInt(objDynamicParameter.ParameterValue) Then
+                            If CInt(objScheduleParameter.ParameterValue) Then
                                 sbOptionList.Append(" checked ")
                             End If
                         ElseIf ValueType = ValueType.EndRange Then
-                            If CInt(objDynamicParameter.ParameterValue) Then
+                            If CInt(objScheduleParameter.ParameterValue) Then
                                 sbOptionList.Append(" checked ")
                             End If
                         Else
-                            If CInt(objDynamicParameter.ParameterValue) Then
+                            If CInt(objScheduleParameter.ParameterValue) Then
                                 sbOptionList.Append(" checked ")
                             End If
                         End If
@@ -1286,18 +1280,18 @@ Partial Public Class ReportParameters
             sbOptionList.Append(vbTab & vbTab & "<td align='right'>" & vbNewLine)
             sbOptionList.Append(vbTab & vbTab & vbTab & "<input type='checkbox' class='ParameterInputElement' value='ON' ")
             If ParameterDataSource = ParameterValueSource.ScheduledJob Then
-                For Each objDynamicParameter In RSParameterCollection
-                    If objDynamicParameter.ParameterName = Parameter.Name Then
+                For Each objScheduleParameter In RSParameterCollection
+                    If objScheduleParameter.ParameterName = Parameter.Name Then
                         If ValueType = ValueType.BeginRange Then
-                            If objDynamicParameter.ParameterValue = "SPNull" Then
+                            If objScheduleParameter.ParameterValue = "SPNull" Then
                                 sbOptionList.Append(" checked ")
                             End If
                         ElseIf ValueType = ValueType.EndRange Then
-                            If objDynamicParameter.ParameterValue = "SPNull" Then
+                            If objScheduleParameter.ParameterValue = "SPNull" Then
                                 sbOptionList.Append(" checked ")
                             End If
                         Else
-                            If objDynamicParameter.ParameterValue = "SPNull" Then
+                            If objScheduleParameter.ParameterValue = "SPNull" Then
                                 sbOptionList.Append(" checked ")
                             End If
                         End If

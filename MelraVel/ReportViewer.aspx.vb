@@ -10,7 +10,7 @@ Public Class ReportViewer
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim docId As String = ""
         If Not Request.QueryString("DocID") Is Nothing Then
-            docId = Request.QueryString("DocID").ToString()
+            docId = Request.QueryString("DocID")
         End If
         Dim rptFilePath As String = ""
         rptFilePath = Document.GetDocumentByID(CInt(docId)).FilePath

@@ -38,7 +38,7 @@ Partial Public Class ScheduleFailedJobs
     ''' Both return buttons share this handler and go back to the scheduled reports list with the
     ''' same settings.
     ''' </summary>
-    Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
+    Private Sub btnReturn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
         Dim sQueryString As String = BuildQuerystring()
 
 
@@ -56,8 +56,7 @@ Partial Public Class ScheduleFailedJobs
         ' Response.Redirect ends the response, so the "1" branch never reaches the redirect below.
         Select Case ddlViews.SelectedValue
             Case "1"
-                Dim sNewLocation As String = "ScheduleJobQueue.aspx?" & sQuerystring
-                Response.Redirect(sNewLocation)
+                Response.Redirect("ScheduleJobQueue.aspx?" & sQuerystring)
             ' Value "2" has no statements and drops out of the Select to the redirect below; any
             ' other value leaves the user on this page.
             Case "2"
@@ -66,8 +65,7 @@ Partial Public Class ScheduleFailedJobs
         End Select
 
         'only the last jobs run view worls from this page
-        Dim sNewLocation1 As String = "ScheduleLastJobsRun.aspx?" & sQuerystring
-        Response.Redirect(sNewLocation1)
+        Response.Redirect("ScheduleLastJobsRun.aspx?" & sQuerystring)
     End Sub
 
     ''' <summary>

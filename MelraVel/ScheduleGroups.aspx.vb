@@ -181,7 +181,7 @@ Public Class ScheduleGroups
                 ' Missing files are skipped silently, so the mail is still sent with whatever
                 ' attachments remain.
                 If fi.Exists Then
-                    Dim attachment As Attachment = New Attachment(fi.FullName.ToString())
+                    Dim attachment As Attachment = New Attachment(fi.FullName)
                     message.Attachments.Add(attachment)
                 End If
             Next

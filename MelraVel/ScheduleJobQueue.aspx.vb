@@ -14,7 +14,7 @@ Public Class ScheduleJobQueue
 
     End Sub
 
-    Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles btnReturnBottom.Click, btnReturnTop.Click
+    Private Sub btnReturn_Click(sender As Object, e As EventArgs) Handles btnReturnBottom.Click, btnReturnTop.Click
         Response.Redirect("ScheduledReports.aspx")
     End Sub
 

@@ -38,7 +38,7 @@ Partial Public Class ScheduleLastJobsRun
     ''' Handles both return buttons, sending the user back to the scheduled reports list with the
     ''' carried settings.
     ''' </summary>
-    Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
+    Private Sub btnReturn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
         Dim sQueryString As String = BuildQuerystring()
 
 
@@ -58,8 +58,7 @@ Partial Public Class ScheduleLastJobsRun
         ' jobs redirect.
         Select Case ddlViews.SelectedValue
             Case "1"
-                Dim sNewLocation As String = "ScheduleJobQueue.aspx?" & sQuerystring
-                Response.Redirect(sNewLocation)
+                Response.Redirect("ScheduleJobQueue.aspx?" & sQuerystring)
             ' An empty "2" case leaves the Select and reaches the failed jobs redirect; any other
             ' value stays on this page.
             Case "2"
@@ -67,8 +66,7 @@ Partial Public Class ScheduleLastJobsRun
                 Exit Sub
         End Select
         'only FailedJobs can be got to from this page
-        Dim sNewLocation1 As String = "ScheduleFailedJobs.aspx?" & sQuerystring
-        Response.Redirect(sNewLocation1)
+        Response.Redirect("ScheduleFailedJobs.aspx?" & sQuerystring)
     End Sub
 
     ''' <summary>

@@ -25,7 +25,7 @@ Public Class ScheduleLog
         ASPxGridView1.DataBind() 'Required due to DB changes not effecting data source
     End Sub
 
-    Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
+    Private Sub btnReturn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReturnTop.Click, btnReturnBottom.Click
         Dim NodeValue As String = ""
         If NodeValue.Length > 0 Then
             Response.Redirect("ScheduledReports.aspx?" & NodeValue)
@@ -39,14 +39,11 @@ Public Class ScheduleLog
         Dim NodeValue As String = ""
         Select Case ddlViews.SelectedValue
             Case "1"   'Job Queue
-                Dim pageUrl As String = "ScheduleJobQueue.aspx?" & NodeValue
-                Response.Redirect(pageUrl)
+                Response.Redirect("ScheduleJobQueue.aspx?" & NodeValue)
             Case "2"  'Failed jobs
-                Dim pageUrl As String = "ScheduleFailedJobs.aspx?" & NodeValue
-                Response.Redirect(pageUrl)
+                Response.Redirect("ScheduleFailedJobs.aspx?" & NodeValue)
             Case "3"  'Last Job Run
-                Dim pageUrl As String = "ScheduleLastJobsRun.aspx?" & NodeValue
-                Response.Redirect(pageUrl)
+                Response.Redirect("ScheduleLastJobsRun.aspx?" & NodeValue)
         End Select
     End Sub
 

@@ -24,7 +24,7 @@ Partial Public Class ScheduledFile
         Dim FolderID As Integer = CInt(Request.QueryString("FolderID"))
         Dim ReportName As String = Request.QueryString("Rpt")
         Dim FileType As String = Request.QueryString("FileType")
-        Dim ReportID As Integer = CInt(Request.QueryString("JobID"))
+        Dim JobID As Integer = CInt(Request.QueryString("JobID"))
 
         If ReportName Is Nothing OrElse ReportName.Length = 0 Then
             FileType = "ReportNotPassed"
@@ -36,7 +36,7 @@ Partial Public Class ScheduledFile
         End If
 
         Dim CurrentUser As BLL.User = CType(Session("RSUser"), BLL.User)
-        If Not CurrentUser.IsSuperUser AndAlso Not BLL.DocumentFolder.IsAuthorizedFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserFolderSecurity.IsUserAuthorizedToFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserDocumentSecurity.IsUserAuthorizedToDocument(BLL.ScheduleJob.GetScheduleJobByID(ReportID).ReportID, CurrentUser.ID) Then
+        If Not CurrentUser.IsSuperUser AndAlso Not BLL.DocumentFolder.IsAuthorizedFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserFolderSecurity.IsUserAuthorizedToFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserDocumentSecurity.IsUserAuthorizedToDocument(BLL.ScheduleJob.GetScheduleJobByID(JobID).ReportID, CurrentUser.ID) Then
             Response.Redirect("ApplicationError.aspx?Error=008&Page=ScheduledFile.aspx?Folder=" & FolderID)
             Response.End()
         End If

@@ -118,8 +118,7 @@ Partial Public Class ScheduledReports
                     Case 11
                         outputExt = "xml"
                 End Select
-                Dim newGUID As Guid = Guid.NewGuid
-                Dim guidString As String = newGUID.ToString
+                Dim guidString As String = Guid.NewGuid.ToString
                 FenreNix.ScheduleHistory.InsertScheduleHistoryQueue(guidString, jobId, outputExt,
                                                            "QueuedOnDemand", Now)
                 FenreNix.ScheduleLog.InsertScheduleLog(jobId, guidString, "Queued On Demand", "Job added to queue")

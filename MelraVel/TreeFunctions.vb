@@ -479,7 +479,7 @@ Public Class TreeFunctions
         End If
 
         For Each rt As DataRow In dtReportList.Rows
-            Dim Description As String = rt("DocumentImageURL").ToString
+            Dim DocumentImageURL As String = rt("DocumentImageURL").ToString
             Dim nodeValue As String = "D" & rt("ReportID").ToString
             Dim nodeTitle As String = rt("Title").ToString
             Dim IsActive As Boolean = rt("Active")
@@ -492,7 +492,7 @@ Public Class TreeFunctions
                 If IsActive = True Then
                     objChildNode = New RadTreeNode(nodeTitle, nodeValue)
                     objChildNode.ToolTip = rt("Description").ToString
-                    objChildNode.ImageUrl = Description
+                    objChildNode.ImageUrl = DocumentImageURL
                     objChildNode.Category = "Document"
                     objChildNode.ExpandMode = TreeNodeExpandMode.ServerSide
                     objChildNode.Checked = ItemChecked
@@ -508,7 +508,7 @@ Public Class TreeFunctions
                     If u.IsAdministrator = True OrElse u.IsSuperUser = True Then
                         objChildNode = New RadTreeNode(nodeTitle, nodeValue)
                         objChildNode.ToolTip = rt("Description").ToString
-                        objChildNode.ImageUrl = Description
+                        objChildNode.ImageUrl = DocumentImageURL
                         objChildNode.Category = "Document"
                         objChildNode.ExpandMode = TreeNodeExpandMode.ServerSide
                         objChildNode.Checked = ItemChecked
@@ -524,7 +524,7 @@ Public Class TreeFunctions
                 Else 'Not a valid user?
                     objChildNode = New RadTreeNode(nodeTitle, nodeValue)
                     objChildNode.ToolTip = rt("Description").ToString
-                    objChildNode.ImageUrl = Description
+                    objChildNode.ImageUrl = DocumentImageURL
                     objChildNode.Category = "Document"
                     objChildNode.ExpandMode = TreeNodeExpandMode.ServerSide
                     objChildNode.Checked = ItemChecked

@@ -33,12 +33,12 @@ Public Class Users
     End Sub
 
     Private Sub gridUsers_CustomButtonCallback(sender As Object, e As ASPxGridViewCustomButtonCallbackEventArgs) Handles gridUsers.CustomButtonCallback
-        Dim userID As String = CType(CType(sender, ASPxGridView).GetRowValues(e.VisibleIndex, "ID"), Object).ToString
+        Dim userID As String = CType(sender, ASPxGridView).GetRowValues(e.VisibleIndex, "ID").ToString
         If e.ButtonID = "btnEditUser" Then
-            Session.Add("editUserID", userID.ToString)
+            Session.Add("editUserID", userID)
             ASPxWebControl.RedirectOnCallback("EditUser.aspx")
         ElseIf e.ButtonID = "btnCopy" Then
-            Session.Add("copyUserID", userID.ToString)
+            Session.Add("copyUserID", userID)
             ASPxWebControl.RedirectOnCallback("EditUser.aspx?Mode=Copy")
 
         End If

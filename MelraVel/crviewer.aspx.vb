@@ -185,7 +185,7 @@ Public Class CRViewer
             Dim strFilePath As String = doc.FilePath
             Dim strFileName As String = doc.FileName
             Dim strFolder As String = doc.Folder.FolderName
-            Dim strDocumentId As Integer = doc.ID
+            Dim documentID As Integer = doc.ID
 
             Me.ASPxlblReportTitle.Text = "Report: " & doc.Title
 
@@ -305,7 +305,7 @@ Public Class CRViewer
 
             'set user and report options
             If reportViewer = "CRWebViewer" Then
-                SetReportViewerOptions(objRSUser.ID, strDocumentId)
+                SetReportViewerOptions(objRSUser.ID, documentID)
             End If
 
             Dim objReportRowSecurity As New ReportRowSecurity(_CrystalReport.Database.Tables, strFolder, objRSUser.ID, _CrystalReport.RecordSelectionFormula, objRSUser.UserLogin)
@@ -594,15 +594,12 @@ Public Class CRViewer
         End Try
         strCRStorageLocation = strCRStorageLocation.Substring(strCRStorageLocation.IndexOf("rstmp"))
         'now redirect to it
-        Dim httpCurrent As System.Web.HttpContext = System.Web.HttpContext.Current
-        httpCurrent.Response.Redirect("Data\ScheduledOutput\" & strCRStorageLocation, True)
+        System.Web.HttpContext.Current.Response.Redirect("Data\ScheduledOutput\" & strCRStorageLocation, True)
     End Sub
     Private Function GetDestinationFileName(ByVal documentTitle As String, ByVal fileType As String) As String
-        Dim datNow As DateTime
         Dim strNow As String
 
-        datNow = DateTime.Now
-        strNow = datNow.ToString("yyyy_MM_dd HHmmssff")
+        strNow = DateTime.Now.ToString("yyyy_MM_dd HHmmssff")
         If documentTitle.Length > 50 Then documentTitle = documentTitle.Remove(0, 49)
         documentTitle = documentTitle & "_" & strNow
 

@@ -17,7 +17,7 @@ Public Class CommonWeb
 
     ''' <summary>
     ''' Member order lines up with the numeric output type codes used below (1 = CrystalReport ...
-    ''' 10 = EditableRTF). The selects use literal numbers, not this enum.
+    ''' 10 = EditableRTF). The selects below compare those codes with these members.
     ''' </summary>
     Private Enum ExportType
         Undefined
@@ -211,25 +211,25 @@ Public Class CommonWeb
                     ' An outType outside 1 to 10 exports nothing, so the copy below finds no file
                     ' and the Catch logs it.
                     Select Case CInt(outType)
-                        Case 1
+                        Case ExportType.CrystalReport
                             crystalReport.ExportToDisk(ExportFormatType.CrystalReport, reportOutputLocal)
-                        Case 2
+                        Case ExportType.PDF
                             crystalReport.ExportToDisk(ExportFormatType.PortableDocFormat, reportOutputLocal)
-                        Case 3
+                        Case ExportType.Excel
                             crystalReport.ExportToDisk(ExportFormatType.Excel, reportOutputLocal)
-                        Case 4
+                        Case ExportType.CSV
                             crystalReport.ExportToDisk(ExportFormatType.CharacterSeparatedValues, reportOutputLocal)
-                        Case 5
+                        Case ExportType.Text
                             crystalReport.ExportToDisk(ExportFormatType.Text, reportOutputLocal)
-                        Case 7
+                        Case ExportType.TabSeparated
                             crystalReport.ExportToDisk(ExportFormatType.TabSeperatedText, reportOutputLocal)
-                        Case 6
+                        Case ExportType.Word
                             crystalReport.ExportToDisk(ExportFormatType.WordForWindows, reportOutputLocal)
-                        Case 9
+                        Case ExportType.ExcelData
                             crystalReport.ExportToDisk(ExportFormatType.ExcelRecord, reportOutputLocal)
-                        Case 8
+                        Case ExportType.RichText
                             crystalReport.ExportToDisk(ExportFormatType.RichText, reportOutputLocal)
-                        Case 10
+                        Case ExportType.EditableRTF
                             crystalReport.ExportToDisk(ExportFormatType.EditableRTF, reportOutputLocal)
                     End Select
 
@@ -276,25 +276,25 @@ Public Class CommonWeb
                     outputFileName = ConfigurationManager.AppSettings("BasePath") + "\Data\ScheduledOutput\" + outputFileName
 
                     Select Case CInt(outputType)
-                        Case 1
+                        Case ExportType.CrystalReport
                             crystalReport.ExportToDisk(ExportFormatType.CrystalReport, outputFileName)
-                        Case 2
+                        Case ExportType.PDF
                             crystalReport.ExportToDisk(ExportFormatType.PortableDocFormat, outputFileName)
-                        Case 3
+                        Case ExportType.Excel
                             crystalReport.ExportToDisk(ExportFormatType.Excel, outputFileName)
-                        Case 4
+                        Case ExportType.CSV
                             crystalReport.ExportToDisk(ExportFormatType.CharacterSeparatedValues, outputFileName)
-                        Case 5
+                        Case ExportType.Text
                             crystalReport.ExportToDisk(ExportFormatType.Text, outputFileName)
-                        Case 7
+                        Case ExportType.TabSeparated
                             crystalReport.ExportToDisk(ExportFormatType.TabSeperatedText, outputFileName)
-                        Case 6
+                        Case ExportType.Word
                             crystalReport.ExportToDisk(ExportFormatType.WordForWindows, outputFileName)
-                        Case 9
+                        Case ExportType.ExcelData
                             crystalReport.ExportToDisk(ExportFormatType.ExcelRecord, outputFileName)
-                        Case 8
+                        Case ExportType.RichText
                             crystalReport.ExportToDisk(ExportFormatType.RichText, outputFileName)
-                        Case 10
+                        Case ExportType.EditableRTF
                             crystalReport.ExportToDisk(ExportFormatType.EditableRTF, outputFileName)
                     End Select
 
@@ -468,25 +468,25 @@ Public Class CommonWeb
         ' Codes match the export formats in CheckSendTo. Codes 5 and 7 both give .txt, and 6, 8
         ' and 10 all give .rtf. Unknown codes get no extension.
         Select Case outputType
-            Case 1
+            Case ExportType.CrystalReport
                 outputFileName = outputFileName + ".rpt"
-            Case 2
+            Case ExportType.PDF
                 outputFileName = outputFileName + ".pdf"
-            Case 3
+            Case ExportType.Excel
                 outputFileName = outputFileName + ".xls"
-            Case 4
+            Case ExportType.CSV
                 outputFileName = outputFileName + ".csv"
-            Case 5
+            Case ExportType.Text
                 outputFileName = outputFileName + ".txt"
-            Case 7
+            Case ExportType.TabSeparated
                 outputFileName = outputFileName + ".txt"
-            Case 6
+            Case ExportType.Word
                 outputFileName = outputFileName + ".rtf"
-            Case 9
+            Case ExportType.ExcelData
                 outputFileName = outputFileName + ".xlsx"
-            Case 8
+            Case ExportType.RichText
                 outputFileName = outputFileName + ".rtf"
-            Case 10
+            Case ExportType.EditableRTF
                 outputFileName = outputFileName + ".rtf"
         End Select
 
