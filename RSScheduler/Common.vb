@@ -520,10 +520,10 @@ Public Class Common
       Return aValue.Trim
 
     Catch ex As Exception
-      Dim myComment As New RSLog
-      myComment.WriteEntry("RSCommon.ReadDorvenoConfig", "Exception", ex.Message)
-      myComment.WriteEntry("RSCommon.ReadDorvenoConfig", "StackTrace", ex.StackTrace)
-      myComment.Close()
+      Dim aLog As New RSLog
+      aLog.WriteEntry("RSCommon.ReadDorvenoConfig", "Exception", ex.Message)
+      aLog.WriteEntry("RSCommon.ReadDorvenoConfig", "StackTrace", ex.StackTrace)
+      aLog.Close()
       Return ""
     End Try
   End Function
@@ -539,7 +539,6 @@ Public Class Common
     ' Does nothing when ScheduleErrorEmail is blank. That includes a config file that could not be
     ' read, because ReadDorvenoConfig then returns "".
     Dim sendTo As String = Dorveno.Scheduler.Common.ReadDorvenoConfig("ScheduleErrorEmail", "")
-    Dim eBody As String = ""
     Dim aLog As RSLog
 
     If sendTo.Trim.Length = 0 Then
@@ -584,8 +583,7 @@ Public Class Common
 
       message.Subject = " Failed Run for " & myJob.JobDescription & " (ID: " & myJob.ID & ")"
 
-      eBody = "Job " & myJob.JobDescription & " has failed for the following reason:<br /><br />" & jobMessage
-      message.Body = eBody
+      message.Body = "Job " & myJob.JobDescription & " has failed for the following reason:<br /><br />" & jobMessage
       message.IsBodyHtml = True
       ' Encoding.Default on .NET Framework is the system ANSI code page.
       message.BodyEncoding = System.Text.Encoding.Default
@@ -705,7 +703,6 @@ Public Class Common
 
           If bCurrentParameter = True Then
             If aParameter.HasCurrentValue Then
-              Dim currentValues As CrystalDecisions.Shared.ParameterValues = aParameter.CurrentValues
               Select Case aParameter.DiscreteOrRangeKind
                 Case CrystalDecisions.Shared.DiscreteOrRangeKind.DiscreteValue
                   ' Discrete values are joined with commas: values 5 and 7 give "5,7,". Range
@@ -808,16 +805,16 @@ Public Class Common
         ' The config file value is the default, and a missing entry means one at a time. The job
         ' option EmailOneAtATime overrides it only when it is exactly "yes" or "no"; any other
         ' value keeps the config setting.
-        Dim emailconfig As Boolean = IsSendEmailOneAtATimeOn()
+        Dim sendOneAtATime As Boolean = IsSendEmailOneAtATimeOn()
 
         Select Case Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(MyJob.ID, "EmailOneAtATime")
           Case "yes"
-            emailconfig = True
+            sendOneAtATime = True
           Case "no"
-            emailconfig = False
+            sendOneAtATime = False
         End Select
 
-        If emailconfig Then
+        If sendOneAtATime Then
 
           If MyJob.UseRoleForEmail Then
 
@@ -964,13 +961,13 @@ Public Class Common
 
           ' In one-at-a-time mode, the SendMailTo addresses are also mailed separately, after any
           ' role recipients.
-          Dim keys As String() = Nothing
+          Dim addresses As String() = Nothing
 
           If String.IsNullOrWhiteSpace(MyJob.SendMailTo) = False Then
-            keys = MyJob.SendMailTo.Split(CChar(";"))
+            addresses = MyJob.SendMailTo.Split(CChar(";"))
           End If
-          If keys IsNot Nothing Then
-            For Each SendTo As String In keys
+          If addresses IsNot Nothing Then
+            For Each SendTo As String In addresses
               ' Skips entries with one or fewer non-space characters, such as those left by a
               ' trailing ';'.
               If SendTo.Trim.Length > 1 Then
@@ -1193,7 +1190,7 @@ Public Class Common
   Public Shared Function IsJobRunningOrDuplicate(ByVal jobID As Integer) As Boolean
     ' Returns True if any running history for the job is not a queued OnDemand entry. The loop
     ' does not stop at the first match, so every such history is logged when tracing is on.
-    Dim msg As Boolean = False
+    Dim duplicateFound As Boolean = False
     Dim aHistoryList As List(Of Global.FenreNix.ScheduleHistory)
 
     aHistoryList = Global.FenreNix.ScheduleHistory.GetRunningJobsByJobID(jobID)
@@ -1210,12 +1207,12 @@ Public Class Common
           aLog.Close()
         End If
 
-        msg = True
+        duplicateFound = True
 
       End If
     Next
 
-    Return msg
+    Return duplicateFound
 
   End Function
 

@@ -104,9 +104,7 @@ Public Class CrystalReportExport
     ''' </summary>
     Public ReadOnly Property ExportExecutionTime() As String
         Get
-            Dim tsRunTime As New TimeSpan
-            tsRunTime = Me.ExportEndTime.Subtract(Me.ExportStartTime)
-            Return tsRunTime.ToString
+            Return Me.ExportEndTime.Subtract(Me.ExportStartTime).ToString
         End Get
     End Property
 
@@ -249,7 +247,7 @@ Public Class CrystalReportExport
     Public Sub DoExport()
         Me.m_ExportStartTime = DateTime.Now
 
-        Dim CrystalFileOpenError As Boolean = False
+        Dim errorOccurred As Boolean = False
         Dim ReportDocument As ReportDocument = Nothing
 
         Try
@@ -282,10 +280,10 @@ Public Class CrystalReportExport
                 LogExceptions(ex, "Could not open Crystal Report File for job " & Me.m_ScheduledJob.JobDescription & " (Job ID " & CStr(Me.m_JobId) & ")")
                 ' This flag also stops every later step. Nothing below the load runs when the file
                 ' cannot be opened.
-                CrystalFileOpenError = True
+                errorOccurred = True
             End Try
 
-            If Not CrystalFileOpenError Then
+            If Not errorOccurred Then
                 Dim oCrystalReportLogin As New CrystalReportLogin
                 ' Database logon for the main report and subreports must happen before any formula
                 ' or parameter work that reads records.
@@ -453,8 +451,8 @@ Public Class CrystalReportExport
                         LogExceptions(ex, "Could not determine if the report has records for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         Me.m_WasExported = False
                         ' A failure here also stops the export step, because the export is gated
-                        ' on CrystalFileOpenError.
-                        CrystalFileOpenError = True
+                        ' on errorOccurred.
+                        errorOccurred = True
                     End Try
                 End If
 
@@ -487,13 +485,13 @@ Public Class CrystalReportExport
                     Catch ex As Exception
                         LogExceptions(ex, "Could not determine if the Alert Report had records for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         Me.m_WasExported = False
-                        CrystalFileOpenError = True
+                        errorOccurred = True
                     End Try
                 End If
 
                 ' GetDestinationFileName has to run after the parameter values are applied,
                 ' because [ParameterN] tokens read the report's current values.
-                If Not CrystalFileOpenError AndAlso (bSaveOutput <> False) Then
+                If Not errorOccurred AndAlso (bSaveOutput <> False) Then
                     Me.m_DestinationFileName = Me.GetDestinationFileName(ReportDocument)
 
                     If IsTraceLogOn() Then
@@ -561,7 +559,7 @@ Public Class CrystalReportExport
                         Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error exporting the report for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         LogExceptions(ex, "Error exporting the report for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
                         Me.m_WasExported = False
-                        CrystalFileOpenError = True
+                        errorOccurred = True
                     End Try
 
                     If IsTraceLogOn() Then
@@ -697,7 +695,7 @@ Public Class CrystalReportExport
                         Catch ex As Exception
                             Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to output folder")
                             LogExceptions(ex, "Error writing the document to the unmanaged folder (" & Me.m_UnmanagedOutputFileName & ") for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
-                            CrystalFileOpenError = True
+                            errorOccurred = True
                         End Try
                     End If
 
@@ -848,7 +846,7 @@ Public Class CrystalReportExport
                             ' This was a permission issue with the folder it was trying to copy the .xls to.
                             Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error writing file to FTP server")
                             LogExceptions(ex, "Could not FTP the report to the remote location for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
-                            CrystalFileOpenError = True
+                            errorOccurred = True
                         End Try
                     End If
 
@@ -902,7 +900,7 @@ Public Class CrystalReportExport
                             Catch ex As Exception
                                 Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer")
                                 LogExceptions(ex, "Could not print the report to the defined printer using the Crystal Reports Engine for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
-                                CrystalFileOpenError = True
+                                errorOccurred = True
                             End Try
                         Else
                             Try
@@ -927,7 +925,7 @@ Public Class CrystalReportExport
                             Catch ex As Exception
                                 Global.FenreNix.ScheduleLog.InsertScheduleLog(Me.m_JobId, Me.m_ScheduledJob.HistoryID, "Error", "Error printing to the defined printer using Adobe Reader")
                                 LogExceptions(ex, "Could not print the report to the defined printer using Adobe Reader for job " & Me.m_ScheduledJob.JobDescription & " (ID " & CStr(Me.m_JobId) & ")")
-                                CrystalFileOpenError = True
+                                errorOccurred = True
                             End Try
                         End If
                     End If
@@ -1133,7 +1131,7 @@ Public Class CrystalReportExport
                                         dateToken = dateToken.TrimEnd("]")
                                         dateToken = CrystalReportParameter.CalculateDateToken(dateToken)
 
-                                        Dim drValue() As String = dateToken.Split(";")
+                                        Dim dateTokenParts() As String = dateToken.Split(";")
 
                                         ' Odd and even date parameters split a two-part token
                                         ' between them. If "[X]" expands to "a;b", the 1st, 3rd,
@@ -1142,12 +1140,12 @@ Public Class CrystalReportExport
                                         ' parameters, in report order. Past the tenth, no Case
                                         ' matches and the bracketed token is passed through
                                         ' unchanged.
-                                        If (drValue.Length > 1) Then
+                                        If (dateTokenParts.Length > 1) Then
                                             Select Case CurrentParamCount
                                                 Case 1, 3, 5, 7, 9
-                                                    ParamValue = drValue(0)
+                                                    ParamValue = dateTokenParts(0)
                                                 Case 2, 4, 6, 8, 10
-                                                    ParamValue = drValue(1)
+                                                    ParamValue = dateTokenParts(1)
                                             End Select
                                         Else
                                             ParamValue = dateToken
@@ -1349,7 +1347,6 @@ Public Class CrystalReportExport
         ' parameters too. Discrete values are joined with commas, so values 10 and 20 give
         ' "10,20". Range parameters substitute an empty string.
         If (FileNameTemplate.Contains("[Parameter")) Then
-            Dim PType As DiscreteOrRangeKind
             Dim Parameter As ParameterFieldDefinition
             Dim bUpdateValues As Boolean
             Dim paramList As String = ""
@@ -1372,10 +1369,7 @@ Public Class CrystalReportExport
                         ' A parameter without a current value leaves its token in the name as
                         ' written.
                         If Parameter.HasCurrentValue Then
-                            Dim CurrentValue As ParameterValues
-                            CurrentValue = Parameter.CurrentValues
-                            PType = Parameter.DiscreteOrRangeKind
-                            Select Case PType
+                            Select Case Parameter.DiscreteOrRangeKind
                                 Case DiscreteOrRangeKind.DiscreteValue
                                     For Each newValue As ParameterValue In Parameter.CurrentValues
                                         paramList += DirectCast(newValue, ParameterDiscreteValue).Value.ToString + ","
@@ -1515,29 +1509,29 @@ Public Class CrystalReportExport
         ' OutputTypeID 1 to 12 map to the enum members of the same value. Anything else becomes
         ' Undefined.
         Select Case Me.m_OutputTypeId
-            Case 1
+            Case ExportType.CrystalReport
                 Me.m_ExportType = ExportType.CrystalReport     '.rpt
-            Case 2
+            Case ExportType.PDF
                 Me.m_ExportType = ExportType.PDF               '.pdf
-            Case 3
+            Case ExportType.Excel
                 Me.m_ExportType = ExportType.Excel             '.rec
-            Case 4
+            Case ExportType.CSV
                 Me.m_ExportType = ExportType.CSV               '.csv
-            Case 5
+            Case ExportType.Text
                 Me.m_ExportType = ExportType.Text              '.txt
-            Case 6
+            Case ExportType.Word
                 Me.m_ExportType = ExportType.Word              '.rtf
-            Case 7
+            Case ExportType.TabSeparated
                 Me.m_ExportType = ExportType.TabSeparated      '.txt
-            Case 8
+            Case ExportType.RichText
                 Me.m_ExportType = ExportType.RichText          '.rtf
-            Case 9
+            Case ExportType.ExcelData
                 Me.m_ExportType = ExportType.ExcelData         '.xlsx
-            Case 10
+            Case ExportType.EditableRTF
                 Me.m_ExportType = ExportType.EditableRTF       '.rtf
-            Case 11
+            Case ExportType.XML
                 Me.m_ExportType = ExportType.XML               '.xml
-            Case 12
+            Case ExportType.ExcelDataXLS
                 Me.m_ExportType = ExportType.ExcelDataXLS      '.xls
             Case Else
                 Me.m_ExportType = ExportType.Undefined
@@ -1586,19 +1580,13 @@ Public Class CrystalReportExport
             Next
         Next
 
-        Dim selectionCriteria As String
-
         ' If no table has the column, columnSelectionComparison stays empty and the formula ends
         ' with the operator.
-        selectionCriteria = Me.m_ScheduledJob.AlertTableColumn & " " & Me._AlertDetail.AlertOperator & " " & columnSelectionComparison
-
-        Return selectionCriteria
+        Return Me.m_ScheduledJob.AlertTableColumn & " " & Me._AlertDetail.AlertOperator & " " & columnSelectionComparison
     End Function
 
     Private Sub CSVExport(ByVal destinationFileName As String, ByVal myReport As ReportDocument)
-        Dim scheduleOptions As New ListDictionary
-
-        scheduleOptions = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
+        Dim scheduleOptions As ListDictionary = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
 
         Dim expOpts As New ExportOptions
         expOpts.ExportDestinationType = ExportDestinationType.DiskFile
@@ -1666,8 +1654,7 @@ Public Class CrystalReportExport
     End Sub
 
     Private Sub ExcelDataExport(ByVal destinationFileName As String, ByVal myReport As ReportDocument)
-        Dim scheduleOptions As New ListDictionary
-        scheduleOptions = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
+        Dim scheduleOptions As ListDictionary = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
         Dim expOpts As New ExportOptions
         expOpts.ExportDestinationType = ExportDestinationType.DiskFile
 
@@ -1787,8 +1774,7 @@ Public Class CrystalReportExport
     End Sub
 
     Private Sub PDFExport(ByVal destinationFileName As String, ByVal myReport As ReportDocument)
-        Dim scheduleOptions As New ListDictionary
-        scheduleOptions = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
+        Dim scheduleOptions As ListDictionary = Global.FenreNix.ScheduleOption.GetOptionsDictionaryByJobID(Me.m_JobId)
 
         Dim expOpts As New ExportOptions
         expOpts.ExportDestinationType = ExportDestinationType.DiskFile

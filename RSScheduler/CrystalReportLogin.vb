@@ -145,7 +145,7 @@ Public Class CrystalReportLogin
                     If newServerName.Trim.Length > 0 Then CRLogOnInfo.ConnectionInfo.ServerName = newServerName
                     If newDatabaseName.Trim.Length > 0 Then CRLogOnInfo.ConnectionInfo.DatabaseName = newDatabaseName
                 End If
-                CRLogOnInfo.ConnectionInfo.UserID = userID.ToString
+                CRLogOnInfo.ConnectionInfo.UserID = userID
                 ' Stored passwords are decrypted only while the encryption option is on. The
                 ' alternate password below follows the same rule.
                 If IsEncryptPasswordsOn() Then

@@ -114,9 +114,9 @@ Public Class CrystalReportParameter
 
         Select Case dateToken
             Case "CurrentDate"
-                sDate = CDate(Date.Now).ToShortDateString
+                sDate = Date.Now.ToShortDateString
             Case "CurrentDateTime"
-                sDate = CDate(Date.Now).ToShortDateString + " " + CDate(Date.Now).ToShortTimeString
+                sDate = Date.Now.ToShortDateString + " " + Date.Now.ToShortTimeString
             Case "FirstDayOfTheWeek"
                 Dim oDate As Date = Date.Today
                 ' Sunday is 0 in DayOfWeek, so weeks run Sunday to Saturday. On a Wednesday (3),
@@ -129,8 +129,8 @@ Public Class CrystalReportParameter
                 ' On a Wednesday: 3 - 6 = -3, negated to 3, so adding 3 days gives Saturday.
                 Dim daysDiff As Integer = oDate.DayOfWeek - 6
                 daysDiff = daysDiff * (-1)
-                Dim StartOfWeek As Date = oDate.AddDays(daysDiff)
-                sDate = StartOfWeek.ToShortDateString
+                Dim EndOfWeek As Date = oDate.AddDays(daysDiff)
+                sDate = EndOfWeek.ToShortDateString
             Case "LastWeek"
                 Dim StartOfLastWeek As Date
                 Dim EndOfLastWeek As Date

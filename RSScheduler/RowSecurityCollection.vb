@@ -11,10 +11,8 @@ Public Class RowSecurityCollection
 
   Public ReadOnly Property RowSecurityArray() As RowSecurity()
     Get
-      Dim RSArray() As RowSecurity = _
-        CType(m_RowSecurityList.ToArray(GetType(RowSecurity)), _
+      Return CType(m_RowSecurityList.ToArray(GetType(RowSecurity)), _
             RowSecurity())
-      Return RSArray
     End Get
   End Property
 
@@ -59,16 +57,16 @@ Public Class RowSecurityCollection
     m_RowSecurityList.Add(NewRowSecurity)
   End Sub
   ''' <summary>
-  ''' RoleIDArray is placed inside IN ( ), so it must be a comma-separated list of integer IDs. An
+  ''' RoleIDList is placed inside IN ( ), so it must be a comma-separated list of integer IDs. An
   ''' empty string skips the query. Rules are added to any already held, not replacing them.
   ''' </summary>
-  Public Sub GetFromDB(ByVal RoleIDArray As String)
-    If RoleIDArray.Length > 0 Then
+  Public Sub GetFromDB(ByVal RoleIDList As String)
+    If RoleIDList.Length > 0 Then
       Dim Reader As IDataReader
       Reader = GeneralSQL.GetDataReader("SELECT RowSecurity.*, Roles.Role, Folders.Folder FROM Folders INNER JOIN " & _
             "(Roles INNER JOIN RowSecurity ON Roles.RoleID = RowSecurity.RoleID) " & _
             "ON Folders.FolderID = RowSecurity.FolderID " & _
-            "WHERE Roles.RoleID IN (" & RoleIDArray & ")")
+            "WHERE Roles.RoleID IN (" & RoleIDList & ")")
       LoadFromDataReader(Reader)
       Reader.Close()
     End If

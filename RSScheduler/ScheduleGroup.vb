@@ -140,21 +140,21 @@ Public Class ScheduleGroup
     Public ReadOnly Property GroupFrequency() As String
         Get
             Select Case _FrequencyID
-                Case 0
+                Case Frequency.Inactive
                     Return "Inactive"
-                Case 1
+                Case Frequency.Daily
                     Return "Daily"
-                Case 2
+                Case Frequency.Hourly
                     Return "Hourly"
-                Case 4
+                Case Frequency.Weekly
                     Return "Weekly"
-                Case 5
+                Case Frequency.Monthly
                     Return "Monthly"
-                Case 3
+                Case Frequency.OneTime
                     Return "Onetime"
-                Case 6
+                Case Frequency.Quarterly
                     Return "Quarterly"
-                Case 7
+                Case Frequency.Yearly
                     Return "Yearly"
                 Case Else
                     Return "Unknown"

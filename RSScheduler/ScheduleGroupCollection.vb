@@ -82,7 +82,7 @@ Public Class ScheduleGroupCollection : Implements ICollection
 				ScheduleGroup.FrequencyID = CInt(DataReader.Item("FrequencyID"))
 
 				' See if the frequency is monthly
-				If ScheduleGroup.FrequencyID = 5 Or ScheduleGroup.FrequencyID = 6 Then
+				If ScheduleGroup.FrequencyID = ScheduleGroup.Frequency.Monthly Or ScheduleGroup.FrequencyID = ScheduleGroup.Frequency.Quarterly Then
 
 					If Not IsDBNull(DataReader.Item("MonthlyType")) Then
 						' CType to an enum does not check the range, so a stored number with

@@ -14,16 +14,15 @@ Public Class ScheduleHistory
 	Private m_FileType As String = ""
 	Private m_Status As String = ""
 	''' <summary>
-	''' #1/1/0001# equals DateTime.MinValue, the same "not set" value the collection stores for NULL
-	''' dates.
+	''' DateTime.MinValue is the same "not set" value the collection stores for NULL dates.
 	''' </summary>
-	Private m_StartTime As DateTime = #1/1/0001#
-    Private m_EndTime As DateTime = #1/1/0001#
+	Private m_StartTime As DateTime = DateTime.MinValue
+    Private m_EndTime As DateTime = DateTime.MinValue
 	Private m_ExecutionTime As String = ""
 	Private m_EmailedTo As String = ""
 	Private m_CurrentInstance As String = ""
 	Private m_JobMessage As String = ""
-    Private m_ScheduledStartTime As DateTime = #1/1/0001#
+    Private m_ScheduledStartTime As DateTime = DateTime.MinValue
 
 	Public Property HistoryID() As String
 		Get
@@ -141,7 +140,6 @@ Public Class ScheduleHistory
 	Public Shared Function GetScheduleHistoryByJobID(jobID As Integer) As IDataReader
 		Dim myConnection As OleDbConnection
 		Dim myCommand As OleDbCommand
-		Dim myDataReader As IDataReader
         Dim strConnection As String = ConfigurationManager.AppSettings("ConnectString")
         Dim strSQL As String = "SELECT * FROM ScheduleHistory WHERE JobID = " & CStr(jobID) & " ORDER BY EndTime DESC"
 
@@ -150,9 +148,7 @@ Public Class ScheduleHistory
         myCommand.CommandType = CommandType.Text
 
         myConnection.Open()
-        myDataReader = myCommand.ExecuteReader(CommandBehavior.CloseConnection)
-
-        Return myDataReader
+        Return myCommand.ExecuteReader(CommandBehavior.CloseConnection)
 	End Function
 
     ''' <summary>
@@ -483,7 +479,7 @@ Public Class ScheduleHistory
         Dim deleteFilePath As String
         Dim deleteFileInfo As FileInfo
         deleteFilePath = ConfigurationManager.AppSettings("BasePath") & "\Data\ScheduledOutput\" & FileName
-        deleteFileInfo = New FileInfo(deleteFilePath.ToString())
+        deleteFileInfo = New FileInfo(deleteFilePath)
         If deleteFileInfo.Exists Then
             deleteFileInfo.Delete()
         End If

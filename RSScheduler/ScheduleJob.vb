@@ -375,7 +375,7 @@ Public Class ScheduleJob
 
         Dim runDate As String = ""
         Dim reportDate As Date
-        Dim originalStartDate As Date
+        Dim lastAllowedRunDate As Date
         If LastExecutionDate = Date.MinValue Then
             runDate = StartDate.ToShortDateString & " " & StartTimeHour & ":" & StartTimeMinute & " " & StartTimeAmPm
         Else
@@ -391,12 +391,12 @@ Public Class ScheduleJob
         End If
         reportDate = CDate(runDate)
 
-        originalStartDate = Date.MinValue
+        lastAllowedRunDate = Date.MinValue
         ' EndDate combined with the start time is the last allowed run. Any later result returns
         ' Date.MinValue, which UpdateNextRunDate stores as NULL. An EndDate of MinValue means
         ' there is no end.
         If EndDate <> DateTime.MinValue Then
-            originalStartDate = CDate(EndDate.ToShortDateString & " " & StartTimeHour & ":" & StartTimeMinute & " " & StartTimeAmPm)
+            lastAllowedRunDate = CDate(EndDate.ToShortDateString & " " & StartTimeHour & ":" & StartTimeMinute & " " & StartTimeAmPm)
         End If
 
         Select Case m_Frequency
@@ -431,7 +431,7 @@ Public Class ScheduleJob
                     timeCheck = True
                 End If
 
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -467,7 +467,7 @@ Public Class ScheduleJob
                     Loop
                 End If
 
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -492,7 +492,7 @@ Public Class ScheduleJob
                     reportDate = reportDate.AddDays(recur * 7)
                 Loop
 
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -608,7 +608,7 @@ Public Class ScheduleJob
                             Case Else
                         End Select
                 End Select
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -618,7 +618,6 @@ Public Class ScheduleJob
                     reportDate = reportDate.AddDays(1)
                 Loop
 
-                Dim currentMonth As Integer = reportDate.Month
                 Dim currentHour As Integer = Me.StartTimeHour
                 ' This converts the 12-hour start time for the Date constructor: 12 AM becomes 0
                 ' and 1 PM becomes 13.
@@ -662,7 +661,7 @@ Public Class ScheduleJob
                         End Select
                 End Select
 
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -674,7 +673,7 @@ Public Class ScheduleJob
                     reportDate = reportDate.AddYears(1)
                 Loop
 
-                If originalStartDate <> Date.MinValue AndAlso reportDate > originalStartDate Then
+                If lastAllowedRunDate <> Date.MinValue AndAlso reportDate > lastAllowedRunDate Then
                     Return Date.MinValue
                 End If
                 Return reportDate
@@ -723,7 +722,7 @@ Public Class ScheduleJob
                 SetFrequency()
                 ' Quarterly jobs also read their first/last and weekday settings from
                 ' MonthlySchedule.
-                If m_FrequencyId = 5 Or m_FrequencyId = 6 Then 'Monthly or quarterly
+                If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
                     GetMonthlyScheduleFromDb(JobId)
                 End If
             End If
@@ -811,13 +810,13 @@ Public Class ScheduleJob
     ''' </summary>
     Private Sub SetFrequency()
         Select Case m_FrequencyId
-            Case 1 : m_Frequency = Frequency.Daily
-            Case 2 : m_Frequency = Frequency.Hourly
-            Case 3 : m_Frequency = Frequency.OneTime
-            Case 4 : m_Frequency = Frequency.Weekly
-            Case 5 : m_Frequency = Frequency.Monthly
-            Case 6 : m_Frequency = Frequency.Quarterly
-            Case 7 : m_Frequency = Frequency.Yearly
+            Case Frequency.Daily : m_Frequency = Frequency.Daily
+            Case Frequency.Hourly : m_Frequency = Frequency.Hourly
+            Case Frequency.OneTime : m_Frequency = Frequency.OneTime
+            Case Frequency.Weekly : m_Frequency = Frequency.Weekly
+            Case Frequency.Monthly : m_Frequency = Frequency.Monthly
+            Case Frequency.Quarterly : m_Frequency = Frequency.Quarterly
+            Case Frequency.Yearly : m_Frequency = Frequency.Yearly
             Case Else
                 m_Frequency = Frequency.Inactive
         End Select
@@ -898,13 +897,12 @@ Public Class ScheduleJob
         If Active = False Then Return False
 
         Dim timeMatches = False
-        Dim currentMonth As Integer = DBWatchDate.Month
-        Select Case currentMonth
+        Select Case DBWatchDate.Month
             Case 1, 4, 7, 10
                 ' Only VariableInterval.First (0) is checked here. Last returns False on these
                 ' months.
                 Select Case VariableIntervalId
-                    Case 0
+                    Case VariableInterval.First
                         Select Case VariableTargetID
                             Case VariableTarget.Day
                                 If DBWatchDate.Day = 1 Then

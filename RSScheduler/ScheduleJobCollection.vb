@@ -105,9 +105,9 @@ Public Class ScheduleJobCollection
                 ' GetInt32 requires the column to be a 32-bit integer type. A different numeric
                 ' type throws here, whereas CInt elsewhere converts it.
                 job.FrequencyId = DataReader.GetInt32(DataReader.GetOrdinal("FrequencyID"))
-                ' For frequencies 5 and 6, the job must have a MonthlySchedule row with all four
+                ' For Monthly and Quarterly, the job must have a MonthlySchedule row with all four
                 ' columns non-null. They come from the LEFT JOIN, and GetInt32 throws on NULL.
-                If job.FrequencyId = 5 Or job.FrequencyId = 6 Then
+                If job.FrequencyId = ScheduleJob.Frequency.Monthly Or job.FrequencyId = ScheduleJob.Frequency.Quarterly Then
                     job.MonthlyTypeId = CType(DataReader.GetInt32(DataReader.GetOrdinal("MonthlyType")), ScheduleJob.MonthlyType)
                     job.MonthlyDay = DataReader.GetInt32(DataReader.GetOrdinal("MonthlyDay"))
                     job.VariableIntervalId = CType(DataReader.GetInt32(DataReader.GetOrdinal("VariableInterval")), ScheduleJob.VariableInterval)

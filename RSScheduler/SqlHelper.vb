@@ -56,7 +56,6 @@ Public Class SQLHelper
     Public Shared Function GetDataReader(ByVal SQL As String) As OleDbDataReader
         Dim cn As OleDbConnection
         Dim cm As OleDbCommand
-        Dim dr As OleDbDataReader
 
         Try
             cn = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
@@ -71,8 +70,7 @@ Public Class SQLHelper
 
             ' With CloseConnection, closing the reader also closes the connection. Nothing else
             ' holds a reference to cn, so without it the connection would stay open.
-            dr = cm.ExecuteReader(CommandBehavior.CloseConnection)
-            Return dr
+            Return cm.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             Dim rsLog As New RSLog
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "SQL", SQL)
@@ -90,9 +88,6 @@ Public Class SQLHelper
     Public Shared Function GetDataReader(ByVal ConnectString As String, ByVal SQL As String) As OleDbDataReader
         Dim cn As OleDbConnection
         Dim cm As OleDbCommand
-        Dim dr As OleDbDataReader
-
-        dr = Nothing
 
         Try
             cn = New OleDbConnection(ConnectString)
@@ -105,8 +100,7 @@ Public Class SQLHelper
                 rsLog.Close()
             End If
 
-            dr = cm.ExecuteReader(CommandBehavior.CloseConnection)
-            Return dr
+            Return cm.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             Dim rsLog As New RSLog
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "SQL", SQL)
@@ -151,9 +145,6 @@ Public Class SQLHelper
     Public Shared Function GetDataReaderODBC(ByVal ConnectString As String, ByVal SQL As String) As OdbcDataReader
         Dim cn As OdbcConnection
         Dim cm As OdbcCommand
-        Dim dr As OdbcDataReader
-
-        dr = Nothing
 
         Try
             cn = New OdbcConnection(ConnectString)
@@ -166,8 +157,7 @@ Public Class SQLHelper
                 rsLog.Close()
             End If
 
-            dr = cm.ExecuteReader(CommandBehavior.CloseConnection)
-            Return dr
+            Return cm.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             Dim rsLog As New RSLog
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "SQL", SQL)

@@ -298,11 +298,11 @@ Public Class Service1
 
                 Try
                     'Clean up the scheduler history
-                    Dim objectList As List(Of Global.FenreNix.ScheduleJob) = Global.FenreNix.ScheduleJob.GetScheduleJobs
+                    Dim jobList As List(Of Global.FenreNix.ScheduleJob) = Global.FenreNix.ScheduleJob.GetScheduleJobs
                     Dim historyDuration As Integer = Scheduler.Common.GetScheduleHistoryDuration
                     Dim historyType As String = Scheduler.Common.GetScheduleHistoryType
 
-                    For Each jobItem As Global.FenreNix.ScheduleJob In objectList
+                    For Each jobItem As Global.FenreNix.ScheduleJob In jobList
                         ' The global duration and type apply unless the job sets its own. A
                         ' duration of 0 or a blank type on the job means "use the global value".
                         cleanup = historyDuration
@@ -511,17 +511,17 @@ Public Class Service1
                     ' The IDs line up with the ExportType values. Text (5) and TabSeparated (7)
                     ' both give txt. Word (6), RichText (8) and EditableRTF (10) all give rtf. A
                     ' null or unknown ID gives an empty extension.
-                    Select Case CInt(outputTypeNum)
-                        Case 1 : outputType = "rpt"
-                        Case 2 : outputType = "pdf"
-                        Case 3 : outputType = "xls"
-                        Case 4 : outputType = "csv"
-                        Case 5 : outputType = "txt"
-                        Case 7 : outputType = "txt"
-                        Case 6 : outputType = "rtf"
-                        Case 9 : outputType = "xlsx"
-                        Case 8 : outputType = "rtf"
-                        Case 10 : outputType = "rtf"
+                    Select Case outputTypeNum
+                        Case ExportType.CrystalReport : outputType = "rpt"
+                        Case ExportType.PDF : outputType = "pdf"
+                        Case ExportType.Excel : outputType = "xls"
+                        Case ExportType.CSV : outputType = "csv"
+                        Case ExportType.Text : outputType = "txt"
+                        Case ExportType.TabSeparated : outputType = "txt"
+                        Case ExportType.Word : outputType = "rtf"
+                        Case ExportType.ExcelData : outputType = "xlsx"
+                        Case ExportType.RichText : outputType = "rtf"
+                        Case ExportType.EditableRTF : outputType = "rtf"
                         Case Else : outputType = ""
                     End Select
 
@@ -689,9 +689,9 @@ Public Class Service1
                             scheduleJob.HistoryID = historyID
                             Global.FenreNix.ScheduleHistory.InsertScheduleHistoryQueue(historyID, scheduleJob.ID, scheduleJob.FileExtension, "Running", scheduleJob.NextRunDate)
                             If scheduleJob.IsAlertReport Then
-                                ExportAlertReport(scheduleJob, status, CInt(userId))
+                                ExportAlertReport(scheduleJob, status, userId)
                             Else
-                                ExportJob(scheduleJob, status, False, CInt(userId))
+                                ExportJob(scheduleJob, status, False, userId)
                             End If
                         End While
 
@@ -956,9 +956,7 @@ Public Class Service1
                 Dim newFile As FileInfo = New FileInfo(fileToBeAttached)
                 ' Missing files are skipped, so a message can go out with no attachments.
                 If newFile.Exists Then
-                    Dim attachment As Attachment
-                    attachment = New Attachment(newFile.FullName.ToString)
-                    mailMessage.Attachments.Add(attachment)
+                    mailMessage.Attachments.Add(New Attachment(newFile.FullName))
                 End If
             Next
 
@@ -1342,17 +1340,17 @@ Public Class Service1
             'The external params must be processed after the history is added;
             'treating it same as parameters which are set with PopulateSubReportHistory
 
-            Dim bIsCustom As String
+            Dim externalParamEnabled As String
             Dim bIsProcessed As Boolean = False
-            bIsCustom = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamEnabled")
+            externalParamEnabled = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamEnabled")
             ' CBool accepts True/False or a number. Any other text throws here, outside the Try.
-            If bIsCustom.Trim.Length > 0 AndAlso CBool(bIsCustom) Then
-                Dim param1Name As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamConnectionID")
-                Dim param1Value As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamSQL")
+            If externalParamEnabled.Trim.Length > 0 AndAlso CBool(externalParamEnabled) Then
+                Dim externalParamConnectionID As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamConnectionID")
+                Dim externalParamSQL As String = Global.FenreNix.ScheduleOption.GetOptionValueByJobIDAndDescription(objJob.ID, "ExternalParamSQL")
 
                 ' Both the connection ID and the SQL must be set. Otherwise bIsProcessed stays
                 ' False and the job runs by the normal path below.
-                If param1Name.Trim.Length > 0 AndAlso param1Value.Trim.Length > 0 Then
+                If externalParamConnectionID.Trim.Length > 0 AndAlso externalParamSQL.Trim.Length > 0 Then
                     bIsProcessed = True
                     Dim ds As DataSet = Nothing
 
@@ -1364,8 +1362,8 @@ Public Class Service1
 
                     ' The connection option holds a numeric DataConnection ID. A non-numeric value
                     ' throws here, before the Try, so the error leaves ExportJob.
-                    Dim strConnection As String = Global.FenreNix.DataConnection.BuildConnectString(CInt(param1Name))
-                    Dim strType As String = Global.FenreNix.DataConnection.GetProviderType(CInt(param1Name))
+                    Dim strConnection As String = Global.FenreNix.DataConnection.BuildConnectString(CInt(externalParamConnectionID))
+                    Dim strType As String = Global.FenreNix.DataConnection.GetProviderType(CInt(externalParamConnectionID))
 
                     Try
                         ' The caller's history row is dropped here. Each row of the external query
@@ -1381,9 +1379,9 @@ Public Class Service1
                         ' Only the OLEDB and ODBC provider types fill ds. With any other type ds
                         ' stays Nothing, and the loop below throws into the catch.
                         If strType = "OLEDB" Then
-                            ds = Global.FenreNix.GeneralSQL.GetDataSetOleDb(strConnection, param1Value)
+                            ds = Global.FenreNix.GeneralSQL.GetDataSetOleDb(strConnection, externalParamSQL)
                         ElseIf strType = "ODBC" Then
-                            ds = Global.FenreNix.GeneralSQL.GetDataSetODBC(strConnection, param1Value)
+                            ds = Global.FenreNix.GeneralSQL.GetDataSetODBC(strConnection, externalParamSQL)
                         End If
 
                         ' One export per result row. Each gets a fresh history ID first, because
@@ -1549,11 +1547,11 @@ Public Class Service1
             Dim destinationFileName As String = Scheduler.Common.GetDestinationFileNameForNonCrystal(objJob, objJob.Report.FileName)
             Dim destinationFullFileName As String = ConfigurationManager.AppSettings("BasePath") & "\Data\ScheduledOutput\" & destinationFileName
             ' Source path: BasePath\ReportFolders\<folder path>\<report file name>.
-            Dim fromFolderPath As String = String.Format("{0}\ReportFolders\{1}\{2}", ConfigurationManager.AppSettings("BasePath"), Scheduler.Common.GetFullFolderPath(objJob.Report.FolderID), objJob.Report.FileName)
+            Dim sourceFilePath As String = String.Format("{0}\ReportFolders\{1}\{2}", ConfigurationManager.AppSettings("BasePath"), Scheduler.Common.GetFullFolderPath(objJob.Report.FolderID), objJob.Report.FileName)
 
             If Scheduler.Common.IsTraceLogOn Then
                 Dim l As New Scheduler.RSLog
-                l.WriteComment("File Name: " & fromFolderPath)
+                l.WriteComment("File Name: " & sourceFilePath)
                 l.WriteComment("Destination File Name: " & destinationFullFileName)
                 l.Close()
             End If
@@ -1561,7 +1559,7 @@ Public Class Service1
             Try
                 ' File.Copy without overwrite throws when the destination exists. A reused
                 ' destination name therefore marks the job Failed.
-                System.IO.File.Copy(fromFolderPath, destinationFullFileName)
+                System.IO.File.Copy(sourceFilePath, destinationFullFileName)
             Catch ex As Exception
                 export = False
             End Try
