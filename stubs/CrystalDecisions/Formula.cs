@@ -18,13 +18,13 @@ namespace CrystalDecisions.CrystalReports.Engine
 {
     internal sealed class SelectionFormula
     {
-        private enum K { Field, Param, Str, Num, Date, Ident, Op, LParen, RParen, LBrack, RBrack, Comma, End }
+        private enum TokenKind { Field, Param, Str, Num, Date, Ident, Op, LParen, RParen, LBrack, RBrack, Comma, End }
 
         private struct Tok
         {
-            public K Kind; public string Text;
-            public Tok(K kind, string text) { Kind = kind; Text = text; }
-            public bool Is(string word) { return Kind == K.Ident && string.Equals(Text, word, StringComparison.OrdinalIgnoreCase); }
+            public TokenKind Kind; public string Text;
+            public Tok(TokenKind kind, string text) { Kind = kind; Text = text; }
+            public bool Is(string word) { return Kind == TokenKind.Ident && string.Equals(Text, word, StringComparison.OrdinalIgnoreCase); }
         }
 
         private sealed class Range { public object Lo, Hi; public RangeBoundType LoType, HiType; }
@@ -43,7 +43,7 @@ namespace CrystalDecisions.CrystalReports.Engine
             toks = Tokenize(formula ?? "");
             if (toks.Count == 1) { root = r => true; return; }
             root = ParseOr();
-            if (Peek.Kind != K.End) root = r => null;   // trailing text we did not understand
+            if (Peek.Kind != TokenKind.End) root = r => null;   // trailing text we did not understand
         }
 
         internal bool Matches(Dictionary<string, object> row) { return root(row) ?? true; }
@@ -63,7 +63,7 @@ namespace CrystalDecisions.CrystalReports.Engine
                     int end = s.IndexOf('}', i);
                     if (end < 0) end = s.Length - 1;
                     string inner = s.Substring(i + 1, Math.Max(0, end - i - 1)).Trim();
-                    list.Add(inner.StartsWith("?") ? new Tok(K.Param, inner.Substring(1)) : new Tok(K.Field, inner));
+                    list.Add(inner.StartsWith("?") ? new Tok(TokenKind.Param, inner.Substring(1)) : new Tok(TokenKind.Field, inner));
                     i = end + 1; continue;
                 }
                 if (c == '\'' || c == '"')
@@ -74,44 +74,44 @@ namespace CrystalDecisions.CrystalReports.Engine
                         if (s[i] == c) { if (i + 1 < s.Length && s[i + 1] == c) { sb.Append(c); i += 2; continue; } i++; break; }
                         sb.Append(s[i++]);
                     }
-                    list.Add(new Tok(K.Str, sb.ToString())); continue;
+                    list.Add(new Tok(TokenKind.Str, sb.ToString())); continue;
                 }
                 if (c == '#')
                 {
                     int end = s.IndexOf('#', i + 1);
                     if (end < 0) end = s.Length;
-                    list.Add(new Tok(K.Date, s.Substring(i + 1, end - i - 1))); i = end + 1; continue;
+                    list.Add(new Tok(TokenKind.Date, s.Substring(i + 1, end - i - 1))); i = end + 1; continue;
                 }
                 bool negative = c == '-' && i + 1 < s.Length && char.IsDigit(s[i + 1])
-                                && (list.Count == 0 || list[list.Count - 1].Kind == K.Op || list[list.Count - 1].Kind == K.LParen
-                                    || list[list.Count - 1].Kind == K.LBrack || list[list.Count - 1].Kind == K.Comma
+                                && (list.Count == 0 || list[list.Count - 1].Kind == TokenKind.Op || list[list.Count - 1].Kind == TokenKind.LParen
+                                    || list[list.Count - 1].Kind == TokenKind.LBrack || list[list.Count - 1].Kind == TokenKind.Comma
                                     || list[list.Count - 1].Is("in") || list[list.Count - 1].Is("to"));
                 if (char.IsDigit(c) || negative)
                 {
                     int start = i++;
                     while (i < s.Length && (char.IsDigit(s[i]) || s[i] == '.')) i++;
-                    list.Add(new Tok(K.Num, s.Substring(start, i - start))); continue;
+                    list.Add(new Tok(TokenKind.Num, s.Substring(start, i - start))); continue;
                 }
                 if (char.IsLetter(c) || c == '_')
                 {
                     int start = i;
                     while (i < s.Length && (char.IsLetterOrDigit(s[i]) || s[i] == '_')) i++;
-                    list.Add(new Tok(K.Ident, s.Substring(start, i - start))); continue;
+                    list.Add(new Tok(TokenKind.Ident, s.Substring(start, i - start))); continue;
                 }
                 string two = i + 1 < s.Length ? s.Substring(i, 2) : "";
-                if (two == "<>" || two == "<=" || two == ">=") { list.Add(new Tok(K.Op, two)); i += 2; continue; }
+                if (two == "<>" || two == "<=" || two == ">=") { list.Add(new Tok(TokenKind.Op, two)); i += 2; continue; }
                 switch (c)
                 {
-                    case '(': list.Add(new Tok(K.LParen, "(")); break;
-                    case ')': list.Add(new Tok(K.RParen, ")")); break;
-                    case '[': list.Add(new Tok(K.LBrack, "[")); break;
-                    case ']': list.Add(new Tok(K.RBrack, "]")); break;
-                    case ',': list.Add(new Tok(K.Comma, ",")); break;
-                    default: list.Add(new Tok(K.Op, c.ToString())); break;
+                    case '(': list.Add(new Tok(TokenKind.LParen, "(")); break;
+                    case ')': list.Add(new Tok(TokenKind.RParen, ")")); break;
+                    case '[': list.Add(new Tok(TokenKind.LBrack, "[")); break;
+                    case ']': list.Add(new Tok(TokenKind.RBrack, "]")); break;
+                    case ',': list.Add(new Tok(TokenKind.Comma, ",")); break;
+                    default: list.Add(new Tok(TokenKind.Op, c.ToString())); break;
                 }
                 i++;
             }
-            list.Add(new Tok(K.End, ""));
+            list.Add(new Tok(TokenKind.End, ""));
             return list;
         }
 
@@ -157,15 +157,15 @@ namespace CrystalDecisions.CrystalReports.Engine
             int start = pos;
             try
             {
-                if (Peek.Kind == K.LParen)
+                if (Peek.Kind == TokenKind.LParen)
                 {
                     pos++;
                     var inner = ParseOr();
-                    if (Next().Kind != K.RParen) throw new FormatException();
+                    if (Next().Kind != TokenKind.RParen) throw new FormatException();
                     return inner;
                 }
                 var left = ParseOperand();
-                if (Peek.Kind == K.Op && IsComparison(Peek.Text))
+                if (Peek.Kind == TokenKind.Op && IsComparison(Peek.Text))
                 {
                     string op = Next().Text;
                     var right = ParseOperand();
@@ -175,15 +175,15 @@ namespace CrystalDecisions.CrystalReports.Engine
                 {
                     pos++;
                     Operand set;
-                    if (Peek.Kind == K.LBrack)
+                    if (Peek.Kind == TokenKind.LBrack)
                     {
                         pos++;
                         var items = new List<Operand>();
-                        while (Peek.Kind != K.RBrack)
+                        while (Peek.Kind != TokenKind.RBrack)
                         {
                             items.Add(ParseOperand());
-                            if (Peek.Kind == K.Comma) pos++;
-                            else if (Peek.Kind != K.RBrack) throw new FormatException();
+                            if (Peek.Kind == TokenKind.Comma) pos++;
+                            else if (Peek.Kind != TokenKind.RBrack) throw new FormatException();
                         }
                         pos++;
                         set = row =>
@@ -211,7 +211,7 @@ namespace CrystalDecisions.CrystalReports.Engine
                     }
                     return row => Compare("=", left(row), set(row));
                 }
-                if (Peek.Kind == K.End || Peek.Kind == K.RParen || Peek.Is("and") || Peek.Is("or"))
+                if (Peek.Kind == TokenKind.End || Peek.Kind == TokenKind.RParen || Peek.Is("and") || Peek.Is("or"))
                     return row => { var v = left(row); return v != null && v.Count == 1 && v[0] is bool ? (bool?)(bool)v[0] : null; };
                 throw new FormatException();
             }
@@ -220,11 +220,11 @@ namespace CrystalDecisions.CrystalReports.Engine
                 // Unknown part: skip to the next "and"/"or"/")" at this level and let it count as unknown.
                 pos = start;
                 int depth = 0;
-                while (Peek.Kind != K.End)
+                while (Peek.Kind != TokenKind.End)
                 {
-                    if (depth == 0 && (Peek.Kind == K.RParen || Peek.Is("and") || Peek.Is("or"))) break;
-                    if (Peek.Kind == K.LParen || Peek.Kind == K.LBrack) depth++;
-                    if (Peek.Kind == K.RParen || Peek.Kind == K.RBrack) depth--;
+                    if (depth == 0 && (Peek.Kind == TokenKind.RParen || Peek.Is("and") || Peek.Is("or"))) break;
+                    if (Peek.Kind == TokenKind.LParen || Peek.Kind == TokenKind.LBrack) depth++;
+                    if (Peek.Kind == TokenKind.RParen || Peek.Kind == TokenKind.RBrack) depth--;
                     pos++;
                 }
                 if (pos == start && (Peek.Is("and") || Peek.Is("or"))) pos++;
@@ -242,9 +242,9 @@ namespace CrystalDecisions.CrystalReports.Engine
             var t = Next();
             switch (t.Kind)
             {
-                case K.Field:
+                case TokenKind.Field:
                     return row => { object v; return row.TryGetValue(t.Text, out v) ? new List<object> { v } : null; };
-                case K.Param:
+                case TokenKind.Param:
                     return row =>
                     {
                         var values = parameters(t.Text);
@@ -256,15 +256,15 @@ namespace CrystalDecisions.CrystalReports.Engine
                             return ((ParameterDiscreteValue)v).Value;
                         }).ToList();
                     };
-                case K.Str: { var l = new List<object> { t.Text }; return row => l; }
-                case K.Num: { var l = new List<object> { double.Parse(t.Text, CultureInfo.InvariantCulture) }; return row => l; }
-                case K.Date:
+                case TokenKind.Str: { var l = new List<object> { t.Text }; return row => l; }
+                case TokenKind.Num: { var l = new List<object> { double.Parse(t.Text, CultureInfo.InvariantCulture) }; return row => l; }
+                case TokenKind.Date:
                     {
                         DateTime d;
                         if (!TryDate(t.Text, out d)) throw new FormatException();
                         var l = new List<object> { d }; return row => l;
                     }
-                case K.Ident:
+                case TokenKind.Ident:
                     if (t.Is("true") || t.Is("false")) { var l = new List<object> { t.Is("true") }; return row => l; }
                     break;
             }

@@ -84,7 +84,7 @@ sealed class Session
     void Handle(byte type, byte status, byte[] d)
     {
         if (type == 0x12) { Send(4, PreLogin()); return; }
-        var w = new W();
+        var w = new TokenWriter();
         if ((status & 0x18) != 0) w.Token(0xE3, () => { w.U8(18); w.U8(0); w.U8(0); }); // reset connection ack
         try
         {
@@ -126,7 +126,7 @@ sealed class Session
         return head.ToArray();
     }
 
-    void Login(byte[] d, W w)
+    void Login(byte[] d, TokenWriter w)
     {
         int size = Math.Clamp(BitConverter.ToInt32(d, 8), 512, 32767);
         string database = Encoding.Unicode.GetString(d, BitConverter.ToUInt16(d, 68), BitConverter.ToUInt16(d, 70) * 2);
@@ -145,7 +145,7 @@ sealed class Session
         packetSize = size;
     }
 
-    void Transaction(byte[] d, W w)
+    void Transaction(byte[] d, TokenWriter w)
     {
         // Answered only: begin gives a descriptor, commit and rollback drop it. SQLite runs in autocommit.
         int kind = BitConverter.ToUInt16(d, Headers(d));
@@ -155,7 +155,7 @@ sealed class Session
         w.Done(DONE, 0, 0, 0);
     }
 
-    void Rpc(byte[] d, W w)
+    void Rpc(byte[] d, TokenWriter w)
     {
         var r = new Reader(d, Headers(d));
         int nameLen = r.U16();
@@ -175,7 +175,7 @@ sealed class Session
         Batch(sql, pars, w);
     }
 
-    void Batch(string text, Dictionary<string, object> pars, W w)
+    void Batch(string text, Dictionary<string, object> pars, TokenWriter w)
     {
         bool rpc = pars != null, failed = false;
         int token = rpc ? DONEINPROC : DONE, lastDone = -1;
@@ -214,7 +214,7 @@ sealed class Session
     }
 
     // Writes one statement's result set (COLMETADATA, ROWs) or row count, returns where its DONE status is.
-    static int Results(SqliteDataReader r, W w, int token, int cmd)
+    static int Results(SqliteDataReader r, TokenWriter w, int token, int cmd)
     {
         int n = r.FieldCount;
         if (n == 0)
@@ -276,7 +276,7 @@ sealed class Session
         return big ? Kind.NVarCharMax : Kind.NVarChar;
     }
 
-    static void TypeInfo(W w, Kind k)
+    static void TypeInfo(TokenWriter w, Kind k)
     {
         switch (k)
         {
@@ -291,7 +291,7 @@ sealed class Session
         }
     }
 
-    static void Value(W w, Kind k, object v)
+    static void Value(TokenWriter w, Kind k, object v)
     {
         var inv = CultureInfo.InvariantCulture;
         DateTime? date = k == Kind.DateTime ? Sql.ParseDate(v) : null;
@@ -339,7 +339,7 @@ sealed class Session
 }
 
 // Token stream being built for one response (little-endian).
-sealed class W
+sealed class TokenWriter
 {
     readonly MemoryStream ms = new();
     public int Pos => (int)ms.Position;
