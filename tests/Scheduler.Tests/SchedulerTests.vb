@@ -10,7 +10,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub DueJobIsExportedMailedToEachAddressAndRecorded()
-        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(AddReport("S2Due", OrdersReport), "Due job", "due.reader@example.com;due.boss@example.com"))
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(AddReport("SchedulerDue", OrdersReport), "Due job", "due.reader@example.com;due.boss@example.com"))
 
         RunPass()
 
@@ -27,7 +27,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub MissedJobIsQueuedAndRun()
-        Dim job As ScheduleJob = NewJob(AddReport("S3Missed", OrdersReport), "Missed job", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerMissed", OrdersReport), "Missed job", "")
         job.NextRunDate = ThisMinute().AddMinutes(-3)
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
 
@@ -39,7 +39,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub OnDemandRequestFromTheSiteIsRun()
-        Dim job As ScheduleJob = NewJob(AddReport("S3Demand", OrdersReport), "On demand", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerOnDemand", OrdersReport), "On demand", "")
         job.NextRunDate = ThisMinute().AddDays(1)
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
         ScheduleHistory.InsertScheduleHistoryQueue(Guid.NewGuid.ToString, jobID, "pdf", "QueuedOnDemand", Date.Now.AddMinutes(1))
@@ -51,7 +51,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub AlertJobMakesOneExportPerAlertDetail()
-        Dim job As ScheduleJob = NewJob(AddReport("S4Alert", OrdersReport), "Alert job", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerAlert", OrdersReport), "Alert job", "")
         job.IsAlertReport = True
         job.AlertTableColumn = "{Orders.Region}"
         job.OutputTypeID = 4
@@ -89,7 +89,7 @@ Public Class SchedulerTests
         End Using
         File.WriteAllText(Environment.GetEnvironmentVariable("ODBCINI"), "[SchedulerReaders]" & vbLf & "Driver=SQLite3" & vbLf & "Database=" & database & vbLf)
         Dim report As String = OrdersReport.Replace("<table", "<selection>{Orders.Region} = {?Region}</selection><parameter name=""Region""/><table")
-        Dim job As ScheduleJob = NewJob(AddReport("S5External", report), "External", "job.reader@example.com")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerExternal", report), "External", "job.reader@example.com")
         job.OutputTypeID = 4
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
         Dim connectionID As Integer = DataConnection.InsertDatabaseConnection("SchedulerReaders", "", "", "", "DSN", "PickList", "", False, "", "")
@@ -113,7 +113,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub EachUserInRoleGetsOnlyTheRowsTheirRowSecurityAllows()
-        Dim reportID As Integer = AddReport("S4Rows", OrdersReport)
+        Dim reportID As Integer = AddReport("SchedulerRowSecurity", OrdersReport)
         Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions", "", False, False, False, True, 0)
         For Each login As String In {"North", "South"}
             User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower & ".user@example.com", .Password = "x", .Active = True})
@@ -148,7 +148,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub OutputFileNameTokensExpand()
         Dim report As String = OrdersReport.Replace("<table", "<parameter name=""Region"" type=""string""/><table")
-        Dim job As ScheduleJob = NewJob(AddReport("S2Tokens", report), "Tokens", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerTokens", report), "Tokens", "")
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
         ScheduleOption.InsertScheduleOption(jobID, "OutputFileName", "Orders [JobID] [Date:yyyy-MM-dd] [Parameter1]")
         ScheduleParameter.InsertScheduleParameter(jobID, "Region", "North", True, False)
@@ -163,7 +163,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub SubjectWithRangeParameterTokenIsMailed()
         Dim report As String = OrdersReport.Replace("<table", "<parameter name=""Amount"" type=""number"" kind=""range"" multiple=""false""/><table")
-        Dim job As ScheduleJob = NewJob(AddReport("S6Range", report), "Range", "range.reader@example.com")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerRange", report), "Range", "range.reader@example.com")
         job.MailSubject = "Orders [Parameter1] [JobID]"
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
         ScheduleParameter.InsertScheduleParameter(jobID, "Amount", "1", True, False)
@@ -178,12 +178,12 @@ Public Class SchedulerTests
     Public Sub UnmanagedCopyPrintAndNonCrystalDocumentAreDelivered()
         Dim target As String = Path.Combine(BasePath, "Unmanaged")
         Directory.CreateDirectory(target)
-        Dim job As ScheduleJob = NewJob(AddReport("S6Copy", OrdersReport), "Unmanaged", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerUnmanaged", OrdersReport), "Unmanaged", "")
         job.IsUnmanagedReport = True
         job.OutputFileName = Path.Combine(target, "Orders [DATE:yyyy].pdf")
         job.PrinterName = "Printer " & Guid.NewGuid.ToString("N")
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
-        Dim sheetID As Integer = AddReport("S6Sheet", "a,b", "Sheet.xls", "Excel")
+        Dim sheetID As Integer = AddReport("SchedulerSheet", "a,b", "Sheet.xls", "Excel")
         Dim sheetJobID As Integer = ScheduleJob.InsertScheduleJob(NewJob(sheetID, "Sheet", "sheet.reader@example.com"))
 
         RunPass()
@@ -199,7 +199,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub GroupMergesItsJobsPdfsIntoOneAndMailsIt()
         AwayFromMinuteEnd()
-        Dim reportID As Integer = AddReport("S7Group", OrdersReport)
+        Dim reportID As Integer = AddReport("SchedulerGroup", OrdersReport)
         Dim jobIDs As New List(Of Integer)
         For i As Integer = 1 To 2
             Dim job As ScheduleJob = NewJob(reportID, "Group part " & i, "")
@@ -226,7 +226,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub CleanupDeletesHistoryRowsPastTheKeptCount()
-        Dim job As ScheduleJob = NewJob(AddReport("S8Cleanup", OrdersReport), "Cleanup", "")
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerCleanup", OrdersReport), "Cleanup", "")
         job.NextRunDate = ThisMinute().AddDays(1)
         job.HistoryType = "items"
         job.HistoryDuration = 2

@@ -3,7 +3,7 @@ Imports System.Text.RegularExpressions
 Imports FenreNix
 
 ''' <summary>
-''' Home and the report viewers (jobs W2, W3, W4, W7, W8) over HTTP with a signed-on administrator, on
+''' Home and the report viewers over HTTP with a signed-on administrator, on
 ''' documents the tests publish under BasePath\ReportFolders\HomeTests.
 ''' </summary>
 Public Class HomeTests
@@ -120,7 +120,7 @@ Public Class HomeTests
         Return Path.Combine(BasePath, "Data", "ScheduledOutput", Uri.UnescapeDataString(New Uri(client.Url).Segments.Last()))
     End Function
 
-    ' ---- W2: tree, details, favourites, search
+    ' ---- tree, details, favourites, search
 
     <Fact>
     Public Sub TreeShowsTheSeededFolderExpandsItAndItsMenuRunsTheDocumentInATab()
@@ -156,7 +156,7 @@ Public Class HomeTests
         Assert.DoesNotContain(">HT Mailed orders<", client.Html)
     End Sub
 
-    ' ---- W3: parameter prompt, row security
+    ' ---- parameter prompt, row security
 
     <Fact>
     Public Sub ParameterPromptRefusesAMissingValueAndTheReportUsesTheValueGiven()
@@ -222,7 +222,7 @@ Public Class HomeTests
         Assert.DoesNotContain("<td>South</td>", client.Html)
     End Sub
 
-    ' ---- W4: exports, send to file and e-mail, restrictions
+    ' ---- exports, send to file and e-mail, restrictions
 
     <Fact>
     Public Sub PdfExportIsAPdf()
@@ -261,7 +261,7 @@ Public Class HomeTests
         Assert.StartsWith("%PDF", client.Html)
     End Sub
 
-    ' ---- W7: direct link
+    ' ---- direct link
 
     <Fact>
     Public Sub DirectLinkOpensWithItsKeyAndParametersAndRefusesAWrongKey()
@@ -285,7 +285,7 @@ Public Class HomeTests
         Assert.Contains("/ApplicationError.aspx?Error=002&", client.Url)
     End Sub
 
-    ' ---- W8: other documents
+    ' ---- other documents
 
     <Fact>
     Public Sub LayoutAndSpreadsheetViewersShowTheirDocuments()
@@ -317,7 +317,7 @@ Public Class HomeTests
         Assert.Contains("The scheduled file could not be found", client.Html)
     End Sub
 
-    ' ---- W18: HomeTest
+    ' ---- HomeTest
 
     <Fact>
     Public Sub HomeTestShowsTheNavigationTreeAndExpandsANode()

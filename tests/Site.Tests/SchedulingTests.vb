@@ -2,7 +2,7 @@ Imports System.Text.RegularExpressions
 Imports FenreNix
 
 ''' <summary>
-''' The scheduling pages (W15-W17) over HTTP with a signed-on administrator: a new schedule and
+''' The scheduling pages over HTTP with a signed-on administrator: a new schedule and
 ''' its checks, run now, schedule groups and the run history.
 ''' </summary>
 Public Class SchedulingTests
@@ -53,7 +53,7 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub DailyScheduleIsSavedWithItsNextRunDateAndDateToken()
-        Dim reportID As Integer = AddReport("W15Daily.rpt")
+        Dim reportID As Integer = AddReport("Daily.rpt")
         ' Starts tomorrow; runs only on the weekday three days from today (list index = 1 for Monday ... 7 for Sunday, less one).
         Dim runDay As Date = Date.Today.AddDays(3)
         Dim client As SiteClient = SiteClient.SignedOn()
@@ -72,7 +72,7 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub MissingFromAddressIsRefusedWhenMailIsChosen()
-        Dim reportID As Integer = AddReport("W15NoFrom.rpt")
+        Dim reportID As Integer = AddReport("NoFrom.rpt")
         Dim client As SiteClient = SiteClient.SignedOn()
         SaveNewSchedule(client, reportID, New Dictionary(Of String, String) From {
             {"ASPxcboFrequency", "3"}, {"optIsEmailReport", "Y"}, {"txtMailFrom", ""}, {"txtSendMailTo", "reader@example.com"}, {"txtMailSubject", "Orders"}})
@@ -83,7 +83,7 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub RunNowQueuesTheJobForTheSchedulerAndTheQueueShowsIt()
-        Dim jobID As Integer = AddJob(AddReport("W15RunNow.rpt"), "Run now job")
+        Dim jobID As Integer = AddJob(AddReport("RunNow.rpt"), "Run now job")
         Dim client As SiteClient = SiteClient.SignedOn()
         client.Get("/Scheduler.aspx?JobID=" & jobID)
 
@@ -96,7 +96,7 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub UnsubscribeTakesTheAddressOffTheJob()
-        Dim jobID As Integer = AddJob(AddReport("W15Unsubscribe.rpt"), "Unsubscribe job", "first@example.com;second@example.com")
+        Dim jobID As Integer = AddJob(AddReport("Unsubscribe.rpt"), "Unsubscribe job", "first@example.com;second@example.com")
         Dim reader As New SiteClient   ' the link in the mail needs no session
         reader.Get("/Unsubscribe.aspx?jobID=" & jobID & "&email=second@example.com")
 
@@ -107,33 +107,33 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub GroupListsTheJobsChosenForItAndKeepsItsStartTime()
-        AddJob(AddReport("W16Group.rpt"), "Grouped job W16")
+        AddJob(AddReport("Group.rpt"), "Grouped job")
         Dim client As SiteClient = SiteClient.SignedOn()
         client.Get("/EditScheduleGroup.aspx?Mode=A")
-        Dim index As String = Regex.Match(client.Html.Substring(client.Html.IndexOf("name=""lbAvailable""")), "<option value=""(\d+)"">\s*Grouped job W16").Groups(1).Value
+        Dim index As String = Regex.Match(client.Html.Substring(client.Html.IndexOf("name=""lbAvailable""")), "<option value=""(\d+)"">\s*Grouped job").Groups(1).Value
         client.Post(New Dictionary(Of String, String) From {{"lbAvailable", index}, {"btnMoveSelectedItemsToRight", ">"}})
         client.Post(New Dictionary(Of String, String) From {
-            {"txtGroupDescription", "W16 group"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")},
+            {"txtGroupDescription", "Orders group"}, {"ASPxDateBegin", Date.Today.ToString("yyyy-MM-dd")},
             {"ASPxcboHour", "9"}, {"ASPxcboMinute", "6"}, {"ASPxcboAmPm", "1"}, {"ASPxbtnSave", "Save"}})   ' 10:30 PM (the combo boxes post item positions)
-        Assert.Contains("W16 group", client.Html)
+        Assert.Contains("Orders group", client.Html)
 
-        Dim group As ScheduleGroup = ScheduleGroup.GetScheduleGroups().Single(Function(g) g.GroupDescription = "W16 group")
+        Dim group As ScheduleGroup = ScheduleGroup.GetScheduleGroups().Single(Function(g) g.GroupDescription = "Orders group")
         Assert.Equal(New TimeSpan(22, 30, 0), group.NextRunDate.TimeOfDay)
         Dim groupID As Integer = group.ID
         client.Get("/EditScheduleGroup.aspx?Mode=C&GroupID=" & groupID & "&Tab=3")
-        Assert.Contains("Grouped job W16", client.Html.Substring(client.Html.IndexOf("name=""lbChoosen""")))
+        Assert.Contains("Grouped job", client.Html.Substring(client.Html.IndexOf("name=""lbChoosen""")))
     End Sub
 
     <Fact>
     Public Sub GroupRunNowRunsItsJobs()
-        Dim jobID As Integer = AddJob(AddReport("W16RunNow.rpt"), "Run now group job")
-        Dim groupID As Integer = ScheduleGroup.InsertScheduleGroup(0, "W16 run now", 0, ScheduleJob.Frequency.Daily, Date.Today, Date.Today.AddYears(1),
+        Dim jobID As Integer = AddJob(AddReport("GroupRunNow.rpt"), "Run now group job")
+        Dim groupID As Integer = ScheduleGroup.InsertScheduleGroup(0, "Run now group", 0, ScheduleJob.Frequency.Daily, Date.Today, Date.Today.AddYears(1),
                                                                    9, 0, "AM", 0, 0, 0, 0, Nothing, False, "", "", "", "", "", False, False)
         ScheduleGroupJob.InsertScheduleGroupJob(groupID, jobID)
         ScheduleParameter.InsertScheduleParameter(jobID, "FromDate", "[CurrentDate]", True, True)
         Dim client As SiteClient = SiteClient.SignedOn()
         client.Get("/ScheduleGroups.aspx")
-        Dim row As String = Regex.Matches(client.Html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(r) r.Value.Contains(">W16 run now<")).Value
+        Dim row As String = Regex.Matches(client.Html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(r) r.Value.Contains(">Run now group<")).Value
         client.Post(New Dictionary(Of String, String), "gridScheduledGroups", Regex.Match(row, "btn:btnRun:\d+").Value)
 
         Assert.Contains("The group has been run.", client.Html)
@@ -142,13 +142,13 @@ Public Class SchedulingTests
 
     <Fact>
     Public Sub HistoryShowsAFailedRunItsMessageAndDeletesTheRow()
-        Dim jobID As Integer = AddJob(AddReport("W17History.rpt"), "History job")
+        Dim jobID As Integer = AddJob(AddReport("History.rpt"), "History job")
         Dim historyID As String = Guid.NewGuid.ToString
         ' The row a failed run leaves, written as the scheduler writes it.
         ScheduleHistory.InsertScheduleHistory(historyID, jobID, "", "pdf", "Failed", Date.Now.AddSeconds(-2), Date.Now, "2 sec", "",
                                               "Y", "Logon failed for table Orders", 0, False)
         Dim client As SiteClient = SiteClient.SignedOn()
-        client.Get("/ScheduleHistory.aspx?JobId=" & jobID & "&Folder=SchedulingTests&RptTitle=W17History.rpt")
+        client.Get("/ScheduleHistory.aspx?JobId=" & jobID & "&Folder=SchedulingTests&RptTitle=History.rpt")
         Assert.Contains("Failed", client.Html)
         Assert.Contains("ScheduledError.aspx?ID=" & historyID, client.Html)
 
