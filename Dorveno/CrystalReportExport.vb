@@ -615,7 +615,6 @@ Public Class CrystalReportExport
                     ' exist because UserLogin is read without a check. Otherwise the role ID
                     ' decides which rows are visible.
                     If m_ScheduledJob.UseEachUserInRole = True Then
-                        roleUser = New User
                         roleUser = User.GetUserByID(UserIDFromRole)
 
                         Dim rowSecurity As New ReportRowSecurity(oCrystalReport.Database.Tables, Folder, UserIDFromRole, oCrystalReport.RecordSelectionFormula, roleUser.UserLogin)
