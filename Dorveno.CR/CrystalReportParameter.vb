@@ -133,6 +133,7 @@ Public Class CrystalReportParameter
 
         Dim aV As String(), x As Integer, oRangeValue As ParameterRangeValue
         Dim v1 As Object, v2 As Object
+        Dim oParameterValues As ParameterValues = New ParameterValues()
 
 
         If ParameterName.Length = 0 Or RangeValues Is Nothing Then Exit Sub
@@ -149,13 +150,16 @@ Public Class CrystalReportParameter
             oRangeValue.LowerBoundType = LowerBoundType
             oRangeValue.UpperBoundType = UpperBoundType
 
-            If SubreportName.Length > 0 Then
-                oReport.SetParameterValue(ParameterName, oRangeValue, SubreportName)
-            Else
-                oReport.SetParameterValue(ParameterName, oRangeValue)
-            End If
+            oParameterValues.Add(oRangeValue)
 
         Next
+
+        ' All ranges are collected first and applied in one call, so every range is kept.
+        If SubreportName.Length > 0 Then
+            oReport.DataDefinition.ParameterFields.Item(ParameterName, SubreportName).ApplyCurrentValues(oParameterValues)
+        Else
+            oReport.DataDefinition.ParameterFields.Item(ParameterName).ApplyCurrentValues(oParameterValues)
+        End If
 
     End Sub
 
