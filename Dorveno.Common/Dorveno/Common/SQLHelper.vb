@@ -39,9 +39,10 @@ Public Class SQLHelper : Inherits RSBase
     Public Shared Function ExecuteSQLCommand(ByVal SQL As String) As Integer
         ' return number of affected records
         Dim RecordsAffected As Integer = 0
+        Dim cn As OleDbConnection = Nothing
         Try
             ' open connection
-            Dim cn As OleDbConnection = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
+            cn = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
             ' prepare comand
             If Utilities.IsTraceLogOn() Then
                 Dim TraceLog As New Log("", "")
@@ -57,6 +58,7 @@ Public Class SQLHelper : Inherits RSBase
             cn.Close()
             cn.Dispose()
         Catch eX As Exception
+            If cn IsNot Nothing Then cn.Dispose()
             ' The SQL is logged on error even when tracing is off.
             Dim DBLog As New Log("", "")
             DBLog.WriteEntry("SqlHelper.ExecuteSQLCommand(SQL)", "SQL", SQL)
@@ -74,9 +76,10 @@ Public Class SQLHelper : Inherits RSBase
     ''' </summary>
     Public Shared Function GetDataReader(ByVal SQL As String) As OleDbDataReader
         Dim dr As OleDbDataReader
+        Dim cn As OleDbConnection = Nothing
         Try
             ' get DB connection string
-            Dim cn As OleDbConnection = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
+            cn = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
             cn.Open()
             ' prepare comand
             Dim cmd As OleDbCommand = New OleDbCommand(SQL, cn)
@@ -91,6 +94,7 @@ Public Class SQLHelper : Inherits RSBase
             ' return reader
             Return dr
         Catch eX As Exception
+            If cn IsNot Nothing Then cn.Dispose()
             Dim DBLog As New Log("", "")
             DBLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "SQL", SQL)
             DBLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "Exception", eX.Message)
