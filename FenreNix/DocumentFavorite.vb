@@ -205,6 +205,7 @@ Public Class DocumentFavorite
         Dim ret As Boolean = SiteProvider.GeneralData.DeleteDocumentFavoriteByUserID(userID)
 
         PurgeCacheItems("documentFavorite_User" & userID.ToString())
+        PurgeCacheItems("documentFavorite_ID")
         Return ret
     End Function
 
