@@ -339,7 +339,7 @@ Public Class DocumentFolder
             ' Removes the root name and the separator after it, e.g. "Reports\Sales\Q1"
             ' becomes "Sales\Q1" when the root is "Reports".
             If FullPath.StartsWith(DorvenoPrefix) Then
-                FullPath = FullPath.Substring(DorvenoPrefix.Length + 1)
+                FullPath = FullPath.Substring(Math.Min(DorvenoPrefix.Length + 1, FullPath.Length))
             End If
         End If
 
@@ -498,8 +498,8 @@ Public Class DocumentFolder
                 Dim DestPath As String = ""
                 Try
                     ' Get the paths
-                    SourcePath = String.Format("{0}\ReportFolders\{1}", System.Configuration.ConfigurationManager.AppSettings("BasePath"), DocumentFolder.GetFullFolderPath(FolderName, oDocFolder.ParentID, False, "\"))
-                    DestPath = String.Format("{0}\ReportFolders\{1}", System.Configuration.ConfigurationManager.AppSettings("BasePath"), DocumentFolder.GetFullFolderPath(FolderName, ParentID, False, "\"))
+                    SourcePath = String.Format("{0}\ReportFolders\{1}", System.Configuration.ConfigurationManager.AppSettings("BasePath"), DocumentFolder.GetFullFolderPath(oDocFolder.FolderName, oDocFolder.ParentID, False, "\"))
+                    DestPath = String.Format("{0}\ReportFolders\{1}", System.Configuration.ConfigurationManager.AppSettings("BasePath"), DocumentFolder.GetFullFolderPath(oDocFolder.FolderName, ParentID, False, "\"))
                     ' The move is refused before touching the disk if either resolved path
                     ' leaves ReportFolders, so a name containing "..\" cannot relocate a
                     ' directory elsewhere under BasePath.
@@ -517,6 +517,9 @@ Public Class DocumentFolder
                 Catch ex As Exception
                     ' Setup the error
                     bFolderUpdateErrors = True
+                    ' Keep the stored parent and name matching the directory on disk
+                    ParentID = oDocFolder.ParentID
+                    FolderName = oDocFolder.FolderName
 
                     ' Log the error
                     Dim Logger As New Common.Log("", "", "")
@@ -564,6 +567,9 @@ Public Class DocumentFolder
                         Logger.WriteComment(String.Format("Renamed folder from {0} to {1}", SourcePath, DestPath))
                         Logger.Close()
                     Catch ex As Exception
+                        ' Keep the stored name matching the directory on disk
+                        FolderName = oDocFolder.FolderName
+
                         ' Log the error
                         Dim Logger As New Common.Log("", "", "")
                         Logger.WriteEntry("ReportFolder.UpdateFolder", "Error renaming the folder", String.Format("Renaming from {0} to {1}", SourcePath, DestPath))
@@ -617,12 +623,14 @@ Public Class DocumentFolder
         For Each rf As DocumentFolder In ReportFolders
             'If the parentid is not the same as the folder id then we will delete the child folders of this folder
             If rf.ID <> rf.ParentID Then
-                DocumentFolder.DeleteFromDB(rf.ID, False)
+                If DocumentFolder.DeleteFromDB(rf.ID, False) <> 1 Then
+                    FolderDeleteErrors = True
+                End If
             End If
         Next
 
         ' Delete the physical directory
-        If DeletePhysicalFolder = True Then
+        If DeletePhysicalFolder = True AndAlso FolderDeleteErrors = False Then
             ' Computed from this folder's parent chain, which the child deletes above do not
             ' touch.
             Dim FullFolderPath As String = DocumentFolder.GetPath(folderID)
