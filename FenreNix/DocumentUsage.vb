@@ -174,10 +174,10 @@ Public Class DocumentUsage
         ' First query uses the admin role ID found above.
         Dim ds = SiteProvider.GeneralData.GetLastRunList(documentID, userID, adminRoleID)
 
-        ' For a given user, the same list is fetched again with admin role ID 0, and its rows
-        ' are appended to the first table. Example: 3 rows plus 2 rows gives 5 rows, with no
-        ' de-duplication.
-        If userID > 0 Then
+        ' For a user with an administrator role, the same list is fetched again with admin role
+        ' ID 0, and its rows are appended to the first table. Example: 3 rows plus 2 rows gives
+        ' 5 rows, with no de-duplication.
+        If userID > 0 AndAlso adminRoleID > 0 Then
             adminRoleID = 0
             Dim dt = SiteProvider.GeneralData.GetLastRunList(documentID, userID, adminRoleID).Tables(0)
             If dt.Rows.Count > 0 Then
@@ -221,7 +221,7 @@ Public Class DocumentUsage
 
         ' As in GetLastRunList, rows from the query with admin role ID 0 are appended
         ' unchanged to the first result.
-        If userID > 0 Then
+        If userID > 0 AndAlso adminRoleID > 0 Then
             adminRoleID = 0
             Dim dt = SiteProvider.GeneralData.GetDocumentUserList(documentID, userID, adminRoleID).Tables(0)
             If dt.Rows.Count > 0 Then
