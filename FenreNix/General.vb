@@ -427,7 +427,7 @@ Public Class Document
 
         ' If the file could not be removed, every database row below is left in place and the
         ' document still exists. If the file was removed but a later step throws, the file is
-        ' gone, the remaining rows stay, and the error is only logged.
+        ' gone, the remaining rows stay, and the error is logged.
         If Not deleteFromDbOnly Then
             Try
                 'delete the document's dynamicParameters
@@ -511,6 +511,7 @@ Public Class Document
 
                 'delete the document from the database
                 DAL.SiteProvider.GeneralData.DeleteDocumentByID(docID)
+                PurgeCacheItems("document")
 
                 ' This entry is written only when every step above completed without throwing.
                 Dim log As New Common.Log("", "", "")
@@ -518,6 +519,7 @@ Public Class Document
                 log.Close()
 
             Catch ex As Exception
+                deleteFromDbOnly = True
                 Dim log As New Common.Log("", "", "")
                 log.WriteEntry("Report.DeleteFromDb", "Error deleting file from the database: ", FilePath & "DocID: " & docID)
                 log.WriteEntry("Report.DeleteFromDb", "Exception", ex.Message)
@@ -533,9 +535,9 @@ Public Class Document
             End Try
         End If
 
-        ' Every path ends here, so the result does not tell the caller whether the file or any
-        ' row was removed; only the log does.
-        Return True
+        ' Every path ends here; the result is False when the file or any database step failed,
+        ' and the log holds the details.
+        Return Not deleteFromDbOnly
     End Function
 
     <System.ComponentModel.DataObjectMethodAttribute(System.ComponentModel.DataObjectMethodType.[Select], False)>
@@ -655,7 +657,7 @@ Public Class Document
         Dim filePath As String = ""
         Dim newFilePath As String = ""
         Try
-            If Not docName.StartsWith("http://") Then
+            If Not docName.StartsWith("http://") AndAlso Not docName.StartsWith("https://") Then
                 filePath = String.Format("{0}\ReportFolders\{1}\{2}", System.Configuration.ConfigurationManager.AppSettings.Item("BasePath"), DocumentFolder.GetFullFolderPath(folderID, False, "\"), docName)
                 newFilePath = String.Format("{0}\ReportFolders\{1}\{2}", System.Configuration.ConfigurationManager.AppSettings.Item("BasePath"), DocumentFolder.GetFullFolderPath(newFolderID, False, "\"), docName)
 
