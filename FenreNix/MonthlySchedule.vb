@@ -184,8 +184,8 @@ Public Class MonthlySchedule
             ' A Nothing result or an ID of 0 or less counts as absent.
             success = SiteProvider.GeneralData.UpdateMonthlySchedule(details)
         Else
-            ' The insert's return value is not kept, so on this path the method returns True.
-            SiteProvider.GeneralData.InsertMonthlySchedule(details)
+            ' The insert counts as successful only when its return value is greater than 0.
+            success = SiteProvider.GeneralData.InsertMonthlySchedule(details) > 0
         End If
 
         ' The purge runs on both the update and the insert path.
