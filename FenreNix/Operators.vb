@@ -93,8 +93,9 @@ Public Class Operators
         Dim cacheKey As String = "operators"
 
         ' A cached list is returned only when caching is enabled and the entry is not Nothing.
-        If Settings.Report.EnableCaching AndAlso Not IsNothing(Cache(cacheKey)) Then
-            Return DirectCast(Cache(cacheKey), List(Of Operators))
+        Dim cached As Object = If(Settings.Report.EnableCaching, Cache(cacheKey), Nothing)
+        If Not IsNothing(cached) Then
+            Return DirectCast(cached, List(Of Operators))
         Else
             Dim results As List(Of Operators) =
                     GetOperatorListFromOperatorDetailsList(SiteProvider.GeneralData.GetAlertOperators())
