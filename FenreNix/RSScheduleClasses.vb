@@ -581,7 +581,7 @@ Public Class ScheduleOption
 
         ' The description is appended with no separator, so job 42 and "Format" give
         ' "scheduleOption_JobID42Format". DeleteScheduleOptionByJobIDAndDescription purges
-        ' exactly this key.
+        ' it with the job's other option keys.
         Dim newCacheKey As String = "scheduleOption_JobID" & jobID.ToString & optionDescription
 
         Dim OptionValue As String = ""
@@ -633,8 +633,9 @@ Public Class ScheduleOption
     Public Shared Function DeleteScheduleOptionByJobIDAndDescription(ByVal jobID As Integer, ByVal optionDescription As String) As Boolean
         Dim result As Boolean = _
             SiteProvider.GeneralData.DeleteScheduleOptionByJobIDAndDescription(jobID, optionDescription)
-        ' This purges only the single-value key for this job and description pair.
-        PurgeCacheItems("scheduleOption_JobID" & jobID.ToString & optionDescription)
+        ' Purges by the shared option key prefix text for this job, and the ID-keyed entries.
+        PurgeCacheItems("scheduleOption_JobID" & jobID.ToString)
+        PurgeCacheItems("scheduleOption_ID")
         Return result
     End Function
 
@@ -642,8 +643,9 @@ Public Class ScheduleOption
     Public Shared Function DeleteScheduleOptionByJobID(ByVal jobID As Integer) As Boolean
         Dim result As Boolean = _
             SiteProvider.GeneralData.DeleteScheduleOptionByJobID(jobID)
-        ' Purges by the shared option key prefix text for this job.
+        ' Purges by the shared option key prefix text for this job, and the ID-keyed entries.
         PurgeCacheItems("scheduleOption_JobID" & jobID.ToString)
+        PurgeCacheItems("scheduleOption_ID")
         Return result
     End Function
 
