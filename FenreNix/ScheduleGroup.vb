@@ -156,11 +156,11 @@ Public Class ScheduleGroup
     Public ReadOnly Property [StartTime]() As String
         Get
             Dim results As String = ""
-            ' Only a zero minute is padded, so hour 9 with minute 5 shows as "9:5 PM".
+            ' Minutes are padded to two digits, so hour 9 with minute 5 shows as "9:05 PM".
             If Me.StartTimeMinute = 0 Then
                 results = String.Format("{0}:00 {1}", Me.StartTimeHour, Me._StartTimeAmPm)
             Else
-                results = String.Format("{0}:{1} {2}", Me.StartTimeHour, Me.StartTimeMinute, Me._StartTimeAmPm)
+                results = String.Format("{0}:{1:00} {2}", Me.StartTimeHour, Me.StartTimeMinute, Me._StartTimeAmPm)
             End If
             Return results
         End Get
@@ -371,13 +371,13 @@ Public Class ScheduleGroup
 
             Select Case Me._Frequency
                 Case Frequency.Daily
-                    Dim foundDayToRun As Boolean = False
+                    Dim foundDayToRun As Boolean = (Me.DaysToRun.Length = 0)
                     If Me.DaysToRun.Length > 0 Then
                         Dim daysToRunArray() As String = Split(Me.DaysToRun, ",")
                         ' Same weekday rule as in NextScheduledRun: the checked moment's
                         ' weekday 0 (Sunday) matches the stored value 7. An empty DaysToRun
-                        ' leaves foundDayToRun False, so a daily job with no days never
-                        ' reports due here.
+                        ' sets foundDayToRun True, so a daily job with no days is due every
+                        ' day, as in NextScheduledRun.
                         Dim todaysValue As Integer = CInt(Me.ActualStartDate.DayOfWeek)
                         For i As Integer = 0 To daysToRunArray.Length - 1 Step 1
                             If todaysValue = 0 Then
@@ -405,7 +405,7 @@ Public Class ScheduleGroup
                         results = True
                     End If
                 Case Frequency.Weekly
-                    If Me.ActualStartDate.DayOfWeek = previousDate.DayOfWeek Then
+                    If Me.ActualStartDate.DayOfWeek = Me.StartDate.DayOfWeek Then
                         'If true, then make sure today is the day of the week the job should be run each week
                         If Me.IsCorrectTime Then
                             results = True
@@ -1020,8 +1020,8 @@ Public Class ScheduleGroup
     Private Function IsCorrectTime() As Boolean   ' returns a boolean indicating whether or not the current time is the correct time for the job to run.
         Dim startDateHourAmPm As String = ""
         Dim startDateHour As Integer = 0
-        ' Hours 13 to 23 become 1 to 11 PM. 12 stays 12 PM. Hours 0 to 11 keep their number
-        ' with AM, so midnight is 0 AM.
+        ' Hours 13 to 23 become 1 to 11 PM. 12 stays 12 PM. Hours 1 to 11 keep their number
+        ' with AM, and midnight is 12 AM.
         If Me.ActualStartDate.Hour > 12 Then
             startDateHour = Me.ActualStartDate.Hour - 12
             startDateHourAmPm = "PM"
@@ -1029,7 +1029,7 @@ Public Class ScheduleGroup
             startDateHour = Me.ActualStartDate.Hour
             startDateHourAmPm = "PM"
         Else
-            startDateHour = Me.ActualStartDate.Hour
+            startDateHour = If(Me.ActualStartDate.Hour = 0, 12, Me.ActualStartDate.Hour)
             startDateHourAmPm = "AM"
         End If
         If startDateHour = Me.StartTimeHour Then
@@ -1101,12 +1101,12 @@ Public Class ScheduleGroup
         Dim results As Boolean = False
 
         Dim currentMonth As Integer = Me.ActualStartDate.Month
-        'this confirms that the current month is the first month
-        'of a quarterly period e.g. 1,4,7, or 10.
+        'this confirms that the current month is the first or last month
+        'of a quarterly period e.g. 1,4,7, or 10 and 3,6,9, or 12.
         'Each Quarter only runs once.
         Select Case currentMonth
-            ' Only months 1, 4, 7 and 10 can be due. In those months the same day and time
-            ' rules as First in the monthly check apply.
+            ' First can be due only in months 1, 4, 7 and 10, under the same day and time
+            ' rules as First in the monthly check.
             Case 1, 4, 7, 10
 
                 Select Case Me.VariableInterval
@@ -1120,6 +1120,20 @@ Public Class ScheduleGroup
                                 End If
                             Case Else
                                 results = Me.IsFirstDayOfWeek(CType(Me.VariableTarget, DayOfWeek))
+                        End Select
+                End Select
+            Case 3, 6, 9, 12
+                Select Case Me.VariableInterval
+                    Case VariableIntervalEnum.Last
+                        Select Case Me.VariableTarget
+                            Case VariableTargetEnum.Day
+                                If Date.DaysInMonth(Me.ActualStartDate.Year, Me.ActualStartDate.Month) = Me.ActualStartDate.Day Then
+                                    If Me.IsCorrectTime Then
+                                        results = True
+                                    End If
+                                End If
+                            Case Else
+                                results = Me.IsLastDayOfWeek(CType(Me.VariableTarget, DayOfWeek))
                         End Select
                 End Select
         End Select
@@ -1281,8 +1295,10 @@ Public Class ScheduleGroup
 
     <DataObjectMethod(DataObjectMethodType.Update, False)>
     Public Shared Function UpdateNextRunDate(ByVal nextRunDate As DateTime, ByVal groupID As Integer) As Boolean
-        ' Only this write skips the cache purge.
-        Return SiteProvider.GeneralData.UpdateNextRunDateforGroups(nextRunDate, groupID)
+        ' Purges the cached groups after the write, as the other writes do.
+        Dim results As Boolean = SiteProvider.GeneralData.UpdateNextRunDateforGroups(nextRunDate, groupID)
+        PurgeCacheItems("scheduleGroup")
+        Return results
     End Function
 
 #End Region
