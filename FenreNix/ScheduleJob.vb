@@ -686,16 +686,15 @@ Public ReadOnly Property NextScheduledRun(Optional ByVal mode As String = "") As
                                     ' need to be changed
                                     If testRunTime < RunTime Then
                                         ' This date has no time part, and the start time is
-                                        ' put back at the end of the branch. AddMonths keeps
-                                        ' the day number when the next month has it and
-                                        ' otherwise clamps to that month's last day, so 31
-                                        ' January becomes 28 or 29 February. The backward walk
-                                        ' starts from that day.
-                                        testRunTime = DateTime.Parse(String.Format("{0}/{1}/{2}", RunTime.Year, RunTime.Month, daysInMonth))
+                                        ' put back at the end of the branch. The date moves to
+                                        ' the 1st of the next month and then to that month's
+                                        ' last day. The backward walk starts from that day.
+                                        testRunTime = DateTime.Parse(String.Format("{0}/{1}/1", RunTime.Year, RunTime.Month))
                                         testRunTime = testRunTime.AddMonths(1)
 
                                         ' figure out the new DaysInMonth
                                         daysInMonth = DateTime.DaysInMonth(testRunTime.Year, testRunTime.Month)
+                                        testRunTime = testRunTime.AddDays(daysInMonth - 1)
 
                                         For i = daysInMonth To 1 Step -1
                                             If testRunTime.DayOfWeek = dow Then
@@ -737,6 +736,8 @@ Public ReadOnly Property NextScheduledRun(Optional ByVal mode As String = "") As
                 ' becomes 15. The "PM" test is case-sensitive, and 12 PM stays 12.
                 If Me.StartTimeAmPm = "PM" AndAlso startHour < 12 Then
                     startHour = startHour + 12
+                ElseIf Me.StartTimeAmPm = "AM" AndAlso startHour = 12 Then
+                    startHour = 0
                 End If
 
                 ' first, determine what quarter RunTime is in; then
