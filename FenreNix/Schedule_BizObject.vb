@@ -619,10 +619,10 @@ Public Class ScheduleHistory
 
 		' Cache.
 		Dim key As String = "scheduleHistory_HistoryID" & historyID
-		' The whole record is cached under the history ID, but only its HistoryID is returned.
+		' The whole record is cached under the history ID, but only its CurrentInstance is returned.
 		' Inserts, deletes and current-instance updates for that history ID purge this key.
 		If Settings.Report.EnableCaching AndAlso Not IsNothing(BizObject.Cache(key)) Then
-			Return CType(BizObject.Cache(key), ScheduleHistory).HistoryID
+			Return CType(BizObject.Cache(key), ScheduleHistory).CurrentInstance
 		End If
 		' END Cache.
 
@@ -634,7 +634,10 @@ Public Class ScheduleHistory
 		CacheData(key, history)
 		' END Cache.
 
-		Return history.HistoryID
+		If IsNothing(history) Then
+			Return Nothing
+		End If
+		Return history.CurrentInstance
 	End Function
 
 	''' <summary>
@@ -792,8 +795,14 @@ Public Shared Function UpdateCurrentInstance(ByVal historyID As String, ByVal jo
 
 			If history.CurrentInstance = "Y" Then
 				' This runs after the row is gone, using the job ID captured before deletion.
-				' Only a deleted row flagged "Y" triggers it.
-				UpdateCurrentInstance(historyID, history.JobID)
+				' Only a deleted row flagged "Y" triggers it. The newest remaining successful run
+				' of the job becomes its current instance.
+				For Each remaining As ScheduleHistory In GetScheduleHistoryByJobID(history.JobID)
+					If remaining.Status = "Success" Then
+						UpdateCurrentInstance(remaining.HistoryID, history.JobID)
+						Exit For
+					End If
+				Next
 			End If
 			' True means the record was found. The result of the provider's delete is not
 			' checked.
