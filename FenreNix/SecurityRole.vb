@@ -167,7 +167,9 @@ Public Class SecurityRole
             _result = CType(Cache.Item(_cacheKey), ListDictionary)
         Else
 
-            Dim _roleDBValue As Integer = GetSecurityRoleFromSecurityRoleDetails(DAL.SiteProvider.GeneralData.GetSecurityRoleByID(roleID)).AdminRibbonDisplay
+            Dim _role As SecurityRole = GetSecurityRoleFromSecurityRoleDetails(DAL.SiteProvider.GeneralData.GetSecurityRoleByID(roleID))
+            Dim _roleDBValue As Integer = 0
+            If Not IsNothing(_role) Then _roleDBValue = _role.AdminRibbonDisplay
             ' Decodes the mask from the highest known bit 0x200 down to 0x1. Each set bit adds
             ' one entry, named for its menu area, with the bit as its value, highest bit
             ' first. For example, 37 = 0x20 + 0x4 + 0x1 gives "Log Files", "Database
@@ -315,8 +317,8 @@ Public Class SecurityRole
 
     Public Shared Function RoleExistsInDB(ByVal Role As String) As Boolean
         Dim _result As Boolean
-        ' Keyed by role name. For example, "Editors" gives "securityRole_Editors".
-        Dim _cacheKey As String = "securityRole_" & Role
+        ' Keyed by role name. For example, "Editors" gives "securityRoleExists_Editors".
+        Dim _cacheKey As String = "securityRoleExists_" & Role
 
         If Globals.Settings.Report.EnableCaching AndAlso Not IsNothing(Cache.Item(_cacheKey)) Then
             ' A cached False is a boxed Boolean, not Nothing, so it counts as a hit just like
@@ -382,10 +384,11 @@ Public Class SecurityRole
         Dim _securityRole As New SecurityRoleDetails(id, role, description, superUser, administrator, publisher, scheduler, adminRibbonDisplay)
 
         Dim _result As Boolean = DAL.SiteProvider.GeneralData.UpdateSecurityRole(_securityRole)
-        ' These keys match GetSecurityRoleByID and the full list shared by GetSecurityRoles
-        ' and GetSecurityRolesForGrid. The database write runs first, so a failed update
-        ' purges nothing.
+        ' These keys match GetSecurityRoleByID, GetAdminRibbonDisplay and the full list shared
+        ' by GetSecurityRoles and GetSecurityRolesForGrid. The database write runs first, so
+        ' a failed update purges nothing.
         PurgeCacheItems("securityRole_ID" & id.ToString())
+        PurgeCacheItems("ribbonDisplay_RoleID" & id.ToString() & "Dictionary")
         PurgeCacheItems("securityRole")
 
         Return _result
