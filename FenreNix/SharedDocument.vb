@@ -86,8 +86,8 @@ Public Class SharedDocument
         Dim _result As Integer = DAL.SiteProvider.GeneralData.InsertSharedDocument(_record)
 
         ' The purge runs only after the insert returns, so nothing is purged if the insert
-        ' throws. Document 5 in folder 12 gives "documentOption_DocumentID5_FolderID12".
-        PurgeCacheItems("documentOption_DocumentID" & documentID.ToString() & "_FolderID" & folderID)
+        ' throws. Folder 12 gives "sharedDocument_FolderID12".
+        PurgeCacheItems("sharedDocument_FolderID" & folderID.ToString)
 
         Return _result
 
