@@ -39,7 +39,7 @@ Public Class TraceLog
         Dim _file As FileInfo = New FileInfo(_filePath)
 
         FileName = traceLogFileName
-        FileSize = _file.Length
+        FileSize = If(_file.Exists, _file.Length, 0L)
         LastWriteTime = _file.LastWriteTime
         FullPath = _file.FullName
         Exists = _file.Exists
@@ -86,7 +86,7 @@ Public Class TraceLog
     Private Shared Function GetTraceLogFromFileInfo(ByVal logFile As FileInfo) As TraceLog
         If IsNothing(logFile) Then Return Nothing
 
-        Return New TraceLog(logFile.Name, logFile.Length, logFile.LastWriteTime, logFile.FullName, logFile.Exists)
+        Return New TraceLog(logFile.Name, If(logFile.Exists, logFile.Length, 0L), logFile.LastWriteTime, logFile.FullName, logFile.Exists)
     End Function
 
     Private Shared Function GetTraceLogListFromDirectoryFiles(ByVal files As FileInfo()) As List(Of TraceLog)
