@@ -64,8 +64,8 @@ Public Class UserOption
         Else
             Return New UserOption(record.ID,
                        record.UserID,
-                       record.OptionValue,
-                       record.OptionDescription)
+                       record.OptionDescription,
+                       record.OptionValue)
         End If
     End Function
 
@@ -153,12 +153,12 @@ Public Class UserOption
 
     <DataObjectMethod(DataObjectMethodType.Delete, True)>
     Public Shared Function DeleteUserOptionByUserIDAndDescription(ByVal userID As Integer, ByVal optionDescription As String) As Boolean
-        ' The purge afterwards names the single description key, for example
-        ' "userOption_UserID5Theme".
+        ' The purge afterwards uses the per-user prefix, for example
+        ' "userOption_UserID5", which covers the list key and every description key.
         Dim result As Boolean = SiteProvider.GeneralData.DeleteUserOptionByUserIDAndDescription(userID, optionDescription)
 
         'Invalidate the cache
-        PurgeCacheItems("userOption_UserID" & userID.ToString & optionDescription)
+        PurgeCacheItems("userOption_UserID" & userID.ToString)
 
         Return result
     End Function
@@ -171,6 +171,7 @@ Public Class UserOption
 
         'Invalidate the cache
         PurgeCacheItems("userOption_UserID" & userID.ToString)
+        PurgeCacheItems("userOption_ID")
 
         Return result
     End Function
