@@ -346,6 +346,10 @@ Public Class User
         End If
 
         If Not IsNothing(output) Then
+            output._IsSuperUser = False
+            output._IsAdministrator = False
+            output._IsPublisher = False
+            output._IsScheduler = False
 
 
             ' Query for the data from the DAL
@@ -392,6 +396,10 @@ Public Class User
         End If
 
         If Not IsNothing(output) Then
+            output._IsSuperUser = False
+            output._IsAdministrator = False
+            output._IsPublisher = False
+            output._IsScheduler = False
 
 
             ' Query for the data from the DAL
@@ -443,6 +451,10 @@ Public Class User
         End If
 
         If Not IsNothing(output) Then
+            output._IsSuperUser = False
+            output._IsAdministrator = False
+            output._IsPublisher = False
+            output._IsScheduler = False
 
 
             ' Query for the data from the DAL
@@ -584,6 +596,7 @@ Public Class User
 
 
         deletedUser = User.GetUserByID(ID)
+        If IsNothing(deletedUser) Then Return False
         loginName = deletedUser.UserLogin
 
         'delete all references to the user firsts
@@ -643,7 +656,7 @@ Public Class User
         ' Call the DAL to update the record
         Dim recordsAffected As Integer = JalnoNix.SiteProvider.GeneralData.UpdatePassword(Password, UserID)
         ' Purge cache items
-        BizObject.PurgeCacheItems("user_ID" & UserID)
+        BizObject.PurgeCacheItems("user")
         Return recordsAffected
     End Function
 
