@@ -226,7 +226,7 @@ Namespace AccessClient
                 cn.Open()
                 Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return (result = 1)
+                Return (result >= 1)
             End Using
 
         End Function
@@ -244,7 +244,7 @@ Namespace AccessClient
                 cn.Open()
                 Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return (result = 1)
+                Return (result >= 1)
             End Using
 
         End Function
@@ -262,7 +262,7 @@ Namespace AccessClient
                 cn.Open()
                 Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return (result = 1)
+                Return (result >= 1)
             End Using
 
         End Function
@@ -306,7 +306,7 @@ Namespace AccessClient
                 cn.Open()
                 Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return (result = 1)
+                Return (result >= 1)
             End Using
 
         End Function
@@ -324,7 +324,7 @@ Namespace AccessClient
                 cn.Open()
                 Dim result As Integer = ExecuteNonQuery(cmd)
 
-                Return (result = 1)
+                Return (result >= 1)
             End Using
 
         End Function
@@ -375,6 +375,8 @@ Namespace AccessClient
                 roleIDList = StrReverse(roleIDList)
                 roleIDList = roleIDList.Remove(0, 1)
                 roleIDList = StrReverse(roleIDList)
+            Else
+                Return New List(Of UserDetails)
             End If
 
             Dim sqlQuery As String = "SELECT DISTINCT Users.* FROM Users INNER JOIN UserRoles ON Users.UserID = UserRoles.AssignedUserID WHERE UserRoles.AssignedUserID > 0 AND RoleID IN (" & roleIDList & ") ORDER BY Users.[User] ASC"
