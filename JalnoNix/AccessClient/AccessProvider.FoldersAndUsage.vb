@@ -13,8 +13,8 @@ Namespace AccessClient
     Inherits RSProvider
 
     ''' <summary>
-    ''' Removes every favourite entry for the report. True only when exactly one row was removed;
-    ''' none or several both give False.
+    ''' Removes every favourite entry for the report. True when at least one row was removed;
+    ''' none gives False.
     ''' </summary>
     Public Overrides Function DeleteDocumentFavoriteByDocumentID(ByVal documentID As Int32) As Boolean
 
@@ -30,7 +30,7 @@ Namespace AccessClient
 
         mcnMain.Open()
 
-        retVal = Me.ExecuteNonQuery(mcmd) = 1
+        retVal = Me.ExecuteNonQuery(mcmd) > 0
       End Using
 
       Return retVal
@@ -441,12 +441,13 @@ Namespace AccessClient
       Dim sqlCommand As String = ""
 
       ' Builds an Access date literal as year/month/day without zero padding, from the local
-      ' clock. The range runs from midnight to 23:59:59 of the same day, so all of today's runs
-      ' are counted.
+      ' clock. The range runs from midnight up to, but not including, the next midnight, so all
+      ' of today's runs are counted.
       todaysDate = Now.Year & "/" & Now.Month & "/" & Now.Day
+      Dim nextDay As Date = Now.Date.AddDays(1)
       ' The date goes into the SQL text between # delimiters rather than as a parameter, so the
       ' command has no parameters to bind.
-      sqlCommand = "SELECT Count([DocumentUsageID]) AS DocCount FROM DocumentUsage WHERE RunDate Between #" & todaysDate & "# And #" & todaysDate & " 23:59:59#"
+      sqlCommand = "SELECT Count([DocumentUsageID]) AS DocCount FROM DocumentUsage WHERE RunDate >= #" & todaysDate & "# And RunDate < #" & nextDay.Year & "/" & nextDay.Month & "/" & nextDay.Day & "#"
 
       Using mcnMain As OleDbConnection = New OleDbConnection(ConnectionString)
         Dim mcmd As OleDbCommand = New OleDbCommand(sqlCommand, mcnMain)
@@ -548,8 +549,8 @@ Namespace AccessClient
 
 
       If userID > 0 AndAlso roleID = 0 Then
-        sqlCommand = "SELECT Users.FirstName, Users.LastName, Users.Email, Count(RunDate) AS CountOfRunDate, Max(RunDate) AS MaxOfRunDate FROM Roles INNER JOIN ((Users INNER JOIN " & _
-                                     "UserRoles ON Users.UserID = UserRoles.AssignedUserID) INNER JOIN DocumentUsage ON Users.UserID = DocumentUsage.UserID) ON Roles.RoleID = UserRoles.RoleID WHERE DocumentUsage.UserID = @UserID AND DocumentUsage.DocumentID = @DocumentID GROUP BY Users.FirstName, Users.LastName, Users.Email ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC "
+        sqlCommand = "SELECT Users.FirstName, Users.LastName, Users.Email, Count(RunDate) AS CountOfRunDate, Max(RunDate) AS MaxOfRunDate FROM DocumentUsage INNER JOIN Users ON " & _
+                                     "DocumentUsage.UserID = Users.UserID WHERE DocumentUsage.UserID = @UserID AND DocumentUsage.DocumentID = @DocumentID GROUP BY Users.FirstName, Users.LastName, Users.Email ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC "
       ElseIf userID > 0 AndAlso roleID > 0 Then
         sqlCommand = "SELECT Users.FirstName, Users.LastName, Users.Email, Count(RunDate) AS CountOfRunDate, Max(RunDate) AS MaxOfRunDate FROM Roles INNER JOIN ((Users INNER JOIN " & _
                                     "UserRoles ON Users.UserID = UserRoles.AssignedUserID) INNER JOIN DocumentUsage ON Users.UserID = DocumentUsage.UserID) ON Roles.RoleID = UserRoles.RoleID WHERE UserRoles.RoleID = @RoleID AND DocumentUsage.DocumentID = @DocumentID GROUP BY Users.FirstName, Users.LastName, Users.Email ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC "
@@ -643,8 +644,8 @@ Namespace AccessClient
                               "Reports.ReportType ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
       Else
         sqlCommand = "SELECT DocumentUsage.DocumentID, Reports.Title, Reports.ReportType, Count(DocumentUsage.RunDate) AS CountOfRunDate, Max(DocumentUsage.RunDate) AS MaxOfRunDate " & _
-                              "FROM ((DocumentUsage INNER JOIN Reports ON DocumentUsage.DocumentID = Reports.ReportID) INNER JOIN (Roles INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID) " & _
-                              "On Reports.FolderID = FolderSecurity.FolderID) INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID WHERE UserRoles.UserID = @UserID GROUP BY DocumentUsage.DocumentID, Reports.Title, " & _
+                              "FROM DocumentUsage INNER JOIN Reports ON DocumentUsage.DocumentID = Reports.ReportID WHERE Reports.FolderID IN (SELECT FolderSecurity.FolderID FROM (Roles INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID) " & _
+                              "INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID WHERE UserRoles.UserID = @UserID) GROUP BY DocumentUsage.DocumentID, Reports.Title, " & _
                               "Reports.ReportType ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
       End If
 
@@ -704,8 +705,8 @@ Namespace AccessClient
     End Function
 
     ''' <summary>
-    ''' Removes all usage rows for the report. True only when exactly one row was deleted, so a
-    ''' report run several times reports False even though its rows are gone.
+    ''' Removes all usage rows for the report. True when at least one row was deleted, and
+    ''' False for a report that never ran.
     ''' </summary>
     Public Overrides Function DeleteDocumentUsageByDocID(ByVal documentID As Int32) As Boolean
       Dim retVal As Boolean
@@ -719,7 +720,7 @@ Namespace AccessClient
 
         mcnMain.Open()
 
-        retVal = Me.ExecuteNonQuery(mcmd) = 1
+        retVal = Me.ExecuteNonQuery(mcmd) > 0
       End Using
 
       Return retVal
