@@ -594,6 +594,10 @@ Namespace AccessClient
         Next
       End If
 
+      If roleIDs.Count = 0 Then
+        Return New List(Of RowSecurityDetails)
+      End If
+
       Dim CommandText As String = "SELECT RowSecurity.*, Roles.Role, Folders.Folder " & _
                                   "FROM Folders INNER JOIN (Roles INNER JOIN RowSecurity ON Roles.RoleID = RowSecurity.RoleID) ON " & _
                                   "Folders.FolderID = RowSecurity.FolderID " & _
@@ -746,9 +750,9 @@ Namespace AccessClient
 
         Dim intRowsAffected As Integer = Me.ExecuteNonQuery(command)
 
-        ' Every rule for the role is deleted, but True is returned only when exactly one row was
-        ' removed. Zero rows, or two or more, give False.
-        Return (intRowsAffected = 1)
+        ' Every rule for the role is deleted. True is returned when at least one row was
+        ' removed. Zero rows give False.
+        Return (intRowsAffected > 0)
 
       End Using
 
@@ -768,9 +772,9 @@ Namespace AccessClient
 
         Dim intRowsAffected As Integer = Me.ExecuteNonQuery(command)
 
-        ' Every rule for the folder is deleted. The result is True only when exactly one row was
+        ' Every rule for the folder is deleted. The result is True when at least one row was
         ' removed.
-        Return (intRowsAffected = 1)
+        Return (intRowsAffected > 0)
 
       End Using
 
