@@ -115,26 +115,27 @@ Namespace AccessClient
         End Function
 
         ''' <summary>
-        ''' Updates only the name, description and modified date. GridLayout, ModifiedBy and the
+        ''' Updates only the name, description, modified by and modified date. GridLayout and the
         ''' default flag are not in the SET clause.
         ''' </summary>
         Public Overrides Function UpdateScheduleLayout(scheduleLayout As ScheduleLayoutDetails) As Boolean
 
-            Dim query As String = "UPDATE ScheduleLayout SET LayoutName = @LayoutName, Description = @Description, ModifiedDate = @ModifiedDate WHERE ScheduleLayoutID = @ScheduleLayoutID"
+            Dim query As String = "UPDATE ScheduleLayout SET LayoutName = @LayoutName, Description = @Description, ModifiedBy = @ModifiedBy, ModifiedDate = @ModifiedDate WHERE ScheduleLayoutID = @ScheduleLayoutID"
 
             Using connection As New OleDbConnection(ConnectionString)
                 Dim command As New OleDbCommand(query, connection)
                 command.CommandType = CommandType.Text
 
                 ' These must be added in the order their placeholders appear in the SQL
-                ' (LayoutName, Description, ModifiedDate, ScheduleLayoutID), because OleDb ignores
-                ' the names.
+                ' (LayoutName, Description, ModifiedBy, ModifiedDate, ScheduleLayoutID), because
+                ' OleDb ignores the names.
                 command.Parameters.Add("@LayoutName", OleDbType.VarChar, 255).Value = scheduleLayout.LayoutName
                 If scheduleLayout.Description Is Nothing OrElse scheduleLayout.Description.Trim.Length = 0 Then
                     command.Parameters.Add("@Description", OleDbType.VarChar, 1000).Value = DBNull.Value
                 Else
                     command.Parameters.Add("@Description", OleDbType.VarChar, 1000).Value = scheduleLayout.Description
                 End If
+                command.Parameters.Add("@ModifiedBy", OleDbType.VarChar, 255).Value = scheduleLayout.ModifiedBy
                 command.Parameters.Add("@ModifiedDate", OleDbType.Date).Value = scheduleLayout.ModifiedDate
                 command.Parameters.Add("@ScheduleLayoutID", OleDbType.Integer).Value = scheduleLayout.ID
 
@@ -378,10 +379,10 @@ Namespace AccessClient
 
                 connection.Open()
 
-                'rowsAffected should be 1
+                'rowsAffected can be any 0-n
                 Dim rowsAffected As Integer = ExecuteNonQuery(command)
 
-                Return rowsAffected = 1 'We only expect 1 row to be affected
+                Return rowsAffected > 0
             End Using
 
         End Function
@@ -425,7 +426,7 @@ Namespace AccessClient
                 'rowsAffected can be anything 0-n
                 Dim rowsAffected As Integer = ExecuteNonQuery(command)
 
-                Return rowsAffected = 1
+                Return rowsAffected >= 0
             End Using
 
         End Function
@@ -482,7 +483,7 @@ Namespace AccessClient
                 'rowsAffected can be any 0-n
                 Dim rowsAffected As Integer = ExecuteNonQuery(command)
 
-                Return rowsAffected = 1
+                Return rowsAffected >= 0
             End Using
 
         End Function
