@@ -24,10 +24,11 @@ Namespace AccessClient
         ''' -----------------------------------------------------------------------------
         Public Overrides Function GetScheduleJobsRunToday() As List(Of ScheduleHistoryDetails)
             ' Access date literals are wrapped in # and read here as year/month/day. Month and day
-            ' are not zero-padded. Together the two bounds cover the local day from 00:00:00 to
-            ' 23:59:59 inclusive.
+            ' are not zero-padded. Together the two bounds cover the local day from 00:00:00 up to,
+            ' but not including, the next midnight.
+            Dim nextDay As Date = Now.Date.AddDays(1)
             Dim StartDate As String = "#" & Now.Year & "/" & Now.Month & "/" & Now.Day & " 00:00:00#"
-            Dim EndDate As String = "#" & Now.Year & "/" & Now.Month & "/" & Now.Day & " 23:59:59#"
+            Dim EndDate As String = "#" & nextDay.Year & "/" & nextDay.Month & "/" & nextDay.Day & " 00:00:00#"
 
             Dim strSQL As String = "Select "
             strSQL += "ScheduleHistory.*, "
@@ -41,7 +42,7 @@ Namespace AccessClient
             strSQL += "On ScheduleJobs.ReportID = Reports.ReportID "
             ' A row whose EndTime is NULL never satisfies these comparisons, so it is left out.
             ' Deleted = 0 keeps soft-deleted rows out of the list.
-            strSQL += "WHERE (ScheduleHistory.EndTime >= " & StartDate & ") And (ScheduleHistory.EndTime <= " & EndDate & ") AND Deleted = 0 "
+            strSQL += "WHERE (ScheduleHistory.EndTime >= " & StartDate & ") And (ScheduleHistory.EndTime < " & EndDate & ") AND Deleted = 0 "
             ' The newest completion comes first.
             strSQL += "ORDER BY ScheduleHistory.EndTime DESC "
 
@@ -251,7 +252,7 @@ Namespace AccessClient
                 Else
                     command.Parameters.Add("@CurrentInstance", OleDbType.VarChar, 255).Value = "N"
                 End If
-                command.Parameters.Add("@JobMessage", OleDbType.VarChar, 255).Value = jobMessage
+                command.Parameters.Add("@JobMessage", OleDbType.VarChar).Value = jobMessage
                 ' HistoryID is added last because its placeholder is in the WHERE clause, after
                 ' every SET placeholder.
                 command.Parameters.Add("@HistoryID", OleDbType.VarChar, 255).Value = historyID
