@@ -18,7 +18,7 @@ Namespace AccessClient
 
         ''' <summary>
         ''' Returns a reader over a connection that is still open. A Using block here would close
-        ''' the connection before the caller could read any row.
+        ''' the connection before the caller could read any row. Closing the reader closes it.
         ''' </summary>
         Public Overrides Function GetDataReader(ByVal sql As String) As IDataReader
 
@@ -29,7 +29,7 @@ Namespace AccessClient
             connection.Open()
 
             ' Use base class to create datareader
-            Return ExecuteReader(command)
+            Return ExecuteReader(command, CommandBehavior.CloseConnection)
 
         End Function
 
@@ -124,7 +124,7 @@ Namespace AccessClient
             ' Create new dataset to fill
             Dim ds As New DataSet
 
-            Dim connection As New OdbcConnection(connectionString)
+            Using connection As New OdbcConnection(connectionString)
             Dim command As New OdbcCommand(sql, connection)
             command.CommandType = CommandType.Text
 
@@ -137,6 +137,7 @@ Namespace AccessClient
             dataAdapter.Fill(ds)
             connection.Close()
             Return ds
+            End Using
         End Function
 
 #End Region
@@ -264,9 +265,8 @@ Namespace AccessClient
                 connection.Open()
 
                 Dim rowsAffected As Integer = ExecuteNonQuery(command)
-                ' True only when exactly one row matched. A job with two or more alert details is
-                ' still deleted in full but reports False, and a job with none reports False.
-                Return (rowsAffected = 1)
+                ' True when at least one row matched. A job with none reports False.
+                Return (rowsAffected > 0)
 
             End Using
 
@@ -888,9 +888,8 @@ Namespace AccessClient
                 ' Execute query
                 Dim rowsAffected As Integer = ExecuteNonQuery(command)
 
-                ' True only when the user had exactly one favourite. Removing several still
-                ' reports False, and a user with none gives False.
-                Return (rowsAffected = 1)
+                ' True when the user had at least one favourite. A user with none gives False.
+                Return (rowsAffected > 0)
 
             End Using
         End Function
