@@ -162,7 +162,7 @@ Partial Public Class SQLProvider
             command.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
 
             connection.Open()
-            Return (Me.ExecuteNonQuery(command) = 1)
+            Return (Me.ExecuteNonQuery(command) > 0)
         End Using
     End Function
 
@@ -177,7 +177,7 @@ Partial Public Class SQLProvider
             command.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
 
             connection.Open()
-            Return (Me.ExecuteNonQuery(command) = 1)
+            Return (Me.ExecuteNonQuery(command) > 0)
         End Using
     End Function
 
@@ -191,7 +191,7 @@ Partial Public Class SQLProvider
             command.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
 
             connection.Open()
-            Return (Me.ExecuteNonQuery(command) = 1)
+            Return (Me.ExecuteNonQuery(command) > 0)
         End Using
     End Function
 
@@ -236,7 +236,7 @@ Partial Public Class SQLProvider
             command.Parameters.Add("@UserID", SqlDbType.Int).Value = userID
 
             connection.Open()
-            Return (Me.ExecuteNonQuery(command) = 1)
+            Return (Me.ExecuteNonQuery(command) > 0)
         End Using
     End Function
 
@@ -250,7 +250,7 @@ Partial Public Class SQLProvider
             command.Parameters.Add("@AssignedUserID", SqlDbType.Int).Value = assignedUserID
 
             connection.Open()
-            Return (Me.ExecuteNonQuery(command) = 1)
+            Return (Me.ExecuteNonQuery(command) > 0)
         End Using
     End Function
 
@@ -296,6 +296,8 @@ Partial Public Class SQLProvider
             roleList = StrReverse(roleList)
             roleList = roleList.Remove(0, 1)
             roleList = StrReverse(roleList)
+        Else
+            Return New List(Of UserDetails)
         End If
         commandText = "SELECT DISTINCT Users.* FROM Users INNER JOIN UserRoles ON Users.UserID = UserRoles.AssignedUserID WHERE UserRoles.AssignedUserID > 0 AND RoleID IN (" & roleList & ") ORDER BY Users.[User] ASC"
 
