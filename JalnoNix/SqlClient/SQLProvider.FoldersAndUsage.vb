@@ -223,7 +223,11 @@ Namespace SqlClient
 
                 command.CommandType = CommandType.Text
 
-                command.Parameters.Add("@ParentID", SqlDbType.Int).Value = documentFolder.ParentID
+                If (documentFolder.ParentID = Nothing) Then
+                    command.Parameters.Add("@ParentID", SqlDbType.Int).Value = System.DBNull.Value
+                Else
+                    command.Parameters.Add("@ParentID", SqlDbType.Int).Value = documentFolder.ParentID
+                End If
                 command.Parameters.Add("@Folder", SqlDbType.VarChar).Value = documentFolder.FolderName
                 ' FolderDescription must not be Nothing, or Trim throws. Blank or whitespace-only
                 ' descriptions are stored as NULL rather than as an empty string.
@@ -367,18 +371,18 @@ Namespace SqlClient
         End Function
 
         Public Overrides Function GetDocumentsRunToday() As Integer
-            ' "Today" is measured on this process's local clock. Between is inclusive on both
-            ' ends, so the window runs from midnight to one second before the next midnight. For a
-            ' call at 14:30 the window is 00:00:00 to 23:59:59 of that day.
+            ' "Today" is measured on this process's local clock. The window includes midnight
+            ' and runs up to, but not including, the next midnight. For a call at 14:30 the
+            ' window is 00:00:00 of that day up to 00:00:00 of the next day.
             Dim dateParameter As Date = Now.Date
             Dim query As String = ""
             Dim documentsRan As Integer = Nothing
-            query = "SELECT Count(" + "[" + "DocumentUsageID" + "]" + ") AS DocCount " + "FROM DocumentUsage" + " WHERE RunDate Between @StartDate And @EndDate"
+            query = "SELECT Count(" + "[" + "DocumentUsageID" + "]" + ") AS DocCount " + "FROM DocumentUsage" + " WHERE RunDate >= @StartDate And RunDate < @EndDate"
             Using connection As New SqlConnection(Me.ConnectionString)
                 Dim command As New SqlCommand(query, connection)
                 command.CommandType = CommandType.Text
                 command.Parameters.Add("@StartDate", SqlDbType.DateTime).Value = dateParameter
-                command.Parameters.Add("@EndDate", SqlDbType.DateTime).Value = dateParameter.AddDays(1).AddSeconds(-1)
+                command.Parameters.Add("@EndDate", SqlDbType.DateTime).Value = dateParameter.AddDays(1)
                 connection.Open()
                 ' COUNT always returns exactly one row, so the scalar is 0, not NULL, when nothing
                 ' ran.
@@ -437,7 +441,7 @@ Namespace SqlClient
             ' one user, with a run count and the latest run date for the document.
             If userID > 0 AndAlso roleID = 0 Then
                 query = "SELECT Users.FirstName, Users.LastName, Users.Email, Count(RunDate) AS CountOfRunDate, Max(RunDate) AS MaxOfRunDate " & _
-                            "FROM Roles INNER JOIN ((Users INNER JOIN UserRoles ON Users.UserID = UserRoles.AssignedUserID) INNER JOIN DocumentUsage ON Users.UserID = DocumentUsage.UserID) ON Roles.RoleID = UserRoles.RoleID " & _
+                            "FROM DocumentUsage INNER JOIN Users ON DocumentUsage.UserID = Users.UserID " & _
                             "WHERE DocumentUsage.UserID = @UserID AND DocumentUsage.DocumentID = @DocumentID GROUP BY Users.FirstName, Users.LastName, Users.Email " & _
                             "ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC "
             ElseIf userID > 0 AndAlso roleID > 0 Then
@@ -545,8 +549,8 @@ Namespace SqlClient
                                         "ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
             Else
                 query = "SELECT DocumentUsage.DocumentID, Reports.Title, Reports.ReportType, Count(DocumentUsage.RunDate) AS CountOfRunDate, Max(DocumentUsage.RunDate) AS MaxOfRunDate " & _
-                                        "FROM ((DocumentUsage INNER JOIN Reports ON DocumentUsage.DocumentID = Reports.ReportID) INNER JOIN (Roles INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID) On Reports.FolderID = FolderSecurity.FolderID) INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID " & _
-                                        "WHERE UserRoles.UserID = @UserID GROUP BY DocumentUsage.DocumentID, Reports.Title, Reports.ReportType " & _
+                                        "FROM DocumentUsage INNER JOIN Reports ON DocumentUsage.DocumentID = Reports.ReportID WHERE Reports.FolderID IN (SELECT FolderSecurity.FolderID FROM (Roles INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID) INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID " & _
+                                        "WHERE UserRoles.UserID = @UserID) GROUP BY DocumentUsage.DocumentID, Reports.Title, Reports.ReportType " & _
                                         "ORDER BY Count(DocumentUsage.RunDate) DESC , Max(DocumentUsage.RunDate) DESC"
             End If
 
@@ -605,7 +609,7 @@ Namespace SqlClient
                 command.Parameters.Add("@DocumentID", SqlDbType.Int).Value = documentID
                 connection.Open()
                 Dim rowsAffected As Integer = Me.ExecuteNonQuery(command)
-                Return rowsAffected = 1
+                Return rowsAffected > 0
             End Using
         End Function
 
