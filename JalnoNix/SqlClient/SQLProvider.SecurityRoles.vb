@@ -42,8 +42,8 @@ Partial Public Class SQLProvider
     Public Overrides Function GetAdminRolesByFolder(ByVal UserID As Integer, ByVal FolderID As Integer) As List(Of SecurityRoleDetails)
 
         ' Only roles the user holds that are also granted on this folder are returned, and only
-        ' where Administrator equals -1.
-        Dim sSQL As String = "Select Roles.* FROM (Roles INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID) INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID WHERE UserRoles.UserID = @UserID And FolderSecurity.FolderID = @FolderID And Roles.Administrator = -1"
+        ' where Administrator equals 1.
+        Dim sSQL As String = "Select Roles.* FROM (Roles INNER JOIN UserRoles On Roles.RoleID = UserRoles.RoleID) INNER JOIN FolderSecurity On Roles.RoleID = FolderSecurity.RoleID WHERE UserRoles.UserID = @UserID And FolderSecurity.FolderID = @FolderID And Roles.Administrator = 1"
 
         Using DBConnection As New SqlConnection(ConnectionString)
 
@@ -539,8 +539,8 @@ Partial Public Class SQLProvider
     End Function
 
     ''' <summary>
-    ''' A role can have several rules, but the result is True only when exactly one row was deleted.
-    ''' Deleting two or more rows, or none, returns False even though the delete ran.
+    ''' A role can have several rules. The result is True when at least one row was deleted, and
+    ''' False when the role had none.
     ''' </summary>
     Public Overrides Function DeleteRowSecurityByRoleID(ByVal roleID As Integer) As Boolean
 
@@ -554,13 +554,13 @@ Partial Public Class SQLProvider
             DBCommand.Parameters.Add("@RoleID", SqlDbType.Int).Value = roleID
 
             DBConnection.Open()
-            Return ExecuteNonQuery(DBCommand) = 1
+            Return ExecuteNonQuery(DBCommand) > 0
         End Using
 
     End Function
 
     ''' <summary>
-    ''' Same rule as above: True only when exactly one rule was removed for the folder.
+    ''' Same rule as above: True when at least one rule was removed for the folder.
     ''' </summary>
     Public Overrides Function DeleteRowSecurityByFolderID(ByVal folderID As Integer) As Boolean
 
@@ -574,7 +574,7 @@ Partial Public Class SQLProvider
             DBCommand.Parameters.Add("@FolderID", SqlDbType.Int).Value = folderID
 
             DBConnection.Open()
-            Return ExecuteNonQuery(DBCommand) = 1
+            Return ExecuteNonQuery(DBCommand) > 0
         End Using
 
     End Function
