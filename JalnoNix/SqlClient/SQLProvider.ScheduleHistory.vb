@@ -58,7 +58,7 @@ Namespace SqlClient
         Public Overrides Function UpdateScheduleLayout(ByVal scheduleLayout As ScheduleLayoutDetails) As Boolean
             ' GridLayout, UserID and the Added fields are not changed here; grid changes go
             ' through UpdateGridLayout.
-            Dim SQL As String = "UPDATE ScheduleLayout Set LayoutName = @LayoutName, Description = @Description, ModifiedDate = @ModifiedDate WHERE ScheduleLayoutID = @ScheduleLayoutID"
+            Dim SQL As String = "UPDATE ScheduleLayout Set LayoutName = @LayoutName, Description = @Description, ModifiedBy = @ModifiedBy, ModifiedDate = @ModifiedDate WHERE ScheduleLayoutID = @ScheduleLayoutID"
             Using cn As New SqlConnection(ConnectionString)
                 Dim cmd As New SqlCommand(SQL, cn)
                 cmd.CommandType = CommandType.Text
@@ -70,6 +70,7 @@ Namespace SqlClient
                 Else
                     cmd.Parameters.Add("@Description", System.Data.SqlDbType.VarChar, 1000).Value = scheduleLayout.Description
                 End If
+                cmd.Parameters.Add("@ModifiedBy", System.Data.SqlDbType.VarChar, 255).Value = scheduleLayout.ModifiedBy
                 cmd.Parameters.Add("@ModifiedDate", System.Data.SqlDbType.Date).Value = scheduleLayout.ModifiedDate
                 cmd.Parameters.Add("@ScheduleLayoutID", System.Data.SqlDbType.Int).Value = scheduleLayout.ID
                 cn.Open()
@@ -271,7 +272,7 @@ Namespace SqlClient
                 cmd.Parameters.Add("@JobID", System.Data.SqlDbType.Int).Value = jobID
                 cn.Open()
                 Dim iResult As Integer = ExecuteNonQuery(cmd)
-                Return (iResult = 1)
+                Return (iResult > 0)
             End Using
         End Function
 
@@ -306,7 +307,7 @@ Namespace SqlClient
                 cmd.Parameters.Add("@LogDate", System.Data.SqlDbType.DateTime).Value = logDate
                 cn.Open()
                 Dim iResult As Integer = ExecuteNonQuery(cmd)
-                Return (iResult = 1)
+                Return (iResult > 0)
             End Using
         End Function
 
@@ -353,7 +354,7 @@ Namespace SqlClient
                 cmd.Parameters.Add("@JobID", System.Data.SqlDbType.Int).Value = jobID
                 cn.Open()
                 Dim iResult As Integer = ExecuteNonQuery(cmd)
-                Return (iResult = 1)
+                Return (iResult > 0)
             End Using
         End Function
 
@@ -605,19 +606,21 @@ Namespace SqlClient
         ''' </summary>
         ''' <returns>Collection of ScheduleHistory.</returns>
         Public Overrides Function GetScheduleJobsRunToday() As List(Of ScheduleHistoryDetails)
-            ' Built from the local date with no zero padding, so month 3 and day 5 give "-3-5".
-            ' The range then runs from 00:00:00 to 23:59:59 on that date, both ends included. It
+            ' Built from the local date. The range runs from the start of that date up to, but
+            ' not including, the start of the next day. It
             ' checks EndTime only, so runs of any status that ended today are returned.
-            Dim todayDate As String = CStr(Now.Year) & "-" & CStr(Now.Month) & "-" & CStr(Now.Day)
+            Dim todayDate As Date = Today
             Dim SQL As String = "SELECT ScheduleHistory.*, ScheduleJobs.JobDescription, Folders.FolderID " _
                 & "FROM (ScheduleHistory INNER JOIN ScheduleJobs ON ScheduleHistory.JobID = ScheduleJobs.JobID) " _
                 & "INNER JOIN (Folders INNER JOIN Reports ON Folders.FolderID = Reports.FolderID) ON ScheduleJobs.ReportID = Reports.ReportID " _
-                & "WHERE (ScheduleHistory.EndTime >= '" & todayDate & " 00:00:00') AND (ScheduleHistory.EndTime <= '" & todayDate _
-                & " 23:59:59') AND Deleted = 0 ORDER BY ScheduleHistory.EndTime DESC "
+                & "WHERE (ScheduleHistory.EndTime >= @DayStart) AND (ScheduleHistory.EndTime < @DayEnd" _
+                & ") AND Deleted = 0 ORDER BY ScheduleHistory.EndTime DESC "
 
             Using cn As New SqlConnection(ConnectionString)
                 Dim cmd As New SqlCommand(SQL, cn)
                 cmd.CommandType = CommandType.Text
+                cmd.Parameters.Add("@DayStart", System.Data.SqlDbType.DateTime).Value = todayDate
+                cmd.Parameters.Add("@DayEnd", System.Data.SqlDbType.DateTime).Value = todayDate.AddDays(1)
                 cn.Open()
 
                 Return GetScheduleHistoryCollectionFromReader(ExecuteReader(cmd))
