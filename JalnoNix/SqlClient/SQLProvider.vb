@@ -11,7 +11,7 @@ Partial Public Class SQLProvider
 
     ''' <summary>
     ''' The connection is not in a Using block because the returned reader still needs it open, so
-    ''' it is not disposed here when the method returns.
+    ''' it is not disposed here when the method returns. Closing the reader closes it.
     ''' </summary>
     Public Overrides Function GetDataReader(ByVal sql As String) As IDataReader
 
@@ -21,7 +21,7 @@ Partial Public Class SQLProvider
 
         conn.Open()
 
-        Return Me.ExecuteReader(cmd)
+        Return Me.ExecuteReader(cmd, CommandBehavior.CloseConnection)
 
     End Function
 
@@ -228,7 +228,7 @@ Partial Public Class SQLProvider
 
             conn.Open()
 
-            Return (Me.ExecuteNonQuery(cmd) = 1)
+            Return (Me.ExecuteNonQuery(cmd) > 0)
 
         End Using
 
@@ -828,7 +828,7 @@ Partial Public Class SQLProvider
 
             conn.Open()
 
-            Return (Me.ExecuteNonQuery(cmd) = 1)
+            Return (Me.ExecuteNonQuery(cmd) > 0)
 
         End Using
 
@@ -847,7 +847,7 @@ Partial Public Class SQLProvider
 
             conn.Open()
 
-            Return (Me.ExecuteNonQuery(cmd) = 1)
+            Return (Me.ExecuteNonQuery(cmd) > 0)
 
         End Using
 
