@@ -154,7 +154,7 @@ Public Class AlertDetail
                 If columnName = m_AlertTableColumn Then
                     Select Case dtf.ValueType
                         Case FieldValueType.StringField
-                            selectionCriteria = "'" & m_SelectionValue & "'"
+                            selectionCriteria = "'" & Replace(m_SelectionValue, "'", "''") & "'"
                         Case FieldValueType.CurrencyField
                             selectionCriteria = m_SelectionValue
                         Case FieldValueType.NumberField
@@ -173,7 +173,7 @@ Public Class AlertDetail
                             Else
                                 selectionCriteria = m_SelectionValue
                             End If
-                        Case FieldValueType.DateField
+                        Case FieldValueType.DateField, FieldValueType.DateTimeField
                             selectionCriteria = "#" & m_SelectionValue & "#"
                     End Select
                 End If
