@@ -20,7 +20,7 @@ Public Class Crypto
             Dim encryptor As New Encryptor(EncryptionAlgorithm.TripleDes)
             Dim plainTextBytes, keyBytes, initVectorBytes, encryptedBytes As Byte()
 
-            plainTextBytes = Encoding.ASCII.GetBytes(DataToEncrypt)
+            plainTextBytes = Encoding.UTF8.GetBytes(DataToEncrypt)
             keyBytes = Encoding.ASCII.GetBytes(_encryptionKey)
             initVectorBytes = Encoding.ASCII.GetBytes(_encryptionInitVector)
             encryptedBytes = encryptor.Encrypt(plainTextBytes, keyBytes, initVectorBytes)
@@ -47,7 +47,7 @@ Public Class Crypto
             decryptedBytes = decryptor.Decrypt(Convert.FromBase64String(DataToDecrypt), keyBytes, _
                                                initVectorBytes)
 
-            Return Encoding.ASCII.GetString(decryptedBytes)
+            Return Encoding.UTF8.GetString(decryptedBytes)
         Catch Ex As Exception
             Dim evsatoLog As New EVSATOLog
             evsatoLog.WriteEntry("RSCommon.DecryptData", "Exception", Ex.Message)
