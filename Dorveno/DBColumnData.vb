@@ -148,8 +148,8 @@ Public Class DBColumnData
             Case "SQLServer"
                 ' Rebuilding the date from its parts drops milliseconds. The unseparated yyyyMMdd
                 ' form is read by SQL Server the same way whatever its language setting.
-                Dim dtFormating As Date = CDate(ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":" & ValueToConvert.Second)
-                ReturnValue = "'" & dtFormating.ToString("yyyyMMdd HH:mm:ss") & "'"
+                Dim dtFormating As Date = New Date(ValueToConvert.Year, ValueToConvert.Month, ValueToConvert.Day, ValueToConvert.Hour, ValueToConvert.Minute, ValueToConvert.Second)
+                ReturnValue = "'" & dtFormating.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
             Case "Access"
                 ' Access date literals are wrapped in #. The parts are not zero-padded.
                 ReturnValue = "#" & ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":" & ValueToConvert.Second & "#"
