@@ -232,8 +232,14 @@ Public Class DocumentFavorite : Inherits RSComponentBase
               " AND UserID = " & userID.ToString
 
         dr = SQLHelper.GetDataReader(sql)
+        Dim exists As Boolean
+        Try
+            exists = dr.HasRows
+        Finally
+            dr.Close()
+        End Try
 
-        If dr.HasRows = False Then
+        If exists = False Then
             Dim insertsql As String = "INSERT INTO DocumentFavorite(DocumentID, UserID) VALUES (" & documentID & ", " & userID & ")"
             SQLHelper.ExecuteSQLCommand(insertsql)
         End If
