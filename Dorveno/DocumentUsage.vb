@@ -31,6 +31,7 @@ Public Class DocumentUsage
                 totalRuns = CType(rsData("CountOfDocumentID"), Integer)
             End If
         End While
+        rsData.Close()
 
         Return totalRuns
     End Function
@@ -52,6 +53,7 @@ Public Class DocumentUsage
                 lastRun = CType(rsData("MaxOfRunDate"), DateTime)
             End If
         End While
+        rsData.Close()
 
         Return lastRun
     End Function
