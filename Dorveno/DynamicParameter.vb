@@ -155,6 +155,7 @@ Public Class DynamicParameter
 
       rsData2 = SQLHelper.GetDataReader(strSQL2)
       LoadFromDataReader(rsData2)
+      rsData2.Close()
       rsData.Close()
     Else
       LoadFromDataReader(rsData)
