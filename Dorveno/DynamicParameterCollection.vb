@@ -80,13 +80,16 @@ Public Class DynamicParameterCollection : Implements Collections.ICollection
     Dim strSQL As String = "SELECT ParameterID, ReportID, ConnectionID, ParameterName, LookupSQL FROM DynamicParameters WHERE ReportID = " & ReportID
 
     rsData = SQLHelper.GetDataReader(strSQL)
-    While rsData.Read
-      Dim rDynamicParameter As DynamicParameter
-      rDynamicParameter = New DynamicParameter(CType(rsData("ParameterID"), Int32))
+    Try
+      While rsData.Read
+        Dim rDynamicParameter As DynamicParameter
+        rDynamicParameter = New DynamicParameter(CType(rsData("ParameterID"), Int32))
 
-      Add(rDynamicParameter)
-    End While
-    rsData.Close()
+        Add(rDynamicParameter)
+      End While
+    Finally
+      rsData.Close()
+    End Try
   End Sub
 
 End Class
