@@ -155,7 +155,7 @@ Public Class EVSATORoleCollection : Implements ICollection
 		Do While Reader.Read
 			RoleID = CInt(Reader.Item("RoleID"))
 			Role = CStr(Reader.Item("Role"))
-			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description"))
+			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description")) Else Description = ""
 			IsSuperUser = CBool(Reader.Item("SuperUser"))
 			IsAdministrator = CBool(Reader.Item("Administrator"))
 			IsPublisher = CBool(Reader.Item("Publisher"))
@@ -198,7 +198,7 @@ Public Class EVSATORoleCollection : Implements ICollection
 		Do While Reader.Read
 			RoleID = CInt(Reader.Item("RoleID"))
 			Role = CStr(Reader.Item("Role"))
-			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description"))
+			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description")) Else Description = ""
 			IsSuperUser = CBool(Reader.Item("SuperUser"))
 			IsAdministrator = CBool(Reader.Item("Administrator"))
 			IsPublisher = CBool(Reader.Item("Publisher"))
@@ -243,7 +243,7 @@ Public Class EVSATORoleCollection : Implements ICollection
 		Do While Reader.Read
 			RoleID = CInt(Reader.Item("RoleID"))
 			Role = CStr(Reader.Item("Role"))
-			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description"))
+			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description")) Else Description = ""
 			IsSuperUser = CBool(Reader.Item("SuperUser"))
 			IsAdministrator = CBool(Reader.Item("Administrator"))
 			IsPublisher = CBool(Reader.Item("Publisher"))
@@ -296,7 +296,7 @@ Public Class EVSATORoleCollection : Implements ICollection
 		Do While Reader.Read
 			RoleID = CInt(Reader.Item("RoleID"))
 			Role = CStr(Reader.Item("Role"))
-			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description"))
+			If Not IsDBNull(Reader.Item("Description")) Then Description = CStr(Reader.Item("Description")) Else Description = ""
 			IsSuperUser = CBool(Reader.Item("SuperUser"))
 			IsAdministrator = CBool(Reader.Item("Administrator"))
 			IsPublisher = CBool(Reader.Item("Publisher"))
