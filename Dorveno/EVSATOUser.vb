@@ -17,6 +17,7 @@ Public Class EVSATOUser
     Private m_Email As String = ""
     Private m_Roles As EVSATORoleCollection
     Private m_Password As String = ""
+    Private m_PasswordDecrypted As Boolean = False
     Private m_WindowsUserID As Boolean = False
     Private m_IsAuthenticated As Boolean = False
     Private m_IsSuperUser As Boolean = False
@@ -338,7 +339,10 @@ Public Class EVSATOUser
         Dim oDataReader As OleDbDataReader = SQLHelper.GetDataReader(strQuery)
 
         ' Get the values from the DataReader
+        Dim Found As Boolean = False
+        m_PasswordDecrypted = False
         Do While oDataReader.Read
+            Found = True
             m_UserID = Convert.ToInt32(oDataReader("UserID"))
             m_UserLogin = oDataReader("User").ToString
             If Not IsDBNull(oDataReader("FirstName")) Then
@@ -359,6 +363,7 @@ Public Class EVSATOUser
             If Not IsDBNull(oDataReader("Password")) Then
                 If Dorveno.RSCommon.IsEncryptPasswordsOn() Then
                     m_Password = Dorveno.Crypto.DecryptData(oDataReader("Password").ToString())
+                    m_PasswordDecrypted = True
                 Else
                     m_Password = oDataReader("Password").ToString
                 End If
@@ -414,7 +419,7 @@ Public Class EVSATOUser
 
         m_Roles = Roles
 
-        Return True
+        Return Found
 
     End Function
 
@@ -512,7 +517,7 @@ Public Class EVSATOUser
         sqlBuilder.Append(", Email = ")
         sqlBuilder.Append(DBColumnData.FormatStringForSQL(m_Email))
         sqlBuilder.Append(", [Password] = '")
-        sqlBuilder.Append(Replace(m_Password, "'", "''"))
+        sqlBuilder.Append(Replace(If(m_PasswordDecrypted, Dorveno.Crypto.EncryptData(m_Password), m_Password), "'", "''"))
         sqlBuilder.Append("', [WindowsUserId] = ")
         sqlBuilder.Append(DBColumnData.FormatBoolean(m_WindowsUserID))
         sqlBuilder.Append(", [Active] = ")
@@ -619,6 +624,7 @@ Public Class EVSATOUser
         Else
             UserIdExistsInDB = False
         End If
+        oDataReader.Close()
 
     End Function
 
@@ -640,6 +646,7 @@ Public Class EVSATOUser
                 IsWindowsIntegratedSecurityOn = False
             End If
         Loop
+        oDataReader.Close()
 
     End Function
 
