@@ -79,6 +79,7 @@ Public Class EVSATOUserCollection
 
         Dim Roles As EVSATORoleCollection
 
+        Try
         'Continue reading from the datareader until
         'there is nothing left to read
         Do While dr.Read()
@@ -181,8 +182,9 @@ Public Class EVSATOUserCollection
             Add(UserID, Login, FirstName, LastName, Email, Password, WindowsUserIDBoolean, ActiveBoolean, IsSuperUser, IsAdministrator, IsPublisher, IsScheduler, LastLogonString, LogonCount, UserID2, UserID3, UserID4, UserID5, Roles)
 
         Loop
-
+        Finally
         dr.Close()
+        End Try
 
     End Sub
 
@@ -284,6 +286,7 @@ Public Class EVSATOUserCollection
 
         dr = SQLHelper.GetDataReader(sqlstring)
 
+        Try
         UserID = 0
         Login = ""
         FirstName = ""
@@ -406,8 +409,9 @@ Public Class EVSATOUserCollection
                 Add(UserID, Login, FirstName, LastName, Email, Password, WindowsUserIDBoolean, ActiveBoolean, IsSuperUser, IsAdministrator, IsPublisher, IsScheduler, LastLogonString, LogonCount, UserID2, UserID3, UserID4, UserID5, Nothing)
             End If
         Loop
-
+        Finally
         dr.Close()
+        End Try
 
     End Sub
 
@@ -423,6 +427,7 @@ Public Class EVSATOUserCollection
 
         Dim dr As OleDb.OleDbDataReader
         dr = SQLHelper.GetDataReader(sqlstring)
+        Try
 
         'Populate the local  variables
         Dim UserID As Integer = 0
@@ -539,8 +544,9 @@ Public Class EVSATOUserCollection
             Add(UserID, Login, FirstName, LastName, Email, Password, WindowsUserIDBoolean, ActiveBoolean, IsSuperUser, IsAdministrator, IsPublisher, IsScheduler, LastLogonString, LogonCount, UserID2, UserID3, UserID4, UserID5, Roles)
 
         Loop
-
+        Finally
         dr.Close()
+        End Try
 
     End Sub
 
@@ -578,6 +584,7 @@ Public Class EVSATOUserCollection
         Dim UserID5 As String = ""
 
 
+        Try
         'Continue reading from the datareader until
         'there is nothing left to read
         Do While dr.Read()
@@ -671,8 +678,9 @@ Public Class EVSATOUserCollection
             Add(UserID, Login, FirstName, LastName, Email, Password, WindowsUserIDBoolean, ActiveBoolean, IsSuperUser, IsAdministrator, IsPublisher, IsScheduler, LastLogonString, LogonCount, UserID2, UserID3, UserID4, UserID5, Roles)
 
         Loop
-
+        Finally
         dr.Close()
+        End Try
 
     End Sub
 
