@@ -17,6 +17,8 @@ Public Class RSCommon
 
 #Region "Standard Functions"
 
+    Private Shared ReadOnly DorvenoConfigLock As New Object()
+
     ''' <summary>
     ''' Writes the optional comment, the message, all inner exceptions as one entry, and the stack
     ''' trace. Any failure while logging is swallowed, so this never throws. Comment must not be
@@ -874,6 +876,7 @@ Public Class RSCommon
         Dim Found As Boolean = False
         Dim RSConfigRow As System.Data.DataRow
         Try
+            SyncLock DorvenoConfigLock
             DorvenoDS.ReadXml(DorvenoDoc)
             For Each RSConfigRow In DorvenoDS.Tables(0).Rows
                 If RSConfigRow(0).ToString = ElementToUpdate Then
@@ -897,8 +900,11 @@ Public Class RSCommon
 
             End If
 
-            ' The whole file is rewritten from the DataSet.
-            DorvenoDS.WriteXml(DorvenoDoc)
+            ' The whole file is written from the DataSet to a temporary file that then replaces the original.
+            Dim TempDoc As String = DorvenoDoc + ".tmp"
+            DorvenoDS.WriteXml(TempDoc)
+            File.Replace(TempDoc, DorvenoDoc, Nothing)
+            End SyncLock
             Return True
         Catch ex As Exception
             Dim log As New EVSATOLog()
@@ -993,9 +999,9 @@ Public Class RSCommon
                         FixedAddress = emailAddress.Replace(";", ",")
                     End If
                     mail.To.Clear()
-                    mail.To.Add(FixedAddress)
 
                     Try
+                        mail.To.Add(FixedAddress)
                         smtpMail.Send(mail)
                     Catch ex As Exception
                         Dim log As New EVSATOLog()
