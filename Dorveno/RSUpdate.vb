@@ -87,7 +87,7 @@ Partial Public Class RSUpdate
                         Next
                     ElseIf i > _intDBVersionMajor And i <= Me.VersionMajor Then
                         For j = 1 To 30
-                            If j <= Me.VersionMinor Then
+                            If j <= Me.VersionMinor OrElse i < Me.VersionMajor Then
                                 For k = 1 To 20
                                     UpdateRS(String.Format("{0}.{1}.{2}", i, j, k))
                                 Next
