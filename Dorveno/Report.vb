@@ -185,10 +185,10 @@ Public Class Report
         ByVal active As Boolean, ByVal modifiedBy As String, _
         ByVal modifiedDate As DateTime)
         Me.FileName = FileName
-        SetFilePath()
         Me.Title = Title
         Me.Description = Description
         Me.FolderId = FolderId
+        SetFilePath()
         Me.ReportId = ReportId
         Me.Author = Author
         Me.AuthorContact = AuthorContact
@@ -411,6 +411,7 @@ Public Class Report
                     Dim sJob As New ScheduleJob
                     sJob.DeleteFromDb(JobID)
                 Loop
+                DataReader.Close()
 
                 SQL = "DELETE FROM Reports WHERE ReportID = " & Me.ReportId
                 SQLHelper.ExecuteSQLCommand(SQL)
@@ -442,6 +443,7 @@ Public Class Report
 
     Public Sub DeleteFromDb(ByVal ReportID As Integer)
         Me.ReportId = ReportID
+        GetFromDB(ReportID)
         DeleteFromDb()
     End Sub
 
@@ -487,7 +489,7 @@ Public Class Report
 
         Try
 
-            If Not DocName.StartsWith("http://") Then
+            If Not DocName.StartsWith("http://") AndAlso Not DocName.StartsWith("https://") Then
                 originalPath = String.Format("{0}\ReportFolders\{1}\{2}", ConfigurationManager.AppSettings("BasePath"), ReportFolder.GetFullFolderPath(FolderID, False, "\"), DocName)
                 newPath = String.Format("{0}\ReportFolders\{1}\{2}", ConfigurationManager.AppSettings("BasePath"), ReportFolder.GetFullFolderPath(NewFolderID, False, "\"), DocName)
 
