@@ -109,12 +109,14 @@ Public Class ReportCollection
         SQL = "SELECT Reports.* FROM Reports WHERE FolderID = " & FolderID
         dr = SQLHelper.GetDataReader(SQL)
 
-        Do While dr.Read
-            Report = New Report(dr("FileName").ToString, dr("Title").ToString, dr("Description").ToString, dr("FolderID"), dr("ReportID"), dr("Author").ToString, dr("AuthorContact").ToString, dr("Viewer").ToString, dr("Active"), dr("ModifiedBy").ToString, dr("ModifiedDate"))
-            Me.Add(Report)
-        Loop
-
-        dr.Close()
+        Try
+            Do While dr.Read
+                Report = New Report(dr("FileName").ToString, dr("Title").ToString, dr("Description").ToString, dr("FolderID"), dr("ReportID"), dr("Author").ToString, dr("AuthorContact").ToString, dr("Viewer").ToString, dr("Active"), dr("ModifiedBy").ToString, dr("ModifiedDate"))
+                Me.Add(Report)
+            Loop
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
 #End Region
