@@ -241,14 +241,16 @@ Public Class ReportConstant
             Const sql As String = "SELECT * FROM ReportConstants"
 
             connref = New OleDbConnection(ConfigurationManager.AppSettings("ConnectString"))
-            connref.Open()
-            cmdref = New OleDbCommand(sql, connref)
-            dr = cmdref.ExecuteReader(CommandBehavior.CloseConnection)
+            Try
+                connref.Open()
+                cmdref = New OleDbCommand(sql, connref)
+                dr = cmdref.ExecuteReader(CommandBehavior.CloseConnection)
 
-            Me.LoadFromDataReader(dr)
-
-            connref.Close()
-            connref.Dispose()
+                Me.LoadFromDataReader(dr)
+            Finally
+                connref.Close()
+                connref.Dispose()
+            End Try
         Else
             Me.GetFromDB()
         End If
@@ -325,6 +327,7 @@ Public Class ReportConstant
 
         ' If the table holds several rows the last one wins. Boolean columns are converted
         ' directly, so a DBNull in them throws. Text columns that are DBNull become "".
+        Try
         Do While (DataReader.Read())
             m_UseWindowsUserId = DataReader("UseWindowsUserID")
             m_UseFolderSecurity = DataReader("UseFolderSecurity")
@@ -381,8 +384,10 @@ Public Class ReportConstant
             End If
 
         Loop
+        Finally
         ' This method owns closing the reader for both constructors.
         DataReader.Close()
+        End Try
 
     End Sub
 
