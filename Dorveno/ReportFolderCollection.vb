@@ -141,6 +141,15 @@ Public Class ReportFolderCollection
             Else
                 sSQL = "SELECT * FROM Folders WHERE ParentID IS NULL ORDER BY Folder"
             End If
+        Else
+            If rptConst.UseFolderSecurity Then
+                sSQL = "SELECT DISTINCT Folders.* FROM (Folders INNER JOIN FolderSecurity ON " & _
+                        "Folders.FolderID = FolderSecurity.FolderID) INNER JOIN UserRoles ON " & _
+                        "FolderSecurity.RoleID = UserRoles.RoleID WHERE UserRoles.UserID = " & _
+                        UserID & " ORDER BY Folders.Folder"
+            Else
+                sSQL = "SELECT * FROM Folders ORDER BY Folder"
+            End If
         End If
 
         Reader = SQLHelper.GetDataReader(sSQL)
@@ -214,7 +223,7 @@ Public Class ReportFolderCollection
                 ' place.
                 If ParentID > 0 Then
                     GetRootParentFolder(ParentID)
-                Else
+                ElseIf Not FolderExists(Reader("Folder").ToString) Then
                     Add(CInt(Reader("FolderID")), ParentID, Reader("Folder").ToString, Description, False)
                 End If
             End While
@@ -253,7 +262,7 @@ Public Class ReportFolderCollection
 
                 If ParentID > 0 Then
                     GetRootParentFolder(ParentID)
-                Else
+                ElseIf Not FolderExists(Reader("Folder").ToString) Then
                     Add(CInt(Reader("FolderId")), ParentID, Reader("Folder").ToString, Description, False)
                 End If
             End While
@@ -503,7 +512,9 @@ Public Class ReportFolderCollection
                     Description = Reader("FolderDescription").ToString
                 End If
 
-                Add(CInt(Reader("FolderID")), CInt(Reader("ParentID")), Reader("Folder").ToString, Description, False)
+                If Not FolderExists(Reader("Folder").ToString) Then
+                    Add(CInt(Reader("FolderID")), CInt(Reader("ParentID")), Reader("Folder").ToString, Description, False)
+                End If
             End While
 
             Reader.Close()
@@ -761,7 +772,9 @@ Public Class ReportFolderCollection
             Folder = ReportFolder.GetFolderByParentID(ParentID)
             ParentID = Folder.ParentID
         End While
-        Add(Folder.FolderId, Folder.ParentID, Folder.FolderName, Folder.FolderDescription, False)
+        If Not FolderExists(Folder.FolderName) Then
+            Add(Folder.FolderId, Folder.ParentID, Folder.FolderName, Folder.FolderDescription, False)
+        End If
     End Sub
 
     ''' <summary>
