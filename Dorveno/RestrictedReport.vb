@@ -203,17 +203,20 @@ Public Class RestrictedReport
         m_RestrictedId = RestrictedId
         Dim sqlStr As New System.Text.StringBuilder
         sqlStr.Append("SELECT RestrictedReports.*, Folders.FolderID, Folders.Folder, Users.[User], Reports.FileName ")
-        ' The folder is matched on RestrictedReports.FolderID rather than the report's folder. If
+        ' The folder is matched on Reports.FolderID, the report's folder. If
         ' that column names no existing folder, the inner join drops the row and AreRecordsFound
         ' stays False.
-        sqlStr.Append("FROM ((RestrictedReports INNER JOIN Folders ON RestrictedReports.FolderID = Folders.FolderID) ")
-        sqlStr.Append("INNER JOIN Reports ON RestrictedReports.ReportID = Reports.ReportID) ")
+        sqlStr.Append("FROM ((RestrictedReports INNER JOIN Reports ON RestrictedReports.ReportID = Reports.ReportID) ")
+        sqlStr.Append("INNER JOIN Folders ON Reports.FolderID = Folders.FolderID) ")
         sqlStr.Append("INNER JOIN Users ON RestrictedReports.UserID = Users.UserID ")
         sqlStr.Append("WHERE RestrictedID = ")
         sqlStr.Append(RestrictedId)
         Dim dr As IDataReader = FenreNix.GeneralSQL.GetDataReader(sqlStr.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -238,8 +241,11 @@ Public Class RestrictedReport
         sqlStr.Append(" AND RestrictedReports.UserID = ")
         sqlStr.Append(UserId)
         Dim dr As IDataReader = FenreNix.GeneralSQL.GetDataReader(sqlStr.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     ''' <summary>
