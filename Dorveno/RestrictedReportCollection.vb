@@ -76,9 +76,12 @@ Public Class RestrictedReportCollection
             sqlStr.Append("ORDER BY Folders.Folder, Users.[User], Reports.FileName")
         End If
         Dim dr As IDataReader = FenreNix.GeneralSQL.GetDataReader(sqlStr.ToString)
-        ' Rows are appended to what the list already holds, so a second call repeats entries.
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            ' Rows are appended to what the list already holds, so a second call repeats entries.
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     Public Sub Add(ByVal RestrictedId As Integer, _
