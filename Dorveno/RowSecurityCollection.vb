@@ -96,8 +96,11 @@ Public Class RowSecurityCollection
         strSql.Append(RoleID)
 
         dr = SQLHelper.GetDataReader(strSql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     ' This one is for getting the records for multiple roles, it takes in a comma seperated list of role id's
@@ -124,8 +127,11 @@ Public Class RowSecurityCollection
                      "WHERE Roles.RoleID IN (" & String.Join(",", roleIds) & ")"
 
             dr = SQLHelper.GetDataReader(strSql)
-            LoadFromDataReader(dr)
-            dr.Close()
+            Try
+                LoadFromDataReader(dr)
+            Finally
+                dr.Close()
+            End Try
 
         End If
 
@@ -141,8 +147,11 @@ Public Class RowSecurityCollection
         strSql.Append("ORDER BY Folder, Role")
 
         dr = SQLHelper.GetDataReader(strSql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     Public Sub GetByFolder(ByVal Folder As String)
@@ -158,8 +167,11 @@ Public Class RowSecurityCollection
         strSql.Append("' ORDER BY Folder, Role")
 
         dr = SQLHelper.GetDataReader(strSql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     Public Sub GetByFolderAndRole(ByVal Folder As String, ByVal Role As String)
@@ -177,8 +189,11 @@ Public Class RowSecurityCollection
         strSql.Append("' ORDER BY Folder, Role")
 
         dr = SQLHelper.GetDataReader(strSql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
     End Sub
 
     ' ICollection interface method
