@@ -217,7 +217,7 @@ Public Class ScheduleGroup
             If StartTimeMinute = 0 Then
                 strStartTime = String.Format("{0}:00 {1}", _StartTimeHour, _StartTimeAmPm)
             Else
-                strStartTime = String.Format("{0}:{1} {2}", _StartTimeHour, StartTimeMinute, _StartTimeAmPm)
+                strStartTime = String.Format("{0}:{1:00} {2}", _StartTimeHour, StartTimeMinute, _StartTimeAmPm)
             End If
             Return strStartTime
         End Get
@@ -651,7 +651,7 @@ Public Class ScheduleGroup
         Dim isTimeToRun As Boolean = False
 
         intMonth = DBWatchDate.Month
-        ' Only January, April, July and October qualify, the first month of each calendar quarter.
+        ' First is due in January, April, July and October, Last in March, June, September and December.
         ' MonthlyTypeID is not consulted here, only the interval and target.
         Select Case intMonth
             Case 1, 4, 7, 10
@@ -668,6 +668,20 @@ Public Class ScheduleGroup
 
                             Case Else
                                 isTimeToRun = IsFirstDayOfWeek(VariableTargetID)
+                        End Select
+                End Select
+            Case 3, 6, 9, 12
+                Select Case VariableIntervalID
+                    Case VariableInterval.Last
+                        Select Case VariableTargetID
+                            Case VariableTarget.Day                  'Last day of Month
+                                If DateTime.DaysInMonth(DBWatchDate.Year, DBWatchDate.Month) = DBWatchDate.Day Then
+                                    If IsCorrectTime() Then
+                                        isTimeToRun = True
+                                    End If
+                                End If                               'End if last of month
+                            Case Else
+                                isTimeToRun = IsLastDayOfWeek(VariableTargetID)
                         End Select
                 End Select
         End Select
@@ -756,6 +770,9 @@ Public Class ScheduleGroup
         ElseIf DBWatchDate.Hour = 12 Then
             intHour = DBWatchDate.Hour
             CurrentMeridian = "PM"
+        ElseIf DBWatchDate.Hour = 0 Then
+            intHour = 12
+            CurrentMeridian = "AM"
         Else
             intHour = DBWatchDate.Hour
             CurrentMeridian = "AM"
