@@ -56,8 +56,11 @@ Public Class ScheduleGroupCollection
                                    & "ORDER BY GroupDescription "
 
         Dim rdr As OleDbDataReader = SQLHelper.GetDataReader(SQLSelect)
-        LoadFromDataReader(rdr)
-        rdr.Close()
+        Try
+            LoadFromDataReader(rdr)
+        Finally
+            rdr.Close()
+        End Try
     End Sub
 
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) _
