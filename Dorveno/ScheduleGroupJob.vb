@@ -59,7 +59,7 @@ Public Class ScheduleGroupJob
     Public Sub GetFromDB(ByVal GroupID As Integer, ByVal JobID As Integer)
         'Used by the Schedule Group Jobs pages
         Dim SQLSelect As String = "SELECT ScheduleGroupJobs.*, ScheduleJobs.JobDescription FROM ScheduleGroupJobs INNER JOIN ScheduleJobs ON ScheduleGroupJobs.JobID = ScheduleJobs.JobID " & _
-                                   "WHERE GroupID = " & GroupID & " AND JobID = " & JobID
+                                   "WHERE GroupID = " & GroupID & " AND ScheduleGroupJobs.JobID = " & JobID
         Dim rdr As OleDbDataReader = SQLHelper.GetDataReader(SQLSelect)
         While (rdr.Read())
             Me.GroupID = rdr.Item("GroupID")
