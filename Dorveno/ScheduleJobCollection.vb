@@ -88,8 +88,11 @@ Public Class ScheduleJobCollection
 
 
         dr = SQLHelper.GetDataReader(sql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 
@@ -111,8 +114,11 @@ Public Class ScheduleJobCollection
         sql.Append(" OR ScheduleJobs.EndDate IS NULL) AND ScheduleJobs.FrequencyID <> 0")
 
         dr = SQLHelper.GetDataReader(sql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
     ''' <summary>
@@ -140,8 +146,11 @@ Public Class ScheduleJobCollection
         sql.Append(sortOrderField)
 
         dr = SQLHelper.GetDataReader(sql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 
@@ -168,8 +177,11 @@ Public Class ScheduleJobCollection
         sql.Append("%' ORDER BY ")
         sql.Append(sortOrderField)
         dr = SQLHelper.GetDataReader(sql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
     ''' <summary>
@@ -182,7 +194,7 @@ Public Class ScheduleJobCollection
         Dim dr As OleDbDataReader
         Dim sql As New StringBuilder
 
-        sql.Append("SELECT ScheduleJobs.*, Folders.FolderID, Folders.Folder, Roles.Role, Reports.FileName, ")
+        sql.Append("SELECT ScheduleJobs.*, Folders.FolderID, Folders.Folder, Roles_1.Role, Reports.FileName, ")
         sql.Append("MonthlySchedule.MonthlyType, MonthlySchedule.MonthlyDay, MonthlySchedule.VariableInterval, MonthlySchedule.VariableTarget ")
         sql.Append("FROM (((Roles INNER JOIN UserRoles ON Roles.RoleID = UserRoles.RoleID) ")
         sql.Append("INNER JOIN (Folders INNER JOIN FolderSecurity ON Folders.FolderID = FolderSecurity.FolderID) ON Roles.RoleID = FolderSecurity.RoleID) ")
@@ -210,8 +222,11 @@ Public Class ScheduleJobCollection
         sql.Append(sortOrderField)
 
         dr = SQLHelper.GetDataReader(sql.ToString)
-        LoadFromDataReader(dr)
-        dr.Close()
+        Try
+            LoadFromDataReader(dr)
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 
