@@ -35,8 +35,8 @@ Public Class SharedDocument
     Public Sub New(ByVal DocumentID As Integer, ByVal FolderID As Integer, ByVal ModifiedBy As String, ByVal ModifiedDate As Date)
         Me._DocumentID = DocumentID
         Me._folderID = FolderID
-        ModifiedBy = ModifiedBy
-        ModifiedDate = ModifiedDate
+        Me.ModifiedBy = ModifiedBy
+        Me.ModifiedDate = ModifiedDate
     End Sub
 
 #Region "Static DB Methods"
