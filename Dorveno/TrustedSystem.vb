@@ -41,9 +41,9 @@ Public Class TrustedSystem
         Get
             Dim sb As New System.Text.StringBuilder
             sb.Append("TrustedUsers.aspx?SystemName=")
-            ' The name is appended without URL encoding. For example, "HR" gives
+            ' The name is appended with URL encoding. For example, "HR" gives
             ' TrustedUsers.aspx?SystemName=HR.
-            sb.Append(m_SystemName)
+            sb.Append(System.Uri.EscapeDataString(If(m_SystemName, "")))
             Return sb.ToString
         End Get
     End Property
