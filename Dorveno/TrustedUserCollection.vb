@@ -36,8 +36,11 @@ Public Class TrustedUserCollection
         objSB.Append(DBColumnData.FormatStringForSQL(SystemName))
         Dim drReader As OleDb.OleDbDataReader
         drReader = SQLHelper.GetDataReader(objSB.ToString)
-        LoadFromDataReader(drReader)
-        drReader.Close()
+        Try
+            LoadFromDataReader(drReader)
+        Finally
+            drReader.Close()
+        End Try
     End Sub
     Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements System.Collections.ICollection.CopyTo
         ' CopyTo always throws, so use GetEnumerator.
