@@ -40,11 +40,15 @@ Public Class UserRoles
         Dim dr As OleDb.OleDbDataReader
         sql = "SELECT UserRoleID FROM UserRoles WHERE RoleID = " & RoleID & " AND UserID = " & UserID
         dr = SQLHelper.GetDataReader(sql)
-        If dr.HasRows Then
-            Return True
-        Else
-            Return False
-        End If
+        Try
+            If dr.HasRows Then
+                Return True
+            Else
+                Return False
+            End If
+        Finally
+            dr.Close()
+        End Try
 
     End Function
 
