@@ -119,7 +119,7 @@ Public Class AlertDetail
                     Select Case objField.ValueType
 
                         Case CrystalDecisions.[Shared].FieldValueType.StringField
-                            strValue = "'" & m_SelectionValue & "'"
+                            strValue = "'" & m_SelectionValue.Replace("'", "''") & "'"
                         Case CrystalDecisions.[Shared].FieldValueType.CurrencyField
                             strValue = m_SelectionValue
                         Case CrystalDecisions.[Shared].FieldValueType.NumberField
@@ -142,7 +142,7 @@ Public Class AlertDetail
                             End If
                         ' Date values are wrapped in # delimiters, e.g. 2020-01-31 becomes
                         ' #2020-01-31#.
-                        Case CrystalDecisions.[Shared].FieldValueType.DateField
+                        Case CrystalDecisions.[Shared].FieldValueType.DateField, CrystalDecisions.[Shared].FieldValueType.DateTimeField
                             strValue = "#" & m_SelectionValue & "#"
 
                     End Select
