@@ -90,10 +90,13 @@ Public Class AlertDetailCollection
         SQL = "SELECT * FROM AlertDetail WHERE JobID = " & CType(JobId, String) & " ORDER BY AlertDetailID"
         dr = SQLHelper.GetDataReader(SQL)
 
-        While dr.Read
-            Add(dr.GetInt32(dr.GetOrdinal("JobID")), dr.GetInt32(dr.GetOrdinal("AlertDetailID")), dr("Operator").ToString(), dr("SelectionValue").ToString(), dr("ReceiverEmail").ToString())
-        End While
-        dr.Close()
+        Try
+            While dr.Read
+                Add(dr.GetInt32(dr.GetOrdinal("JobID")), dr.GetInt32(dr.GetOrdinal("AlertDetailID")), dr("Operator").ToString(), dr("SelectionValue").ToString(), dr("ReceiverEmail").ToString())
+            End While
+        Finally
+            dr.Close()
+        End Try
 
     End Sub
 
