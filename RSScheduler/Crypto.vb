@@ -11,7 +11,7 @@ Public Class Crypto
 
         Try
             Dim theEncryptor As New Encryption.Encryptor(Encryption.EncryptionAlgorithm.AES) ' Encrypt using AES
-            Dim theDataToEncrypt As Byte() = ASCIIEncoding.ASCII.GetBytes(DataToEncrypt)
+            Dim theDataToEncrypt As Byte() = Encoding.UTF8.GetBytes(DataToEncrypt)
 
             Dim theKey As Byte() = ASCIIEncoding.ASCII.GetBytes(_encryptionKey)
 
@@ -40,7 +40,7 @@ Public Class Crypto
 
             Dim theEncryptedData As Byte() = Convert.FromBase64String(DataToDecrypt)
             Dim theDecryptedData As Byte() = theDecryptor.Decrypt(theEncryptedData, theKey, theIV)
-            Return ASCIIEncoding.ASCII.GetString(theDecryptedData)
+            Return Encoding.UTF8.GetString(theDecryptedData)
         Catch ex As Exception
             Dim log As New RSLog
             log.WriteEntry("RSCommon.DecryptData", "Exception", ex.Message)
