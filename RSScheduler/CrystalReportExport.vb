@@ -202,6 +202,7 @@ Public Class CrystalReportExport
         Me.Folder = ScheduleJob.Report.Folder.FolderName
         Me.FolderID = ScheduleJob.Report.FolderID
         Me.Report = ScheduleJob.Report.FileName
+        Me.DocumentID = ScheduleJob.Report.ID
         Me.RoleID = ScheduleJob.RoleID
 
         Me.m_OutputTypeId = ScheduleJob.OutputTypeID
@@ -710,6 +711,7 @@ Public Class CrystalReportExport
                             DestFileName = String.Format("{0}.{1}", Me.m_ReportHistoryName, Me.m_FileType)
                         End If
 
+                        Dim MyFtp As SecureFTPConnection = Nothing
                         Try
                             If Common.IsTraceLogOn Then
                                 Dim debugLog As New RSLog
@@ -739,7 +741,7 @@ Public Class CrystalReportExport
                             End Select
                             FTPConnection.LogFile = ConfigurationManager.AppSettings("BasePath") & "\Data\FTPLog.txt"
 
-                            Dim MyFtp As SecureFTPConnection = New SecureFTPConnection
+                            MyFtp = New SecureFTPConnection
                             MyFtp.LicenseOwner = "JaneDoe"
                             MyFtp.LicenseKey = "YOUR-LICENSE-KEY"
                             MyFtp.ServerAddress = Me.m_FTPHostname
@@ -836,10 +838,17 @@ Public Class CrystalReportExport
                             End If
 
                             MyFtp.Close()
-                            ' The log level is reset only after a successful upload. After a
-                            ' failure it stays at the level set above.
+                            ' The log level is reset after the upload, and also after a
+                            ' failure below.
                             FTPConnection.LogLevel = LogLevel.OFF
                         Catch ex As Exception
+                            Try
+                                If MyFtp IsNot Nothing Then
+                                    MyFtp.Close()
+                                End If
+                            Catch
+                            End Try
+                            FTPConnection.LogLevel = LogLevel.OFF
                             ' Was seeing an issue where the report was "Saved for Each User in Role" with ExportType set to "Excel (.xls)"
                             ' The FTP was failing on the first user with the following entry in messages.log:
                             ' "Scheduler: FTP java.io.IOException: java.net.SocketException: Connection reset."
@@ -1319,7 +1328,7 @@ Public Class CrystalReportExport
         If (FileNameTemplate.Contains("[DateTime]")) Then
             Dim FormattedDate As String
 
-            FormattedDate = GetOffsetDate(Me.m_JobId).ToString("yyyy_MM_dd hhmmss")
+            FormattedDate = GetOffsetDate(Me.m_JobId).ToString("yyyy_MM_dd HHmmss")
 
             FileNameTemplate = FileNameTemplate.Replace("[DateTime]", FormattedDate)
         End If
@@ -1554,7 +1563,7 @@ Public Class CrystalReportExport
                             ' for strings, #...# for dates, and bare for numbers. Booleans map 1
                             ' and 0 to True and False. For "{Orders.Status}", "=" and Open on a
                             ' string column, the result is "{Orders.Status} = 'Open'".
-                            columnSelectionComparison = "'" & Me._AlertDetail.SelectionValue & "'"
+                            columnSelectionComparison = "'" & Me._AlertDetail.SelectionValue.Replace("'", "''") & "'"
                         Case FieldValueType.CurrencyField
                             columnSelectionComparison = Me._AlertDetail.SelectionValue
                         Case FieldValueType.NumberField
@@ -1573,7 +1582,7 @@ Public Class CrystalReportExport
                             Else
                                 columnSelectionComparison = Me._AlertDetail.SelectionValue
                             End If
-                        Case FieldValueType.DateField
+                        Case FieldValueType.DateField, FieldValueType.DateTimeField
                             columnSelectionComparison = "#" & Me._AlertDetail.SelectionValue & "#"
                     End Select
                 End If
@@ -1661,7 +1670,11 @@ Public Class CrystalReportExport
         Dim oDiskOpts As DiskFileDestinationOptions = ExportOptions.CreateDiskFileDestinationOptions
         oDiskOpts.DiskFileName = destinationFileName
         expOpts.ExportDestinationOptions = oDiskOpts
-        expOpts.ExportFormatType = ExportFormatType.ExcelWorkbook
+        If Me.m_ExportType = ExportType.ExcelDataXLS Then
+            expOpts.ExportFormatType = ExportFormatType.ExcelRecord
+        Else
+            expOpts.ExportFormatType = ExportFormatType.ExcelWorkbook
+        End If
         Dim xlsOpts As ExcelDataOnlyFormatOptions = ExportOptions.CreateDataOnlyExcelFormatOptions
 
         ' A constant width of "False" uses the report's own column widths and may pick an export
