@@ -82,6 +82,7 @@ Public Class CrystalReportLogin
                             newDatabaseName = dr.Item("NewDatabaseName").ToString
                         End If
                     End If
+                    dr.Close()
                 End If
             End If
 
@@ -172,6 +173,7 @@ Public Class CrystalReportLogin
                         End If
 
                     End While
+                    dr.Close()
                     ' The alternate user and password override independently, and only when
                     ' non-blank. An alternate user can therefore be paired with the password from
                     ' Connections.
