@@ -88,6 +88,7 @@ Public Class CrystalReportParameter
         Dim EndValue As Object
         Dim RangeValuesArray() As String
         Dim i As Integer
+        Dim pvcollection As New ParameterValues
         For i = 0 To RangeValues.Length - 1
             ' Each element holds "start~end", e.g. "1~100" gives start "1" and end "100", both as
             ' strings. An element with no "~" throws; parts after a second "~" are ignored.
@@ -99,9 +100,10 @@ Public Class CrystalReportParameter
             crParameterRangeValue.EndValue = EndValue
             crParameterRangeValue.LowerBoundType = LowerBoundType
             crParameterRangeValue.UpperBoundType = UpperBoundType
-            If SubreportName.Length > 0 Then oReport.SetParameterValue(ParameterName, crParameterRangeValue, SubreportName) _
-            Else oReport.SetParameterValue(ParameterName, crParameterRangeValue)
+            pvcollection.Add(crParameterRangeValue)
         Next
+        If SubreportName.Length > 0 Then oReport.DataDefinition.ParameterFields.Item(ParameterName, SubreportName).ApplyCurrentValues(pvcollection) _
+        Else oReport.DataDefinition.ParameterFields.Item(ParameterName).ApplyCurrentValues(pvcollection)
 
     End Sub
 
