@@ -67,8 +67,11 @@ Public Class RowSecurityCollection
             "(Roles INNER JOIN RowSecurity ON Roles.RoleID = RowSecurity.RoleID) " & _
             "ON Folders.FolderID = RowSecurity.FolderID " & _
             "WHERE Roles.RoleID IN (" & RoleIDList & ")")
-      LoadFromDataReader(Reader)
-      Reader.Close()
+      Try
+        LoadFromDataReader(Reader)
+      Finally
+        Reader.Close()
+      End Try
     End If
   End Sub
 
