@@ -181,7 +181,7 @@ Public Class ScheduleGroup
     End Property
 
     ''' <summary>
-    ''' Minutes are not zero-padded: hour 9, minute 5, PM gives "9:5 PM".
+    ''' Minutes are zero-padded: hour 9, minute 5, PM gives "9:05 PM".
     ''' </summary>
     Public ReadOnly Property StartTime() As String
         Get
@@ -190,7 +190,7 @@ Public Class ScheduleGroup
             If StartTimeMinute = 0 Then
                 s = String.Format("{0}:00 {1}", _StartTimeHour, _StartTimeAmPm)
             Else
-                s = String.Format("{0}:{1} {2}", _StartTimeHour, StartTimeMinute, _StartTimeAmPm)
+                s = String.Format("{0}:{1:00} {2}", _StartTimeHour, StartTimeMinute, _StartTimeAmPm)
             End If
 
             Return s
@@ -348,7 +348,7 @@ Public Class ScheduleGroup
             End If
 
             Dim _watchDay As Date = DateTime.Parse(DBWatchDate.ToShortDateString)
-            _targetDay = DateTime.Parse(_targetDay.ToShortDateString)
+            _targetDay = DateTime.Parse(_StartDate.ToShortDateString)
 
             If _watchDay < _targetDay Then
                 Return False
@@ -480,7 +480,7 @@ Public Class ScheduleGroup
     ''' <summary>
     ''' Converts the 24-hour DBWatchDate to 12-hour form before comparing. Example: 14:30 becomes 2
     ''' PM, matching StartTimeHour 2, minute 30, "PM". Hour 12 counts as PM, and hours 0 to 11 as AM
-    ''' with hour 0 kept as 0, so midnight matches only StartTimeHour 0 with "AM".
+    ''' with hour 0 shown as 12, so midnight matches StartTimeHour 12 with "AM".
     ''' </summary>
     Private Function IsCorrectTime() As Boolean
 
@@ -494,6 +494,9 @@ Public Class ScheduleGroup
         ElseIf DBWatchDate.Hour = 12 Then
             curHour = DBWatchDate.Hour
             curAmPm = "PM"
+        ElseIf DBWatchDate.Hour = 0 Then
+            curHour = 12
+            curAmPm = "AM"
         Else
             curHour = DBWatchDate.Hour
             curAmPm = "AM"
