@@ -451,6 +451,7 @@ Public Class ScheduleHistory
         Dim connectString As String = ConfigurationManager.AppSettings("ConnectString")
         Dim sqlDelete As String
         sqlDelete = "DELETE FROM ScheduleHistory WHERE HistoryID = ?"
+        Dim jobIDValue As Object = Nothing
 
         Using myConnection As OleDbConnection = New OleDbConnection(connectString)
             Dim myCommand As OleDbCommand = New OleDbCommand(sqlDelete, myConnection)
@@ -458,12 +459,22 @@ Public Class ScheduleHistory
             myCommand.Parameters.AddWithValue("@HistoryID", If(historyID, ""))
 
             myConnection.Open()
+            If currentInstance = "Y" Then
+                Dim jobCommand As OleDbCommand = New OleDbCommand("SELECT JobID FROM ScheduleHistory WHERE HistoryID = ?", myConnection)
+                jobCommand.CommandType = CommandType.Text
+                jobCommand.Parameters.AddWithValue("@HistoryID", If(historyID, ""))
+                jobIDValue = jobCommand.ExecuteScalar()
+            End If
             result = myCommand.ExecuteNonQuery()
-        End Using
 
-        If currentInstance = "Y" Then
-            UpdateCurrentInstance(historyID)
-        End If
+            If currentInstance = "Y" AndAlso result > 0 AndAlso jobIDValue IsNot Nothing AndAlso Not IsDBNull(jobIDValue) Then
+                ' The newest remaining successful run of the job becomes its current instance.
+                Dim promoteCommand As OleDbCommand = New OleDbCommand("UPDATE ScheduleHistory SET CurrentInstance = 'Y' WHERE HistoryID IN (SELECT TOP 1 HistoryID FROM ScheduleHistory WHERE JobID = ? AND Status = 'Success' AND Deleted = 0 ORDER BY EndTime DESC, HistoryID DESC)", myConnection)
+                promoteCommand.CommandType = CommandType.Text
+                promoteCommand.Parameters.AddWithValue("@JobID", jobIDValue)
+                promoteCommand.ExecuteNonQuery()
+            End If
+        End Using
 
         Return result
 
