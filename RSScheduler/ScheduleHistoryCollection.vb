@@ -74,11 +74,13 @@ Public Class ScheduleHistoryCollection
 
         Dim dataReader As OleDbDataReader = SQLHelper.GetDataReader("SELECT ScheduleHistory.* FROM ScheduleHistory " + _
                 "WHERE Status = 'QueuedOnDemand' ORDER BY ScheduledStartTime")
-        Do While dataReader.Read()
-            Me.GetFromDataReader(dataReader)
-        Loop
-
-        dataReader.Close()
+        Try
+            Do While dataReader.Read()
+                Me.GetFromDataReader(dataReader)
+            Loop
+        Finally
+            dataReader.Close()
+        End Try
 
     End Sub
 
@@ -86,11 +88,13 @@ Public Class ScheduleHistoryCollection
 
         Dim dataReader As OleDbDataReader = SQLHelper.GetDataReader("SELECT ScheduleHistory.* FROM ScheduleHistory " + _
                 "WHERE Status = 'Queued' ORDER BY ScheduledStartTime")
-        Do While dataReader.Read()
-            Me.GetFromDataReader(dataReader)
-        Loop
-
-        dataReader.Close()
+        Try
+            Do While dataReader.Read()
+                Me.GetFromDataReader(dataReader)
+            Loop
+        Finally
+            dataReader.Close()
+        End Try
 
     End Sub
 
@@ -100,11 +104,13 @@ Public Class ScheduleHistoryCollection
     Public Sub GetRunningJobsByJobID(jobID As Integer)
         Dim dataReader As OleDbDataReader = SQLHelper.GetDataReader("SELECT ScheduleHistory.* FROM ScheduleHistory " +
                 "WHERE Status = 'Running' AND JobID = " & jobID & " ORDER BY ScheduledStartTime ASC")
-        Do While dataReader.Read()
-            Me.GetFromDataReader(dataReader)
-        Loop
-
-        dataReader.Close()
+        Try
+            Do While dataReader.Read()
+                Me.GetFromDataReader(dataReader)
+            Loop
+        Finally
+            dataReader.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -114,11 +120,13 @@ Public Class ScheduleHistoryCollection
     Public Sub GetRecentlyRunJobsByJobID(jobID As Integer)
         Dim dataReader As OleDbDataReader = SQLHelper.GetDataReader("SELECT ScheduleHistory.* FROM ScheduleHistory " +
                 "WHERE Status = 'Success' AND JobID = " & jobID & " AND EndTime > " & Common.FormatDate(Now().AddMinutes(-45), True) & " ORDER BY EndTime DESC")
-        Do While dataReader.Read()
-            Me.GetFromDataReader(dataReader)
-        Loop
-
-        dataReader.Close()
+        Try
+            Do While dataReader.Read()
+                Me.GetFromDataReader(dataReader)
+            Loop
+        Finally
+            dataReader.Close()
+        End Try
     End Sub
 
     ''' <summary>
