@@ -184,9 +184,8 @@ Public Class ScheduleJob
                         Return True
                     End If
                 Case Frequency.Daily
-                    Dim bDayMatch = False
-                    ' With an empty DaysToRun no day matches, so a daily job never fires here.
-                    ' CalculateNextRunDate instead treats an empty list as every day.
+                    Dim bDayMatch = (DaysToRun.Length = 0)
+                    ' An empty DaysToRun matches every day, as it does in CalculateNextRunDate.
                     If DaysToRun.Length > 0 Then
                         Dim testDays As String() = Split(DaysToRun, ",")
                         Dim todayDay = CInt(DBWatchDate.DayOfWeek)
@@ -216,9 +215,9 @@ Public Class ScheduleJob
                 ' passes the window check.
                 Case Frequency.Hourly
                     If HourlyStartTime <> 0 AndAlso HourlyEndTime <> 0 Then
-                        ' This window excludes both ends: start 8 and end 17 pass hours 9 through
-                        ' 16 only. A 0 in either field turns the window off.
-                        If DBWatchDate.Hour > HourlyStartTime AndAlso DBWatchDate.Hour < HourlyEndTime Then
+                        ' This window includes both ends: start 8 and end 17 pass hours 8 through
+                        ' 17. A 0 in either field turns the window off.
+                        If DBWatchDate.Hour >= HourlyStartTime AndAlso DBWatchDate.Hour <= HourlyEndTime Then
                             If DBWatchDate.Minute = StartTimeMinute Then
                                 Return True
                             End If
@@ -549,7 +548,7 @@ Public Class ScheduleJob
                                         ' If the month's first target weekday comes before
                                         ' reportDate, the first one of the next month is used
                                         ' instead.
-                                        If firstDay < reportDate Then
+                                        If firstDay < reportDate.Date Then
                                             firstDay = Date.Parse(String.Format("{0}/1/{1}", reportDate.Month, reportDate.Year))
                                             firstDay = firstDay.AddMonths(1)
                                             dayofMonth = Date.DaysInMonth(firstDay.Year, firstDay.Month)
@@ -589,10 +588,11 @@ Public Class ScheduleJob
                                         ' If the last target weekday of this month is already
                                         ' behind reportDate, the last one of the next month is
                                         ' used.
-                                        If dateCheck < reportDate Then
-                                            dateCheck = Date.Parse(String.Format("{0}/{1}/{2}", reportDate.Month, lastDay, reportDate.Year))
+                                        If dateCheck < reportDate.Date Then
+                                            dateCheck = Date.Parse(String.Format("{0}/1/{1}", reportDate.Month, reportDate.Year))
                                             dateCheck = dateCheck.AddMonths(1)
                                             lastDay = Date.DaysInMonth(dateCheck.Year, dateCheck.Month)
+                                            dateCheck = dateCheck.AddDays(lastDay - 1)
                                             For x As Integer = lastDay To 1 Step -1
                                                 If dateCheck.DayOfWeek = targetDayOfWeek Then
                                                     reportDate = dateCheck
@@ -624,7 +624,7 @@ Public Class ScheduleJob
                 If StartTimeAmPm = "PM" AndAlso currentHour < 12 Then currentHour = currentHour + 12
                 If StartTimeAmPm = "AM" AndAlso currentHour = 12 Then currentHour = 0
 
-                Dim currentQuarter As Integer = CInt(((Date.Today.Month - 1) / 3.0#) + 1)
+                Dim currentQuarter As Integer = ((Date.Today.Month - 1) \ 3) + 1
                 ' The quarter bounds come from Date.Today, not from reportDate.
                 Dim quarterStartDate = New Date(Date.Today.Year, (3 * currentQuarter) - 2, 1, currentHour, Me.StartTimeMinute, 0)
                 ' The first day of the quarter's third month, plus one month, minus one day, gives
@@ -707,79 +707,82 @@ Public Class ScheduleJob
             myLog.WriteComment("Start of ScheduleJob.GetfromDB")
             myLog.Close()
         End If
-        While rs.Read
-            If Not IsDBNull(rs("JobDescription")) Then JobDescription = rs("JobDescription").ToString
-            FolderID = CInt(rs("FolderID"))
-            Folder = rs("Folder").ToString
-            ReportID = CInt(rs("ReportID"))
-            Report = rs("FileName").ToString
-            ReportType = rs("ReportType").ToString
-            RoleID = CInt(rs("RoleID"))
-            Role = rs("Role").ToString
+        Try
+            While rs.Read
+                If Not IsDBNull(rs("JobDescription")) Then JobDescription = rs("JobDescription").ToString
+                FolderID = CInt(rs("FolderID"))
+                Folder = rs("Folder").ToString
+                ReportID = CInt(rs("ReportID"))
+                Report = rs("FileName").ToString
+                ReportType = rs("ReportType").ToString
+                RoleID = CInt(rs("RoleID"))
+                Role = rs("Role").ToString
 
-            If Not IsDBNull(rs("FrequencyID")) Then
-                m_FrequencyId = CInt(rs("FrequencyID"))
-                SetFrequency()
-                ' Quarterly jobs also read their first/last and weekday settings from
-                ' MonthlySchedule.
-                If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
-                    GetMonthlyScheduleFromDb(JobId)
+                If Not IsDBNull(rs("FrequencyID")) Then
+                    m_FrequencyId = CInt(rs("FrequencyID"))
+                    SetFrequency()
+                    ' Quarterly jobs also read their first/last and weekday settings from
+                    ' MonthlySchedule.
+                    If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
+                        GetMonthlyScheduleFromDb(JobId)
+                    End If
                 End If
-            End If
-            If Not IsDBNull(rs("StartDate")) Then
-                StartDate = CDate(rs("StartDate"))
-            Else
-                StartDate = Nothing
-            End If
-            If Not IsDBNull(rs("EndDate")) Then
-                EndDate = CDate(rs("EndDate"))
-            Else
-                EndDate = Nothing
-            End If
-            If Not IsDBNull(rs("StartTimeHour")) Then StartTimeHour = CInt(rs("StartTimeHour")) Else StartTimeHour = 12
-            If Not IsDBNull(rs("StartTimeMinute")) Then StartTimeMinute = CInt(rs("StartTimeMinute")) Else StartTimeMinute = 0
-            If Not IsDBNull(rs("StartTimeAmPm")) Then StartTimeAmPm = rs("StartTimeAmPm").ToString Else StartTimeAmPm = "AM"
-            If Not IsDBNull(rs("HourlyStartTime")) Then HourlyStartTime = CInt(rs("HourlyStartTime")) Else HourlyStartTime = 0
-            If Not IsDBNull(rs("HourlyEndTime")) Then HourlyEndTime = CInt(rs("HourlyEndTime")) Else HourlyEndTime = 0
+                If Not IsDBNull(rs("StartDate")) Then
+                    StartDate = CDate(rs("StartDate"))
+                Else
+                    StartDate = Nothing
+                End If
+                If Not IsDBNull(rs("EndDate")) Then
+                    EndDate = CDate(rs("EndDate"))
+                Else
+                    EndDate = Nothing
+                End If
+                If Not IsDBNull(rs("StartTimeHour")) Then StartTimeHour = CInt(rs("StartTimeHour")) Else StartTimeHour = 12
+                If Not IsDBNull(rs("StartTimeMinute")) Then StartTimeMinute = CInt(rs("StartTimeMinute")) Else StartTimeMinute = 0
+                If Not IsDBNull(rs("StartTimeAmPm")) Then StartTimeAmPm = rs("StartTimeAmPm").ToString Else StartTimeAmPm = "AM"
+                If Not IsDBNull(rs("HourlyStartTime")) Then HourlyStartTime = CInt(rs("HourlyStartTime")) Else HourlyStartTime = 0
+                If Not IsDBNull(rs("HourlyEndTime")) Then HourlyEndTime = CInt(rs("HourlyEndTime")) Else HourlyEndTime = 0
 
-            ' A NULL LastExecutionDate keeps Date.MinValue, so CalculateNextRunDate starts from
-            ' StartDate.
-            If Not IsDBNull(rs("LastExecutionDate")) Then LastExecutionDate = CDate(rs("LastExecutionDate"))
-            If Not IsDBNull(rs("OutputTypeID")) Then m_OutputTypeId = CInt(rs("OutputTypeID"))
-            ' These flag columns are converted with CBool without a NULL check, so they must not
-            ' be NULL.
-            LiveDataIsDisabled = CBool(rs("DisableLiveData"))
-            IsEmailReport = CBool(rs("IsEmailReport"))
-            If Not IsDBNull(rs("SendMailTo")) Then SendMailTo = rs("SendMailTo").ToString Else SendMailTo = ""
-            If Not IsDBNull(rs("MailFrom")) Then MailFrom = rs("MailFrom").ToString Else MailFrom = ""
-            If Not IsDBNull(rs("MailSubject")) Then MailSubject = rs("MailSubject").ToString Else MailSubject = ""
-            If Not IsDBNull(rs("MailBody")) Then MailBody = rs("MailBody").ToString Else MailBody = ""
-            IsAlertReport = CBool(rs("IsAlertReport"))
-            If Not IsDBNull(rs("AlertTableColumn")) Then AlertTableColumn = rs("AlertTableColumn").ToString Else AlertTableColumn = ""
-            SaveEmptyAlert = CBool(rs("SaveEmptyAlert"))
-            IsUnmanagedReport = CBool(rs("IsUnmanagedReport"))
-            If Not IsDBNull(rs("OutputFileName")) Then UnmanagedOutputFileName = rs("OutputFileName").ToString Else UnmanagedOutputFileName = ""
-            If Not IsDBNull(rs("FTPHostName")) Then FTPHostname = rs("FTPHostName").ToString Else FTPHostname = ""
-            If Not IsDBNull(rs("FTPUserName")) Then FTPUsername = rs("FTPUserName").ToString Else FTPUsername = ""
-            If Not IsDBNull(rs("FTPPassword")) Then FTPPassword = rs("FTPPassword").ToString Else FTPPassword = ""
-            If Not IsDBNull(rs("FTPRemoteFolder")) Then FTPRemoteFolder = rs("FTPRemoteFolder").ToString Else FTPRemoteFolder = ""
-            If Not IsDBNull(rs("FTPFileName")) Then FTPFileName = rs("FTPFileName").ToString Else FTPFileName = ""
-            If Not IsDBNull(rs("FTPPort")) Then FTPPort = CInt(rs("FTPPort")) Else FTPPort = 21
-            If Not IsDBNull(rs("FTPTransferType")) Then FTPTransferType = rs("FTPTransferType").ToString Else FTPTransferType = ""
-            If Not IsDBNull(rs("PrinterName")) Then PrinterName = rs("PrinterName").ToString Else PrinterName = ""
-            ' A NULL HistoryDuration keeps the current value, 10 from the constructor.
-            If Not IsDBNull(rs("HistoryDuration")) Then HistoryDuration = CInt(rs("HistoryDuration"))
-            If Not IsDBNull(rs("HistoryType")) Then HistoryType = rs("HistoryType").ToString Else HistoryType = ""
-            If Not IsDBNull(rs("DaysToRun")) Then DaysToRun = rs("DaysToRun").ToString Else DaysToRun = ""
-            UseEachUserInRole = CBool(rs("UseEachUserInRole"))
-            UseRoleForEmail = CBool(rs("UseRoleForEmail"))
-            If Not IsDBNull(rs("Active")) Then Active = CBool(rs("Active")) Else Active = True
-            If Not IsDBNull(rs("NextRunDate")) Then NextRunDate = CDate(rs("NextRunDate")) Else NextRunDate = Date.MinValue
-            ' If no row matches JobId, every field keeps its constructor default and m_ExistsInDb
-            ' stays False. Parameters are still loaded below.
-            m_ExistsInDb = True
-        End While
-        rs.Close()
+                ' A NULL LastExecutionDate keeps Date.MinValue, so CalculateNextRunDate starts from
+                ' StartDate.
+                If Not IsDBNull(rs("LastExecutionDate")) Then LastExecutionDate = CDate(rs("LastExecutionDate"))
+                If Not IsDBNull(rs("OutputTypeID")) Then m_OutputTypeId = CInt(rs("OutputTypeID"))
+                ' These flag columns are converted with CBool without a NULL check, so they must not
+                ' be NULL.
+                LiveDataIsDisabled = CBool(rs("DisableLiveData"))
+                IsEmailReport = CBool(rs("IsEmailReport"))
+                If Not IsDBNull(rs("SendMailTo")) Then SendMailTo = rs("SendMailTo").ToString Else SendMailTo = ""
+                If Not IsDBNull(rs("MailFrom")) Then MailFrom = rs("MailFrom").ToString Else MailFrom = ""
+                If Not IsDBNull(rs("MailSubject")) Then MailSubject = rs("MailSubject").ToString Else MailSubject = ""
+                If Not IsDBNull(rs("MailBody")) Then MailBody = rs("MailBody").ToString Else MailBody = ""
+                IsAlertReport = CBool(rs("IsAlertReport"))
+                If Not IsDBNull(rs("AlertTableColumn")) Then AlertTableColumn = rs("AlertTableColumn").ToString Else AlertTableColumn = ""
+                SaveEmptyAlert = CBool(rs("SaveEmptyAlert"))
+                IsUnmanagedReport = CBool(rs("IsUnmanagedReport"))
+                If Not IsDBNull(rs("OutputFileName")) Then UnmanagedOutputFileName = rs("OutputFileName").ToString Else UnmanagedOutputFileName = ""
+                If Not IsDBNull(rs("FTPHostName")) Then FTPHostname = rs("FTPHostName").ToString Else FTPHostname = ""
+                If Not IsDBNull(rs("FTPUserName")) Then FTPUsername = rs("FTPUserName").ToString Else FTPUsername = ""
+                If Not IsDBNull(rs("FTPPassword")) Then FTPPassword = rs("FTPPassword").ToString Else FTPPassword = ""
+                If Not IsDBNull(rs("FTPRemoteFolder")) Then FTPRemoteFolder = rs("FTPRemoteFolder").ToString Else FTPRemoteFolder = ""
+                If Not IsDBNull(rs("FTPFileName")) Then FTPFileName = rs("FTPFileName").ToString Else FTPFileName = ""
+                If Not IsDBNull(rs("FTPPort")) Then FTPPort = CInt(rs("FTPPort")) Else FTPPort = 21
+                If Not IsDBNull(rs("FTPTransferType")) Then FTPTransferType = rs("FTPTransferType").ToString Else FTPTransferType = ""
+                If Not IsDBNull(rs("PrinterName")) Then PrinterName = rs("PrinterName").ToString Else PrinterName = ""
+                ' A NULL HistoryDuration keeps the current value, 10 from the constructor.
+                If Not IsDBNull(rs("HistoryDuration")) Then HistoryDuration = CInt(rs("HistoryDuration"))
+                If Not IsDBNull(rs("HistoryType")) Then HistoryType = rs("HistoryType").ToString Else HistoryType = ""
+                If Not IsDBNull(rs("DaysToRun")) Then DaysToRun = rs("DaysToRun").ToString Else DaysToRun = ""
+                UseEachUserInRole = CBool(rs("UseEachUserInRole"))
+                UseRoleForEmail = CBool(rs("UseRoleForEmail"))
+                If Not IsDBNull(rs("Active")) Then Active = CBool(rs("Active")) Else Active = True
+                If Not IsDBNull(rs("NextRunDate")) Then NextRunDate = CDate(rs("NextRunDate")) Else NextRunDate = Date.MinValue
+                ' If no row matches JobId, every field keeps its constructor default and m_ExistsInDb
+                ' stays False. Parameters are still loaded below.
+                m_ExistsInDb = True
+            End While
+        Finally
+            rs.Close()
+        End Try
         If IsTraceLogOn() Then
             Dim myLog As New RSLog
             myLog.WriteComment("End of ScheduleJob.GetfromDB")
@@ -912,6 +915,18 @@ Public Class ScheduleJob
                                 timeMatches = IsFirstDayOfWeek(VariableTargetID)
                         End Select
                 End Select
+            Case 3, 6, 9, 12
+                Select Case VariableIntervalId
+                    Case VariableInterval.Last
+                        Select Case VariableTargetID
+                            Case VariableTarget.Day
+                                If Date.DaysInMonth(DBWatchDate.Year, DBWatchDate.Month) = DBWatchDate.Day Then
+                                    If IsCorrectTime() Then timeMatches = True
+                                End If
+                            Case Else
+                                timeMatches = IsLastDayOfWeek(VariableTargetID)
+                        End Select
+                End Select
         End Select
         Return timeMatches
     End Function
@@ -983,13 +998,16 @@ Public Class ScheduleJob
         rs = SQLHelper.GetDataReader("SELECT * FROM MonthlySchedule WHERE JobID = " + CStr(JobId))
         ' Only the first row is read. With no row, the previous values stay. The columns must be
         ' integers because GetInt32 does not convert.
-        If rs.Read Then
-            MonthlyTypeId = CType(rs.GetInt32(rs.GetOrdinal("MonthlyType")), MonthlyType)
-            MonthlyDay = rs.GetInt32(rs.GetOrdinal("MonthlyDay"))
-            VariableIntervalId = CType(rs.GetInt32(rs.GetOrdinal("VariableInterval")), VariableInterval)
-            VariableTargetID = CType(rs.GetInt32(rs.GetOrdinal("VariableTarget")), VariableTarget)
-        End If
-        rs.Close()
+        Try
+            If rs.Read Then
+                MonthlyTypeId = CType(rs.GetInt32(rs.GetOrdinal("MonthlyType")), MonthlyType)
+                MonthlyDay = rs.GetInt32(rs.GetOrdinal("MonthlyDay"))
+                VariableIntervalId = CType(rs.GetInt32(rs.GetOrdinal("VariableInterval")), VariableInterval)
+                VariableTargetID = CType(rs.GetInt32(rs.GetOrdinal("VariableTarget")), VariableTarget)
+            End If
+        Finally
+            rs.Close()
+        End Try
     End Sub
 
 #End Region
