@@ -46,10 +46,12 @@ Public Class ScheduleJobCollection
 
         DataReader = SQLHelper.GetDataReader(sql.ToString)
 
-        LoadFromDataReader(DataReader)
-
-        ' Because GetDataReader used CloseConnection, this also closes the connection.
-        DataReader.Close()
+        Try
+            LoadFromDataReader(DataReader)
+        Finally
+            ' Because GetDataReader used CloseConnection, this also closes the connection.
+            DataReader.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -74,9 +76,11 @@ Public Class ScheduleJobCollection
 
         DataReader = SQLHelper.GetDataReader(sql.ToString)
 
-        LoadFromDataReader(DataReader)
-
-        DataReader.Close()
+        Try
+            LoadFromDataReader(DataReader)
+        Finally
+            DataReader.Close()
+        End Try
     End Sub
 
     ''' <summary>
