@@ -79,6 +79,6 @@ Public Class ScheduleLog
             "VALUES (" & jobID & ", " & Common.FormatStringForSQL(historyID) & ", " & Common.FormatStringForSQL(status) & ", " & _
                     Common.FormatStringForSQL(notes) & ", " & Common.FormatDate(Date.Now(), True) & ")"
 
-        SQLHelper.ExecuteSQLCommand(SQL)
+        Return SQLHelper.ExecuteSQLCommand(SQL)
     End Function
 End Class
