@@ -8,11 +8,15 @@ Public Class ScheduleOption
         Dim dr As OleDb.OleDbDataReader
 
         dr = SQLHelper.GetDataReader("SELECT OptionValue FROM ScheduleOptions WHERE JobID = " & jobID & " AND OptionDescription = '" & Replace(optionDescription, "'", "''") & "'")
-        If dr.Read Then
-            Return dr("OptionValue").ToString
-        Else
-            Return String.Empty
-        End If
+        Try
+            If dr.Read Then
+                Return dr("OptionValue").ToString
+            Else
+                Return String.Empty
+            End If
+        Finally
+            dr.Close()
+        End Try
 
     End Function
 End Class
