@@ -44,6 +44,7 @@ Public Class SQLHelper
             rsLog.WriteEntry("SqlHelper.ExecuteSQLCommand(SQL)", "Exception", ex.Message)
             rsLog.WriteEntry("SqlHelper.ExecuteSQLCommand(SQL)", "StackTrace", ex.StackTrace)
             rsLog.Close()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
 
         Return rowsAffected
@@ -77,6 +78,7 @@ Public Class SQLHelper
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "Exception", ex.Message)
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "StackTrace", ex.StackTrace)
             rsLog.Close()
+            If cn IsNot Nothing Then cn.Dispose()
             Throw (ex)
         End Try
     End Function
@@ -107,6 +109,7 @@ Public Class SQLHelper
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "Exception", ex.Message)
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "StackTrace", ex.StackTrace)
             rsLog.Close()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
     End Function
 
@@ -164,6 +167,7 @@ Public Class SQLHelper
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "Exception", ex.Message)
             rsLog.WriteEntry("SqlHelper.GetDataReader(SQL)", "StackTrace", ex.StackTrace)
             rsLog.Close()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
     End Function
 
@@ -199,6 +203,7 @@ Public Class SQLHelper
             rsLog.WriteEntry("SqlHelper.GetDataset(SQL)", "Exception", ex.Message)
             rsLog.WriteEntry("SqlHelper.GetDataset(SQL)", "StackTrace", ex.StackTrace)
             rsLog.Close()
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
 
         Return ds
