@@ -52,10 +52,11 @@ Public Class ApplicationError2
                 Try
                     Dim body As String = ""
                     body = String.Format("An error occurred within Dorveno.  " +
+                                                                  "E-mail: {4}{1}{1}" +
                                                                   "Company Name: {0}{1}{1}" +
                                                                   "Comments: {2}{1}{1}" +
                                                                   "Below is the error.{1}{1}" +
-                                                                  "{3}", txtCompany.Text, ControlChars.NewLine, txtComment.Text, _errMessage)
+                                                                  "{3}", txtCompany.Text, ControlChars.NewLine, txtComment.Text, _errMessage, txtEmail.Text)
 
                     Dorveno.RSCommon.SendEmail("support@reportvendor.example", "", "Dorveno", body, "")
 
@@ -63,6 +64,8 @@ Public Class ApplicationError2
                     ' inside this Try.
                     Response.Redirect("Home.aspx", False)
                 Catch ex As Exception
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                    ClientScript.RegisterStartupScript(Me.GetType(), "sendFailed", "alert('The error report could not be sent. Please try again later.');", True)
                 End Try
             End Using
         End If
