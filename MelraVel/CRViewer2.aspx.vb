@@ -19,6 +19,13 @@ Public Class CRViewer2
         LoadReport()
     End Sub
 
+    Private Sub CRViewer2_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
+        If _crystalReport IsNot Nothing Then
+            _crystalReport.Close()
+            _crystalReport.Dispose()
+        End If
+    End Sub
+
     ''' <summary>
     ''' Load the current report into the viewer
     ''' </summary>
@@ -103,13 +110,11 @@ Public Class CRViewer2
         user = Nothing
         If Session("User") IsNot Nothing Then
             user = DirectCast(Session("User"), EVSATOUser)
+        ElseIf strUserName.Length > 0 AndAlso Session("RSUser") IsNot Nothing AndAlso String.Compare(strUserName, CType(Session("RSUser"), FenreNix.User).UserLogin, True) = 0 Then
+            user = New EVSATOUser(strUserName)
+            Session.Add("User", user)
         Else
-            If strUserName.Length > 0 Then
-                user = New EVSATOUser(strUserName)
-                Session.Add("User", user)
-            Else
-                Response.Redirect("ApplicationError.aspx?Error=003&Page=CRViewer2.aspx&User=unknown&Report=" & strReportName, True)
-            End If
+            Response.Redirect("ApplicationError.aspx?Error=003&Page=CRViewer2.aspx&User=unknown&Report=" & strReportName, True)
         End If
 
         intUserID = user.UserID
@@ -251,10 +256,7 @@ Public Class CRViewer2
     End Sub
 
     Private Shared Function GetTempFileName(FileType As String) As String
-        Dim rgen As New Random(Date.Now.Millisecond)
-        Dim s As String
-        Dim rInt As Integer = rgen.Next(1, 100)
-        s = rInt.ToString
+        Dim s As String = Guid.NewGuid().ToString("N")
 
         Dim tmpRptFile As String
 
