@@ -153,6 +153,7 @@ Partial Class CRViewerPDF
             Dim User As New FenreNix.User
             If Session.Item("RSUser") Is Nothing Then
                 FormsAuthentication.SignOut()
+                Return False
             Else
                 User = CType(Session.Item("RSUser"), FenreNix.User)
             End If
@@ -272,7 +273,7 @@ Partial Class CRViewerPDF
                     If IsTraceLogOn() Then
                         Dim Log As New EVSATOLog
                         Log.WriteComment("FillReportWithParameters - Discrete Parameter Name: " & strParamName)
-                        Log.WriteComment("FillReportWithParameters - Discrete Parameter Value: " & paramValue.ToString)
+                        Log.WriteComment("FillReportWithParameters - Discrete Parameter Value: " & Convert.ToString(paramValue))
                         Log.Close()
                     End If
 
@@ -464,7 +465,7 @@ Partial Class CRViewerPDF
 
         'Generate Random number to add text to the file name so it stays unique
         Dim rnd As System.Random = New Random(Date.Now.Millisecond)
-        Dim strRndNum As String = rnd.Next(1, 100).ToString
+        Dim strRndNum As String = Guid.NewGuid().ToString("N")
 
         ' This is not guaranteed to be unique across the network or internet - just do 4
         ' Sort of a unique seed.
@@ -522,6 +523,7 @@ Partial Class CRViewerPDF
                     Case "editablertf"
                         _CrystalReport.ExportToDisk(ExportFormatType.EditableRTF, strPath)
                 End Select
+                blnIsExported = File.Exists(strPath)
             Else
                 If IsTraceLogOn() Then
                     Dim Log As New EVSATOLog
@@ -541,6 +543,10 @@ Partial Class CRViewerPDF
         Catch ex As Exception
 
         End Try
+
+        If Not blnIsExported Then
+            Return
+        End If
 
         If _doesReportHaveParams Then
             Dim csname As String
