@@ -266,7 +266,7 @@ Public Class DevExpressTreeFuntions
                 Dim pNode = LoadParent(objTree, newNode)
                 pNode.Nodes.Add(node)
 
-                Return pNode
+                Return node
             Else
                 'add node to parent node
                 foundNode.Nodes.Add(node)
