@@ -301,9 +301,12 @@ Public Class CommonWeb
 
                     ' The last argument is the attachment path. The file is deleted once SendEmail
                     ' returns.
-                    Dorveno.RSCommon.SendEmail(toEmail, fromEmail, subject, message, outputFileName)
-                    'clean up - delete file as it is attached to the email already and no longer needed here
-                    File.Delete(outputFileName)
+                    Try
+                        Dorveno.RSCommon.SendEmail(toEmail, fromEmail, subject, message, outputFileName)
+                    Finally
+                        'clean up - delete file as it is attached to the email already and no longer needed here
+                        File.Delete(outputFileName)
+                    End Try
 
                     Select Case viewerNumber
                         Case 0
@@ -377,8 +380,8 @@ Public Class CommonWeb
 
         If outputFileName.Contains("[DateTime]") Then
 
-            ' hh is the 12-hour clock with no AM/PM marker.
-            Dim dateNow As String = Now.ToString("yyyy_MM_dd hhmmss")
+            ' HH is the 24-hour clock, so morning and afternoon runs get different names.
+            Dim dateNow As String = Now.ToString("yyyy_MM_dd HHmmss")
             outputFileName = outputFileName.Replace("[DateTime]", dateNow)
         End If
 
@@ -444,7 +447,9 @@ Public Class CommonWeb
                                 Case CrystalDecisions.Shared.DiscreteOrRangeKind.RangeValue
 
                             End Select
-                            paramValue = paramValue.Remove(paramValue.LastIndexOf(","))
+                            If paramValue.EndsWith(",") Then
+                                paramValue = paramValue.Remove(paramValue.LastIndexOf(","))
+                            End If
                             outputFileName = outputFileName.Replace(paramName, paramValue)
                         End If
                     End If
