@@ -18,6 +18,11 @@ Public Class EditConnection
 
         'Make sure the user is a super user or an administrator
         Dim myRSUser As User = CType(Session("RSUser"), User)
+        If myRSUser Is Nothing Then
+            'No logged-in user, send them to an error page
+            Response.Redirect("ApplicationError.aspx?Error=022" & "&Page=" & "EditConnection.aspx")
+            Return
+        End If
         ' Only super users and administrators may continue. Everyone else is redirected to the
         ' error page.
         If myRSUser.IsSuperUser = False Then
