@@ -117,6 +117,7 @@ Public Class EditDynamicParameter
             MyLog.WriteEntry("EditDynamicParameters.aspx.PopulateCrystalParameterList()", "Exception", objException.Message)
             MyLog.WriteEntry("EditDynamicParameters.aspx.PopulateCrystalParameterList()", "StackTrace", objException.StackTrace)
             MyLog.Close()
+            btnOK.Enabled = False
 
         Finally
 
