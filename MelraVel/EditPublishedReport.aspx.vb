@@ -474,7 +474,7 @@ Public Class EditPublishedReport
     Private Sub DoDelete()
 
         Dim myReport As Document = Document.GetDocumentByID(CInt(Request.QueryString("ReportId")))
-        Dim strNodeValue As String = Request.QueryString("nodeValue").ToString
+        Dim strNodeValue As String = Request.QueryString("nodeValue")
 
         myReport.DeleteDocumentByDocID(CInt(Request.QueryString("ReportId")))
 
@@ -770,6 +770,9 @@ Public Class EditPublishedReport
             Catch exp As Exception
 
                 CommonWeb.LogException(exp, "EditPublishedReport_btnSave")
+                lblValidationSummary.Text = "The report could not be saved."
+                lblValidationSummary.Visible = True
+                Exit Sub
             End Try
 
 
@@ -847,7 +850,7 @@ Public Class EditPublishedReport
         End Select
 
         'Only allow a time when specified file types are enforced
-        If Request.QueryString("Mode") = "C" AndAlso fileType <> "" AndAlso fileType <> "URL" Then
+        If (Request.QueryString("Mode") = "C" OrElse Request.QueryString("Mode") = Nothing) AndAlso fileType <> "" AndAlso fileType <> "URL" Then
             If Not txtUploadedReport Is Nothing AndAlso txtUploadedReport.Value.Length > 0 Then
                 Dim fileTypes As String() = fileType.Split(",".ToCharArray)
 
@@ -960,6 +963,11 @@ Public Class EditPublishedReport
         End If
 
         Dim user As User = CType(Session("RSUser"), User)
+        If user Is Nothing Then
+            'No logged-in user, send them to an error page
+            Response.Redirect("ApplicationError.aspx?Error=020&Page=EditPublishedReport.aspx")
+            Return
+        End If
         If Not user.IsSuperUser AndAlso Not user.IsAdministrator AndAlso Not user.IsPublisher Then
             Response.Redirect("ApplicationError.aspx?Error=020&Page=EditPublishedReport.aspx")
         End If
@@ -1012,7 +1020,7 @@ Public Class EditPublishedReport
                     'Expand to focus node
                     Dim sQueryFolderNode As String = Request.QueryString("folderNode")
 
-                    If sQueryFolderNode.Length > 0 Then
+                    If Not String.IsNullOrEmpty(sQueryFolderNode) Then
                         Dim rtnFolder As RadTreeNode = TreeFunctions.FindTreeNode(RadTreeFolders, sQueryFolderNode, True, False, 0)
                         If Not rtnFolder Is Nothing Then
                             rtnFolder.Selected = True
@@ -1362,6 +1370,10 @@ Public Class EditPublishedReport
         Catch ex As Exception
             Throw New ApplicationException("Error looking for the ODBC DSN")
 
+        Finally
+            If odbcKey IsNot Nothing Then
+                odbcKey.Close()
+            End If
         End Try
 
         Return Found
