@@ -9,6 +9,10 @@ Public Class EditRowLevelSecurity
 
         Dim rsUser As User = CType(Session("RSUser"), User)
 
+        If rsUser Is Nothing Then
+            Response.Redirect("SignOn.aspx", True)
+        End If
+
         'Check user is a Super User or Administrator
         If rsUser.IsSuperUser = False AndAlso rsUser.IsAdministrator = False Then
             ' Response.Redirect ends the response here, so a user who is neither super user nor
