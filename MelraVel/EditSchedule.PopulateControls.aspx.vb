@@ -45,9 +45,9 @@ Partial Public Class EditSchedule
             End If
             sCurrentFolder = FenreNix.DocumentFolder.GetFullFolderPath(objScheduleJob.Report.FolderID, False, "/")
             If mode = "edit" Then
-                lblScheduleName.Text = objScheduleJob.JobDescription & "<br />Location: " & sCurrentFolder
+                lblScheduleName.Text = HttpUtility.HtmlEncode(objScheduleJob.JobDescription) & "<br />Location: " & sCurrentFolder
             Else
-                lblScheduleName.Text = "Copy of " & objScheduleJob.JobDescription & "<br />Location: " & sCurrentFolder
+                lblScheduleName.Text = "Copy of " & HttpUtility.HtmlEncode(objScheduleJob.JobDescription) & "<br />Location: " & sCurrentFolder
             End If
             TreeFunctions.FindTreeNode(Me.RadTreeFolders, "D" & objScheduleJob.ReportID, True, True, objUser.ID)
             PopulateRoleList(objScheduleJob.Report.FolderID, objScheduleJob.RoleID)
