@@ -548,6 +548,7 @@ Partial Class EditSchedule
                         End If
 
                         ScheduleParameter.InsertScheduleParameter(MyScheduleJob.ID, sParamName, sValue, bValid1, bIsDateToken)
+                        bIsDateToken = False
                         sParamName = Request.Form(String.Format("P{0}BN", x))
                         sValue = Request.Form(String.Format("P{0}B", x))
 
