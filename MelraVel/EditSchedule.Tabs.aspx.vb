@@ -543,7 +543,7 @@ Partial Public Class EditSchedule : Inherits System.Web.UI.Page
 
         'if parameter was entered in the UI, see if it overrides the config file setting
         If txtScheduleHistoryDuration.Text.Trim.Length > 0 Then
-            _maxRecords = CInt(txtScheduleHistoryDuration.Text)
+            If Not Integer.TryParse(txtScheduleHistoryDuration.Text, _maxRecords) Then Exit Sub
         End If
 
         ' The list value replaces the configured history type only when a non-blank item is
