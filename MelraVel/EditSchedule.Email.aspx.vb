@@ -54,7 +54,7 @@ Partial Public Class EditSchedule
         If chkUnsubscribe.Checked Then
             txtUnsubscribe.Attributes.Add("style", "display: block;")
             Dim HRef As String = Request.Url.AbsoluteUri
-            Dim Pos As Integer = HRef.IndexOf("EditSchedule")
+            Dim Pos As Integer = HRef.IndexOf("EditSchedule", StringComparison.OrdinalIgnoreCase)
             Dim StartLink As String = HRef.Substring(0, Pos)
             Dim TheLink As String = StartLink & "Unsubscribe.aspx?JobID=" & Uri.EscapeDataString(If(Request.QueryString("JobId"), String.Empty)) & "&Email=<EmailAddress>"
             txtUnsubscribe.Text = "<a href='" & TheLink & "'>Unsubscribe</a>"
@@ -74,7 +74,7 @@ Partial Public Class EditSchedule
                 DocID = CInt(Node.Value.Substring(1))
             Next
             Dim HRef As String = Request.Url.AbsoluteUri
-            Dim Pos As Integer = HRef.IndexOf("EditSchedule")
+            Dim Pos As Integer = HRef.IndexOf("EditSchedule", StringComparison.OrdinalIgnoreCase)
             Dim StartLink As String = HRef.Substring(0, Pos)
             Dim TheLink As String = StartLink & "CRViewer.aspx?DocID=" & DocID.ToString & "&User=administrator"
             txtRunReport.Text = "<a href='" & TheLink & "'>Run Report</a>"
@@ -87,7 +87,7 @@ Partial Public Class EditSchedule
         If chkEditSchedule.Checked Then
             txtEditSchedule.Attributes.Add("style", "display: block;")
             Dim HRef As String = Request.Url.AbsoluteUri
-            Dim Pos As Integer = HRef.IndexOf("EditSchedule")
+            Dim Pos As Integer = HRef.IndexOf("EditSchedule", StringComparison.OrdinalIgnoreCase)
             Dim StartLink As String = HRef.Substring(0, Pos)
             Dim TheLink As String = StartLink & "EditSchedule.aspx?JobID=" & Uri.EscapeDataString(If(Request.QueryString("JobId"), String.Empty))
             txtEditSchedule.Text = "<a href='" & TheLink & "'>Edit Schedule</a>"
