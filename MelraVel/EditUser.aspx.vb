@@ -37,6 +37,13 @@ Partial Public Class EditUser
         Dim Mode As String = Request.QueryString("Mode")
         If Mode = Nothing Then
             Mode = "C"
+            If Session("editUserID") Is Nothing Then
+                If _IsSuperUser Or _IsAdmin Then
+                    Response.Redirect("Users.aspx")
+                Else
+                    Response.Redirect("Home.aspx")
+                End If
+            End If
             _UserID = CInt(Session("editUserID").ToString)
         Else
             If Mode = "M" Then
@@ -218,9 +225,14 @@ Partial Public Class EditUser
                 Mode = "C"
             End If
 
+            If Not (_IsSuperUser Or _IsAdmin) AndAlso Not (Mode = "C" OrElse Mode = "M") Then
+                Response.Redirect("Home.aspx")
+            End If
+
             Dim thisUser As New FenreNix.User
             Select Case Mode
                 Case "C", "M"
+                    If Mode = "C" Then _UserID = CInt(ViewState("UserID"))
                     thisUser = FenreNix.User.GetUserByID(_UserID)
                 Case "Copy"
                     thisUser.ID = 0
@@ -282,7 +294,28 @@ Partial Public Class EditUser
 
                 'This is awful, but there is no good way to view all assigned roles, and delete them all as a group.
                 'so selecting all of the individual roles and deleting them one at a time
-                UserRoles.DeleteUserRoleByUserID(_UserID)
+                If _IsSuperUser Then
+                    UserRoles.DeleteUserRoleByUserID(_UserID)
+                Else
+                    Dim pickableRoles As List(Of SecurityRole)
+                    If _UserID = SessionUser.ID Then
+                        pickableRoles = SecurityRole.GetAssignedRoles(SessionUser.ID)
+                    Else
+                        pickableRoles = SecurityRole.GetAssignedAdminRoles(SessionUser.ID)
+                    End If
+
+                    Dim currentRoles As List(Of UserRoles) = UserRoles.GetUserRolesByUserID(_UserID)
+                    If currentRoles IsNot Nothing AndAlso pickableRoles IsNot Nothing Then
+                        For Each currentRole As UserRoles In currentRoles
+                            For Each pickableRole As SecurityRole In pickableRoles
+                                If pickableRole.ID = currentRole.RoleID Then
+                                    UserRoles.DeleteUserRoleByID(currentRole.ID)
+                                    Exit For
+                                End If
+                            Next
+                        Next
+                    End If
+                End If
                 For Each item As ListItem In pickRoles.GetSelectedItems
                     UserRoles.InsertUserRole(CInt(item.Value), _UserID, 0, 0, SessionUser.UserLogin)
                 Next
@@ -416,7 +449,7 @@ Partial Public Class EditUser
             Mode = "C"
         End If
 
-        If Mode = "A" Then
+        If Mode = "A" OrElse Mode = "Copy" Then
             If FenreNix.User.DoesUserExist(txtUserName.Text) Then
                 cvalUserName.IsValid = False
                 Exit Sub
