@@ -148,8 +148,13 @@ Public Class Global_asax
     End Sub
 
     Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
-        ' Fires when an error occurs
-        Server.ClearError()
+        ' Fires when an error occurs; the error is logged and left for the configured error page
+        Dim lastError As Exception = Server.GetLastError()
+        If lastError IsNot Nothing Then
+            Dim oErrorLog As New EVSATOLog
+            oErrorLog.WriteEntry("Global.asax: Application_Error", "Message", lastError.ToString)
+            oErrorLog.Close()
+        End If
     End Sub
 
     Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
