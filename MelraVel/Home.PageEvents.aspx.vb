@@ -114,6 +114,7 @@ Partial Public Class Home
         If _objUser Is Nothing Then
             'Session timeout
             FormsAuthentication.SignOut()
+            Response.Redirect("SignOn.aspx")
         Else
             If _objUser.Active = False And _objUser.WindowsUserID = True Then
                 ' Response.Redirect(String) ends the response, so nothing after it in this
