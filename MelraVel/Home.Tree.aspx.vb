@@ -254,8 +254,8 @@ Partial Public Class Home
 				End If
 
 
-				linkMove.NavigateUrl = String.Format("MoveDocument.aspx?DocID={0}&FolderID={1}&DocName={2}", reportId, dr("FolderID"), filename)
-				imgbtnMove.PostBackUrl = String.Format("MoveDocument.aspx?DocID={0}&FolderID={1}&DocName={2}", reportId, dr("FolderID"), filename)
+				linkMove.NavigateUrl = String.Format("MoveDocument.aspx?DocID={0}&FolderID={1}&DocName={2}", reportId, dr("FolderID"), Server.UrlEncode(filename))
+				imgbtnMove.PostBackUrl = String.Format("MoveDocument.aspx?DocID={0}&FolderID={1}&DocName={2}", reportId, dr("FolderID"), Server.UrlEncode(filename))
 
 				linkbtnDeleteDoc.CommandArgument = reportId.ToString
 				linkbtnDeleteDoc.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete this document?');")
@@ -518,6 +518,9 @@ Partial Public Class Home
 				Dim neighbor As RadTreeNode
 
 				folderId = CInt(e.Node.Value.Substring(1))
+				If Not (_objUser.IsSuperUser OrElse (_objUser.IsAdministrator AndAlso FenreNix.SecurityRole.CheckPermissionsForAdmin(_objUser.ID, folderId))) Then
+					Exit Select
+				End If
 				myReturn = FenreNix.DocumentFolder.DeleteFromDB(folderId, True)
 
 				' handle various return codes
@@ -575,7 +578,7 @@ Partial Public Class Home
 				parentFolderId = CInt(e.Node.ParentNode.Value.Substring(1))
 				documentName = FenreNix.Document.GetDocumentByID(documentId).FileName
 
-				Response.Redirect("MoveDocument.aspx?DocID=" & documentId.ToString & "&FolderID=" & parentFolderId.ToString & "&DocName=" + documentName, True)
+				Response.Redirect("MoveDocument.aspx?DocID=" & documentId.ToString & "&FolderID=" & parentFolderId.ToString & "&DocName=" + Server.UrlEncode(documentName), True)
 				Exit Select
 
 			Case "New Document"
