@@ -324,6 +324,7 @@ Partial Public Class Home
                     LoadDorvenoReport(DocID)
                 End Select
             BLL.DocumentUsage.InsertDocumentUsage(DocID, intUserID, Now)
+            Return True
         End If
     End Function
 
