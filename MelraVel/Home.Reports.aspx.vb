@@ -58,8 +58,8 @@ Partial Public Class Home
         End If
 
         ' Tabs 2 to 6 are five report slots, tried in order. A slot is free only while its text is
-        ' exactly "Empty Report N". When all five are taken, no branch runs, nothing loads, and
-        ' the function ends without a Return, so it yields False.
+        ' exactly "Empty Report N". When all five are taken, nothing loads and the function
+        ' returns False.
         If ASPxPageControl1.TabPages(2).Text = "Empty Report 1" Then
 
             ' This is set before the load, so the field already holds this ID when the Try fails
@@ -389,6 +389,8 @@ Partial Public Class Home
             ASPxPageControl1.TabPages(6).ClientVisible = True
             ASPxPageControl1.ActiveTabIndex = 6
 
+        Else
+            Return False
         End If
 
         If IsTraceLogOn() Then
@@ -396,6 +398,7 @@ Partial Public Class Home
             log.WriteComment("Home.aspx_LoadReport - Report ready to be sent to viewer")
             log.Close()
         End If
+        Return True
     End Function
 
     Private Function LoadDorvenoReport(ByVal docID As Integer) As Boolean
@@ -424,6 +427,7 @@ Partial Public Class Home
 
             ASPxPageControl1.TabPages(7).ClientVisible = True
             ASPxPageControl1.ActiveTabIndex = 7
+            Return True
 
         ElseIf ASPxPageControl1.TabPages(8).Text = "Empty RS Report 2" Then
 
@@ -442,12 +446,13 @@ Partial Public Class Home
 
             ASPxPageControl1.TabPages(8).ClientVisible = True
             ASPxPageControl1.ActiveTabIndex = 8
+            Return True
         End If
     End Function
 
     ''' <summary>
     ''' There is one spreadsheet slot, at tab 9. Any failure, including an unknown document ID, is
-    ''' swallowed, and the function returns False in every case.
+    ''' logged and not rethrown, and the function returns False in every case.
     ''' </summary>
     Private Function LoadExcelDocument(ByVal docID As Integer) As Boolean
         Try
@@ -460,11 +465,12 @@ Partial Public Class Home
                 ASPxPageControl1.ActiveTabIndex = 9
             End If
         Catch ex As Exception
+            CreateTraceLogEntry(ex, "Home.LoadExcelDocument", "Error Loading Excel Document")
         End Try
     End Function
 
     ''' <summary>
-    ''' Any failure here is swallowed, and the function returns False in every case.
+    ''' Any failure here is logged and not rethrown, and the function returns False in every case.
     ''' </summary>
     Private Function LoadWordDocument(ByVal docID As Integer) As Boolean
         Try
@@ -477,6 +483,7 @@ Partial Public Class Home
                 ASPxPageControl1.ActiveTabIndex = 10
             End If
         Catch ex As Exception
+            CreateTraceLogEntry(ex, "Home.LoadWordDocument", "Error Loading Word Document")
         End Try
     End Function
 
