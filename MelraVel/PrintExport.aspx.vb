@@ -12,9 +12,12 @@ Public Class PrintExport
             Dim pagetitle As String = FenreNix.ReportConstant.GetReportConstantProductName()
             If pagetitle.Trim.Length > 0 Then Page.Title = pagetitle & " :: " & Page.Title
 
-            ' Requires a User in Session("RSUser"); if it is missing, objUser is Nothing and the
-            ' next line throws.
+            ' Requires a User in Session("RSUser"); if it is missing, the request is sent to the
+            ' error page.
             Dim objUser As FenreNix.User = CType(Session("RSUser"), FenreNix.User)
+            If objUser Is Nothing Then
+                Response.Redirect("ApplicationError.aspx" & "?Error=022" & "&Page=PrintExport.aspx")
+            End If
             If objUser.IsSuperUser = False AndAlso objUser.IsAdministrator = False Then
                 Response.Redirect("ApplicationError.aspx" & "?Error=022" & "&User=" & objUser.UserLogin & "&Page=PrintExport.aspx")
             End If
