@@ -13,7 +13,11 @@ Public Class ReportViewer
             docId = Request.QueryString("DocID")
         End If
         Dim rptFilePath As String = ""
-        rptFilePath = Document.GetDocumentByID(CInt(docId)).FilePath
+        Dim docIdValue As Integer
+        If Not Integer.TryParse(docId, docIdValue) Then
+            Return
+        End If
+        rptFilePath = Document.GetDocumentByID(docIdValue).FilePath
         Dim rptMaster As New XtraReport
         rptMaster.LoadLayout(rptFilePath)
         Dim dsMasterReport = rptMaster.DataSource
