@@ -30,6 +30,9 @@ Public Class ScheduleGroups
         ' Only super users and administrators may stay. Everyone else is redirected to the error
         ' page with code 022 and their login.
         Dim currentUser As User = CType(HttpContext.Current.Session("RSUser"), User)
+        If currentUser Is Nothing Then
+            Response.Redirect("ApplicationError.aspx?Error=022&Page=ScheduleGroups.aspx")
+        End If
         If currentUser.IsSuperUser = False AndAlso currentUser.IsAdministrator = False Then
             Response.Redirect("ApplicationError.aspx?Error=022&User=" & currentUser.UserLogin & "&Page=ScheduleGroups.aspx")
         End If
@@ -124,8 +127,10 @@ Public Class ScheduleGroups
                         exportFiles.Add(expRpt.DestinationFileName)
                     End If
                 Next
-                If objScheduleGroup.IsOutputMerged Then
+                If objScheduleGroup.IsEmailReport AndAlso objScheduleGroup.IsOutputMerged Then
                     MergeFilesAndSend(objScheduleGroup, exportFiles, roleUser.ID)
+                ElseIf objScheduleGroup.IsEmailReport Then
+                    EmailOutput(objScheduleGroup, exportFiles, roleUser.ID)
                 End If
             Next
         Else
@@ -266,10 +271,10 @@ Public Class ScheduleGroups
         ' The timestamp goes down to hundredths of a second, so repeated runs of one group get
         ' distinct file names.
         Dim strFileDate As String = DateTime.Now.ToString("yyyy_MM_dd HHmmssff")
-        ' The group description is used as is in the file name, under
-        ' BasePath\Data\ScheduledOutput.
+        ' The group description, with characters invalid in file names replaced, is used in the
+        ' file name, under BasePath\Data\ScheduledOutput.
         pdfOutput = String.Format("{0}\Data\ScheduledOutput\{1}_{2}.pdf", System.Configuration.ConfigurationManager.AppSettings("BasePath"),
-            objScheduleGroup.GroupDescription, strFileDate)
+            String.Join("_", If(objScheduleGroup.GroupDescription, "").Split(Path.GetInvalidFileNameChars())), strFileDate)
         PDFMerge.MergeOutput(outputFiles, pdfOutput)
 
         Dim newFiles As New ArrayList
