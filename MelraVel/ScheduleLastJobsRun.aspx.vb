@@ -95,16 +95,16 @@ Partial Public Class ScheduleLastJobsRun
         End If
         If Not Me.ViewState("Querystring_search") Is Nothing Then
             If sQueryString.Length > 0 Then
-                sQueryString &= "&search=" & Me.ViewState("Querystring_search").ToString
+                sQueryString &= "&search=" & Server.UrlEncode(Me.ViewState("Querystring_search").ToString)
             Else
-                sQueryString = "search=" & Me.ViewState("Querystring_search").ToString
+                sQueryString = "search=" & Server.UrlEncode(Me.ViewState("Querystring_search").ToString)
             End If
         End If
         If Not Me.ViewState("Querystring_sort") Is Nothing Then
             If sQueryString.Length > 0 Then
-                sQueryString &= "&sort=" & Me.ViewState("Querystring_sort").ToString
+                sQueryString &= "&sort=" & Server.UrlEncode(Me.ViewState("Querystring_sort").ToString)
             Else
-                sQueryString = "sort=" & Me.ViewState("Querystring_sort").ToString
+                sQueryString = "sort=" & Server.UrlEncode(Me.ViewState("Querystring_sort").ToString)
             End If
         End If
         Return sQueryString
