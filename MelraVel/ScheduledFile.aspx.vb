@@ -36,6 +36,10 @@ Partial Public Class ScheduledFile
         End If
 
         Dim CurrentUser As BLL.User = CType(Session("RSUser"), BLL.User)
+        If CurrentUser Is Nothing Then
+            FormsAuthentication.RedirectToLoginPage()
+            Response.End()
+        End If
         If Not CurrentUser.IsSuperUser AndAlso Not BLL.DocumentFolder.IsAuthorizedFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserFolderSecurity.IsUserAuthorizedToFolder(FolderID, CurrentUser.ID) AndAlso Not BLL.UserDocumentSecurity.IsUserAuthorizedToDocument(BLL.ScheduleJob.GetScheduleJobByID(JobID).ReportID, CurrentUser.ID) Then
             Response.Redirect("ApplicationError.aspx?Error=008&Page=ScheduledFile.aspx?Folder=" & FolderID)
             Response.End()
@@ -62,9 +66,16 @@ Partial Public Class ScheduledFile
                     ctlEVSATOLog.WriteEntry("ScheduledFile.aspx", "Exception", ex.Message)
                     ctlEVSATOLog.WriteEntry("ScheduledFile.aspx", "StackTrace", ex.StackTrace)
                     ctlEVSATOLog.Close()
+                    rdPrint.Dispose()
+                    rdPrint = Nothing
+                    DocumentNameCell.InnerHtml = Server.HtmlEncode(FileName)
+                    CrystalReportViewer1.Visible = False
+                    ErrorPanel.Visible = True
                 End Try
                 Try
-                    CrystalReportViewer1.ReportSource = rdPrint
+                    If Not rdPrint Is Nothing Then
+                        CrystalReportViewer1.ReportSource = rdPrint
+                    End If
                 Catch ex As Exception
                     Dim ctlEVSATOLog As New EVSATOLog()
                     ctlEVSATOLog.WriteComment("Unable to load Crystal Report into viewer")
@@ -93,6 +104,14 @@ Partial Public Class ScheduledFile
                 CrystalReportViewer1.Visible = False
                 ErrorPanel.Visible = True
             End If
+        End If
+    End Sub
+
+    Private Sub Page_Unload(ByVal Sender As Object, ByVal Args As EventArgs) Handles Me.Unload
+        Dim rdPrint As CrystalDecisions.CrystalReports.Engine.ReportDocument = TryCast(CrystalReportViewer1.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
+        If Not rdPrint Is Nothing Then
+            rdPrint.Close()
+            rdPrint.Dispose()
         End If
     End Sub
 
