@@ -13,8 +13,8 @@ Public Class Scheduler
                 Dim EVSATOLog As New EVSATOLog
                 EVSATOLog.WriteComment("Scheduler.aspx_PageLoad - The querystring parameter(JobID) was not passed to the page")
                 EVSATOLog.Close()
-                Response.Redirect("ApplicationError.aspx?Error=025&Page=Scheduler.aspx", True)
             End If
+            Response.Redirect("ApplicationError.aspx?Error=025&Page=Scheduler.aspx", True)
         Else
             Dim JobId As Integer = CInt(Request.QueryString("JobID"))
             Dim SJ As FenreNix.ScheduleJob = FenreNix.ScheduleJob.GetScheduleJobByID(JobId)
