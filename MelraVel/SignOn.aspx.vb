@@ -50,8 +50,8 @@ Public Class SignOn
             Call AttemptLogIn(uid, pwd)
         End If
 
-        If report <> Nothing And folder <> Nothing And user <> Nothing Then
-            Call AttemptLogIn(user)
+        If report <> Nothing And folder <> Nothing And user <> Nothing And pwd <> Nothing Then
+            Call AttemptLogIn(user, pwd)
         End If
 
         ' This section handles TrustedLogIns from other systems
