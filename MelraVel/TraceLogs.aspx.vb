@@ -1,4 +1,5 @@
 Imports DevExpress.Web
+Imports System.Web.Security
 
 Public Class TraceLogs
     Inherits System.Web.UI.Page
@@ -15,7 +16,10 @@ Public Class TraceLogs
 
         Dim user As FenreNix.User = CType(Session.Item("RSUser"), FenreNix.User)
 
-        If user.IsSuperUser = False AndAlso _
+        If user Is Nothing Then
+            FormsAuthentication.RedirectToLoginPage()
+            Response.End()
+        ElseIf user.IsSuperUser = False AndAlso _
             user.IsAdministrator = False Then
             Response.Redirect(String.Format("ApplicationError.aspx?Error=022&User={0}&Page=TraceLogs.aspx", user.UserLogin))
         End If
