@@ -1,3 +1,4 @@
+Imports System
 Imports System.Web
 Imports System.Data
 Imports Telerik.Web.UI
@@ -7,17 +8,17 @@ Imports DevExpress.Web
 Public Class TreeFunctions
 
     ''' <summary>
-    ''' These fields are Shared, so one copy serves every request and user in the application. Each
-    ''' GenerateTreeView call overwrites them, and RecursivelyPopulate and LoadParent read whatever
-    ''' the latest call loaded.
+    ''' These fields are ThreadStatic, so each thread keeps its own copy and concurrent requests do
+    ''' not share them. Each GenerateTreeView call overwrites them, and RecursivelyPopulate and
+    ''' LoadParent read whatever the latest call on that thread loaded.
     ''' </summary>
-    Private Shared _dsFolders As DataSet
-    Private Shared _dsFolderSecurity As DataSet = Nothing
-    Private Shared _dtFolderSecurity As DataTable = Nothing
-    Private Shared _dsUserFolderSecurity As DataSet = Nothing
-    Private Shared _dtUserFolderSecurity As DataTable = Nothing
-    Private Shared _dsUserDocumentSecurity As DataSet = Nothing
-    Private Shared _dtUserDocumentSecurity As DataTable = Nothing
+    <ThreadStatic()> Private Shared _dsFolders As DataSet
+    <ThreadStatic()> Private Shared _dsFolderSecurity As DataSet = Nothing
+    <ThreadStatic()> Private Shared _dtFolderSecurity As DataTable = Nothing
+    <ThreadStatic()> Private Shared _dsUserFolderSecurity As DataSet = Nothing
+    <ThreadStatic()> Private Shared _dtUserFolderSecurity As DataTable = Nothing
+    <ThreadStatic()> Private Shared _dsUserDocumentSecurity As DataSet = Nothing
+    <ThreadStatic()> Private Shared _dtUserDocumentSecurity As DataTable = Nothing
 
     ''' <summary>
     ''' Loads the same security and folder data as GenerateTreeView, but only the root node is added
@@ -65,7 +66,7 @@ Public Class TreeFunctions
                 Dim nodeValue As String = "F" & tr("FolderID").ToString()
                 Dim nodeTitle As String = tr("Folder").ToString()
 
-                Dim objNode As TreeViewNode = objTree.Nodes.Add()
+                Dim objNode As TreeViewNode = New TreeViewNode()
                 objNode.Text = nodeTitle
                 objNode.Expanded = True
                 objNode.Name = nodeValue
@@ -77,6 +78,11 @@ Public Class TreeFunctions
 
     Public Shared Sub GenerateTreeView(ByRef objTree As RadTreeView, IsSuperUser As Boolean, IsAdmin As Boolean, Optional UserID As Integer = 0)
         If Not (IsSuperUser) Then
+            _dtFolderSecurity = Nothing
+            _dsUserFolderSecurity = Nothing
+            _dtUserFolderSecurity = Nothing
+            _dsUserDocumentSecurity = Nothing
+            _dtUserDocumentSecurity = Nothing
             _dsFolderSecurity = FolderSecurity.GetFolderSecurityDS(UserID)
             If _dsFolderSecurity IsNot Nothing Then
                 _dtFolderSecurity = _dsFolderSecurity.Tables(0)
@@ -356,7 +362,7 @@ Public Class TreeFunctions
                 objParentNode = LoadParent(objTree, ParentNode)
                 'add this node
                 objParentNode.Nodes.Add(node)
-                LoadParent = objParentNode
+                LoadParent = node
                 Exit Function
             Else  'If the ParentNode already exists, then add the Child node
                 objParentNode.Nodes.Add(node)
@@ -386,12 +392,15 @@ Public Class TreeFunctions
                 ItemChecked = True
             End If
 
-            LoadChildNodes(objNode, intFolderID, ItemChecked, LoadSubFolders, LoadDocuments)   'Adds/Updates the node based on the folder settings
+            LoadChildNodes(objNode, intFolderID, ItemChecked, LoadSubFolders, LoadDocuments AndAlso UserID <= 0)   'Adds/Updates the node based on the folder settings
 
-            ' With LoadDocuments set, LoadChildNodes has already added this folder's documents as
-            ' UserID 0. This second pass finds those by value and only resets their check state,
-            ' adding just the documents not yet present.
+            ' With LoadDocuments set and no UserID, LoadChildNodes has already added this folder's
+            ' documents as UserID 0, and this second pass only resets their check state. With a
+            ' UserID, the documents of this folder and of any loaded subfolders are added here.
             If LoadDocuments = True Then
+                If UserID > 0 AndAlso LoadSubFolders Then
+                    LoadSubFolderDocuments(objNode, UserID, ItemChecked)
+                End If
                 LoadDocumentNodes(objNode, intFolderID, UserID, ItemChecked)
             End If
         End If
@@ -576,8 +585,11 @@ Public Class TreeFunctions
                 Dim objDoc As Document = Document.GetDocumentByID(intDocID)
                 If Not objDoc Is Nothing Then
                     intParentID = objDoc.FolderID
+                Else
+                    Return objChildNode
                 End If
             End If
+            Dim intTargetParentID As Integer = intParentID
 
             'Go up the tree to find the root folder id of the ancestor.
             Do While objChildNode Is Nothing
@@ -601,6 +613,9 @@ Public Class TreeFunctions
             End If
 
             'Find the node, and recurse until found.
+            If intParentID = intTargetParentID AndAlso objTree.FindNodeByValue(nodeValue) Is Nothing Then
+                Return Nothing
+            End If
             objChildNode = FindTreeNode(objTree, nodeValue, CheckNode, LoadDocuments)
 
         End If
@@ -620,6 +635,15 @@ Public Class TreeFunctions
             End If
             If objNodes(k).Nodes.Count > 0 Then
                 UpdateAllChildren(objNodes(k).Nodes, Checked)
+            End If
+        Next
+    End Sub
+
+    Private Shared Sub LoadSubFolderDocuments(ByRef objParentNode As RadTreeNode, ByVal UserID As Integer, ByVal ItemChecked As Boolean)
+        For Each objFolderNode As RadTreeNode In objParentNode.Nodes
+            If objFolderNode.Category = "Folder" Then
+                LoadSubFolderDocuments(objFolderNode, UserID, ItemChecked)
+                LoadDocumentNodes(objFolderNode, CInt(objFolderNode.Value.Substring(1)), UserID, ItemChecked)
             End If
         Next
     End Sub
