@@ -1,3 +1,4 @@
+Imports System.Web.Security
 Imports System.Web.UI.WebControls
 Imports FenreNix
 
@@ -18,6 +19,10 @@ Partial Class TrustedUsers
         If ProductName.Trim.Length > 0 Then Me.Page.Title = ProductName & " :: " & Me.Page.Title
 
         Dim ruser As User = DirectCast(Session("RSUser"), User)
+        If ruser Is Nothing Then
+            FormsAuthentication.RedirectToLoginPage()
+            Response.End()
+        End If
         ' Redirect with one argument ends the response, so nothing below runs for users who are
         ' neither super users nor administrators.
         If Not ruser.IsSuperUser AndAlso Not ruser.IsAdministrator Then Response.Redirect("ApplicationError.aspx?Error=022&User=" & ruser.UserLogin & "&Page=TrustedUsers.aspx")
