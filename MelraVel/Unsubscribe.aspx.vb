@@ -30,6 +30,7 @@ Public Class Unsubscribe
             emailList = reader.Item("SendMailTo").ToString
             isUsingRole = CBool(reader.Item("UseRoleForEmail"))
         End While
+        reader.Close()
 
         If emailList.Trim.Length > 1 Then
 
@@ -58,6 +59,8 @@ Public Class Unsubscribe
 
             FenreNix.GeneralSQL.ExecuteNonQuery("UPDATE ScheduleJobs SET SendMailTo = '" & newEMailList.Replace("'", "''") & "' WHERE JobID = " & validJobID.ToString)
 
+        End If
+
             If isUsingRole Then
                 Dim users As List(Of FenreNix.User)
                 users = FenreNix.User.GetUsersInRole(roleID)
@@ -80,8 +83,6 @@ Public Class Unsubscribe
                 End If
                 FenreNix.ScheduleOption.InsertScheduleOption(CInt(jobID), "UnsubscribedEmail", dbOptions)
             End If
-
-        End If
 
     End Sub
 
