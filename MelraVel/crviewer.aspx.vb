@@ -304,7 +304,7 @@ Public Class CRViewer
             End If
 
             'set user and report options
-            If reportViewer = "CRWebViewer" Then
+            If reportViewer.ToLower = "crwebviewer" Then
                 SetReportViewerOptions(objRSUser.ID, documentID)
             End If
 
@@ -474,6 +474,16 @@ Public Class CRViewer
             Return True
         Catch ex As Exception
             CreateTraceLogEntry(ex, "CRViewer.LoadReport", "Error running the report")
+            If Not TypeOf ex Is System.Threading.ThreadAbortException AndAlso _CrystalReport IsNot Nothing Then
+                _usingCrystalViewerControl = False
+                Try
+                    CrystalReportViewer1.ReportSource = Nothing
+                    _CrystalReport.Close()
+                    _CrystalReport.Dispose()
+                    Session.Remove("CRReportRSExpress_" & _docID)
+                Catch
+                End Try
+            End If
             Return False
         End Try
     End Function
@@ -533,7 +543,7 @@ Public Class CRViewer
     'Desc: Export the crystal report object to a file and redirect to it 
     Private Sub ExportReportToFile(ByVal docID As Integer, ByVal docType As String)
 
-        Dim rn As String = New Random(DateTime.Now.Millisecond).Next(1, 100).ToString
+        Dim rn As String = Guid.NewGuid().ToString("N")
         'Crystal Report Export
         Dim strCRStorageLocation As String = ""
 
