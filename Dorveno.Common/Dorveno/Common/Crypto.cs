@@ -14,7 +14,7 @@ namespace Dorveno.Common
         {
             try
             {
-                byte[] bytDataToEncrypt = Encoding.ASCII.GetBytes(DataToEncrypt);
+                byte[] bytDataToEncrypt = Encoding.UTF8.GetBytes(DataToEncrypt);
                 byte[] bytKey = Encoding.ASCII.GetBytes(_encryptionKey);
                 byte[] bytIV = Encoding.ASCII.GetBytes(_encryptionInitVector);
                 Encryption.Encryptor e = new Encryption.Encryptor(Encryption.EncryptionAlgorithm.TripleDES);
@@ -39,7 +39,7 @@ namespace Dorveno.Common
                 byte[] bytIV = Encoding.ASCII.GetBytes(_encryptionInitVector);
                 byte[] bytDataToDecrypt = d.Decrypt(Convert.FromBase64String(DataToDecrypt), bytKey, bytIV);
 
-                return Encoding.ASCII.GetString(bytDataToDecrypt);
+                return Encoding.UTF8.GetString(bytDataToDecrypt);
             }
             catch (Exception MyErr)
             {
