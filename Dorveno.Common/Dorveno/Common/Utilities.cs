@@ -14,6 +14,8 @@ namespace Dorveno.Common
 
         }
 
+        private static readonly object DorvenoConfigLock = new object();
+
         public static string GetDorvenoConfigStringValue(string key, string defaultValue)
         {
             string tempValue = "";
@@ -108,6 +110,8 @@ namespace Dorveno.Common
 
             try
             {
+                lock (DorvenoConfigLock)
+                {
                 oConfig.ReadXml(fileName);
 
                 foreach (DataRow dr in oConfig.Tables[0].Rows)
@@ -132,7 +136,11 @@ namespace Dorveno.Common
                     oConfig.Tables[0].Rows.Add(dr);
                 }
 
-                oConfig.WriteXml(fileName);
+                // The file is written to a temporary file that then replaces the original.
+                string tempFileName = fileName + ".tmp";
+                oConfig.WriteXml(tempFileName);
+                System.IO.File.Replace(tempFileName, fileName, null);
+                }
 
                 return true;
             }
