@@ -797,6 +797,7 @@ Public Class CrystalReportExport
                             Else
                                 strFTPFileName = String.Format("{0}.{1}", m_ReportHistoryName, m_FileType)
                             End If
+                            Dim scftp As EnterpriseDT.Net.Ftp.SecureFTPConnection = Nothing
                             Try
 
                                 If IsTraceLogOn() Then
@@ -805,7 +806,7 @@ Public Class CrystalReportExport
                                     Logger.Close()
                                 End If
 
-                                Dim scftp As New EnterpriseDT.Net.Ftp.SecureFTPConnection()
+                                scftp = New EnterpriseDT.Net.Ftp.SecureFTPConnection()
                                 scftp.LicenseOwner = "ExampleLicensee"
                                 scftp.LicenseKey = "YOUR-LICENSE-KEY"
                                 scftp.ServerAddress = m_FTPHostname
@@ -869,6 +870,12 @@ Public Class CrystalReportExport
 
                                 scftp.Close()
                             Catch ex As Exception
+                                Try
+                                    If scftp IsNot Nothing Then
+                                        scftp.Close()
+                                    End If
+                                Catch
+                                End Try
                                 LogExceptions(ex, "Could not FTP the report to the remote location.")
                                 ErrorFound = True
                             End Try
