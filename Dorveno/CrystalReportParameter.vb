@@ -121,6 +121,7 @@ Public Class CrystalReportParameter
 
             'Iterates through the array of parameters assigned to the range value 
             Dim oParameterRangeValue As CrystalDecisions.Shared.ParameterRangeValue
+            Dim oCurrentValues As New CrystalDecisions.Shared.ParameterValues
             For i As Integer = 0 To RangeValues.Length - 1
                 ' One value for each range
                 Dim strVals() As String = RangeValues(i).ToString.Split(Convert.ToChar("~"))
@@ -133,12 +134,14 @@ Public Class CrystalReportParameter
                 oParameterRangeValue.EndValue = objUpper
                 oParameterRangeValue.LowerBoundType = LowerBoundType
                 oParameterRangeValue.UpperBoundType = UpperBoundType
-                If SubreportName.Length > 0 Then
-                    oReport.SetParameterValue(ParameterName, oParameterRangeValue, SubreportName)
-                Else
-                    oReport.SetParameterValue(ParameterName, oParameterRangeValue)
-                End If
+                oCurrentValues.Add(oParameterRangeValue)
             Next i
+            ' All ranges are collected first and applied in one call, so every range is kept.
+            If SubreportName.Length > 0 Then
+                oReport.DataDefinition.ParameterFields.Item(ParameterName, SubreportName).ApplyCurrentValues(oCurrentValues)
+            Else
+                oReport.DataDefinition.ParameterFields.Item(ParameterName).ApplyCurrentValues(oCurrentValues)
+            End If
         End If
     End Sub
 
