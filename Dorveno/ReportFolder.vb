@@ -582,7 +582,7 @@ Public Class ReportFolder
             ' "Reports\Invoices\Invoices2008" becomes "Invoices\Invoices2008". An empty path from
             ' a broken chain does not match and stays empty.
             If FolderPath.StartsWith(rootFolderName) Then
-                FolderPath = FolderPath.Substring(rootFolderName.Length + 1)
+                FolderPath = FolderPath.Substring(Math.Min(rootFolderName.Length + 1, FolderPath.Length))
             End If
         End If
 
@@ -843,15 +843,16 @@ Public Class ReportFolder
         Dim FolderMoveError As Boolean = False
 
 
-        ' The move is attempted with the new FolderName at the old parent. Failures are logged and
-        ' not rethrown, and the database update at the end still runs.
+        ' The move is attempted with the old FolderName, from the old parent to the new one.
+        ' Failures are logged and not rethrown; the database update at the end then keeps the old
+        ' parent and name.
         If objReportFolder.ParentID <> ParentID Then
             Dim currentPath As String = ""
             Dim newPath As String = ""
 
             Try
-                currentPath = String.Format("{0}\ReportFolders\{1}", ConfigurationSettings.AppSettings("BasePath"), GetFullFolderPath(FolderName, objReportFolder.ParentID, False, "\"))
-                newPath = String.Format("{0}\ReportFolders\{1}", ConfigurationSettings.AppSettings("BasePath"), GetFullFolderPath(FolderName, ParentID, False, "\"))
+                currentPath = String.Format("{0}\ReportFolders\{1}", ConfigurationSettings.AppSettings("BasePath"), GetFullFolderPath(objReportFolder.FolderName, objReportFolder.ParentID, False, "\"))
+                newPath = String.Format("{0}\ReportFolders\{1}", ConfigurationSettings.AppSettings("BasePath"), GetFullFolderPath(objReportFolder.FolderName, ParentID, False, "\"))
 
                 If Not (IsWithinReportFolders(currentPath) AndAlso IsWithinReportFolders(newPath)) Then
                     Throw New ArgumentException("Invalid folder name.", "FolderName")
@@ -864,6 +865,9 @@ Public Class ReportFolder
                 objEVSATOLog.Close()
             Catch ex As Exception
                 FolderMoveError = True
+                ' Keep the stored parent and name matching the directory on disk
+                ParentID = objReportFolder.ParentID
+                FolderName = objReportFolder.FolderName
                 Dim currentException As Exception
 
                 Dim objEVSATOLog As New EVSATOLog
@@ -905,6 +909,8 @@ Public Class ReportFolder
                 objEVSATOLog.WriteComment(String.Format("Renamed folder from {0} to {1}", currentPath, newPath))
                 objEVSATOLog.Close()
             Catch ex As Exception
+                ' Keep the stored name matching the directory on disk
+                FolderName = objReportFolder.FolderName
                 Dim currentException As Exception
 
                 Dim objEVSATOLog As New EVSATOLog
