@@ -1208,14 +1208,14 @@ Public Class ScheduleJob
                                             If endOfMonth < RunDate Then
 
                                                 ' Sets the WeekEndDate to the last given TargetWeekDay of next month
-                                                endOfMonth = Date.Parse(CStr(RunDate.Month) & "/" & daysInMonth & "/" & CStr(RunDate.Year))
-                                                ' AddMonths clamps to the last day of the target
-                                                ' month, so day 31 moved into a 30-day month becomes
-                                                ' day 30. The backward search then starts from that
-                                                ' day.
+                                                endOfMonth = Date.Parse(CStr(RunDate.Month) & "/1/" & CStr(RunDate.Year))
+                                                ' The date moves to the 1st of the next month and
+                                                ' then to that month's last day. The backward search
+                                                ' then starts from that day.
                                                 endOfMonth = endOfMonth.AddMonths(1)
 
                                                 daysInMonth = System.DateTime.DaysInMonth(endOfMonth.Year, endOfMonth.Month)
+                                                endOfMonth = endOfMonth.AddDays(daysInMonth - 1)
                                                 For CurrentWeek = daysInMonth To 1 Step -1
                                                     If endOfMonth.DayOfWeek = TargetWeekDay Then
                                                         WeekOfMonth = CurrentWeek
@@ -1254,9 +1254,11 @@ Public Class ScheduleJob
                     fromTime = StartTimeHour
 
                     ' Converts the start hour to 24-hour form for the Date constructor. For
-                    ' example 3 PM gives 15.
-                    If StartTimeAmPm = "PM" Then
+                    ' example 3 PM gives 15, 12 PM stays 12 and 12 AM gives 0.
+                    If StartTimeAmPm = "PM" AndAlso fromTime < 12 Then
                         fromTime += 12
+                    ElseIf StartTimeAmPm = "AM" AndAlso fromTime = 12 Then
+                        fromTime = 0
                     End If
 
                     ' Sets the starting month of the quarter
@@ -1522,8 +1524,9 @@ Public Class ScheduleJob
         returnVal = False
         WatchMonth = DBWatchDate.Month
 
-        ' Only the first month of a quarter (1, 4, 7 or 10) can be due, on its first day or its
-        ' first target weekday.
+        ' First is due in the first month of a quarter (1, 4, 7 or 10), on its first day or its
+        ' first target weekday; Last in the last month (3, 6, 9 or 12), on its last day or its
+        ' last target weekday.
         Select Case WatchMonth
 
             Case 1, 4, 7, 10
@@ -1549,6 +1552,22 @@ Public Class ScheduleJob
                                 ' of the first month of the quarter, the scheduled job is set to run
 
                                 returnVal = IsFirstDayOfWeek(VariableTargetID)
+                        End Select
+                End Select
+            Case 3, 6, 9, 12
+                Select Case VariableIntervalId
+                    Case VariableInterval.Last
+                        Select Case VariableTargetID
+                            Case VariableTarget.Day
+                                ' If the last day of the quarter runs and the correct time is selected,
+                                '  the scheduled job is set to run
+                                If DBWatchDate.Day = System.DateTime.DaysInMonth(DBWatchDate.Year, DBWatchDate.Month) Then
+                                    If IsCorrectTime() Then
+                                        returnVal = True
+                                    End If
+                                End If
+                            Case Else
+                                returnVal = IsLastDayOfWeek(VariableTargetID)
                         End Select
                 End Select
         End Select
