@@ -34,14 +34,14 @@ Public Class TrustedSystems
 
     ''' <summary>
     ''' Builds the relative link to the trusted-users page for this system, for example
-    ''' "TrustedUsers.aspx?SystemName=X" for a system named X. SystemName is appended exactly as
-    ''' stored, and a Nothing SystemName leaves the parameter with no value.
+    ''' "TrustedUsers.aspx?SystemName=X" for a system named X. SystemName is appended URL-encoded
+    ''' as stored, and a Nothing SystemName leaves the parameter with no value.
     ''' </summary>
     Public ReadOnly Property TrustedUsersHref() As String
         Get
             Dim builder As New System.Text.StringBuilder
             builder.Append("TrustedUsers.aspx?SystemName=")
-            builder.Append(Me.SystemName)
+            builder.Append(System.Uri.EscapeDataString(If(Me.SystemName, "")))
             Return builder.ToString()
         End Get
     End Property
