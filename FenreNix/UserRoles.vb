@@ -229,10 +229,12 @@ Public Class UserRoles
         ' The purge after the write uses "user". One row touches keys under its role, its user
         ' and the assigned lists, and "user" is the start of all of them. It is also the start
         ' of every userOption_ and userFolderSecurity_ key, so those are dropped as well.
+        ' A second purge, "securityRole", drops the cached assigned-role lists and permission checks.
         Dim Result As Integer = SiteProvider.GeneralData.InsertUserRole(record)
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
 
@@ -246,6 +248,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -257,6 +260,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -268,6 +272,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -279,6 +284,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -292,6 +298,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -303,6 +310,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
@@ -314,6 +322,7 @@ Public Class UserRoles
 
         'Invalidate the cache
         PurgeCacheItems("user")
+        PurgeCacheItems("securityRole")
 
         Return Result
     End Function
