@@ -32,7 +32,7 @@ Public Class DBColumnData
            Dim ConvertedValue As String = ""
            Select Case databaseType
                Case "SQLServer"
-                   ConvertedValue = (CDate(ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":" & ValueToConvert.Second).ToString("yyyyMMdd HH:mm:ss"))
+                   ConvertedValue = (New Date(ValueToConvert.Year, ValueToConvert.Month, ValueToConvert.Day, ValueToConvert.Hour, ValueToConvert.Minute, ValueToConvert.Second).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
                Case "Access"
                    ConvertedValue = ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":" & ValueToConvert.Second
            End Select
