@@ -294,9 +294,8 @@ Namespace SqlClient
         End If
         myCommand.Parameters.Add(parameterCurrentInstance)
 
-        ' The parameter size is 255, so ADO.NET sends at most 255 characters of the message and
-        ' cuts longer text before it reaches the column.
-        Dim parameterJobMessage As New SqlParameter("@JobMessage", SqlDbType.VarChar, 255)
+        ' No size is set, as on insert, so the whole message reaches the varchar(max) column.
+        Dim parameterJobMessage As New SqlParameter("@JobMessage", SqlDbType.VarChar)
         parameterJobMessage.Value = jobMessage
         myCommand.Parameters.Add(parameterJobMessage)
 
