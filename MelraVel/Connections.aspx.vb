@@ -26,6 +26,11 @@ Public Class Connections
         ' The role check runs only on the first load, not on postbacks or callbacks.
         If Not Page.IsPostBack Then
             Dim u As User = CType(Session("RSUser"), User)
+            If u Is Nothing Then
+                'No logged-in user, send them to an error page
+                Response.Redirect("ApplicationError.aspx?Error=022&Page=Connections.aspx")
+                Return
+            End If
 
             If Not u.IsSuperUser AndAlso Not u.IsAdministrator Then
                 ' Redirect ends the response here, so the hidden field is never set for other
