@@ -414,6 +414,11 @@ Public Class EditReportConstants
         End If
 
         Dim ActiveUser As FenreNix.User = Session("RSUser")
+        If ActiveUser Is Nothing Then
+            'No logged-in user, send them to an error page
+            Response.Redirect("ApplicationError.aspx?Error=022&Page=EditReportConstants.aspx")
+            Return
+        End If
         If Not ActiveUser.IsSuperUser AndAlso Not ActiveUser.IsAdministrator Then
             Response.Redirect(String.Format("ApplicationError.aspx?Error=022&User={0}&Page=EditReportConstants.aspx", ActiveUser.UserLogin))
         End If
