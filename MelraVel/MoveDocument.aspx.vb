@@ -19,6 +19,11 @@ Partial Public Class MoveDocument
 
     'Put user code to initialize the page here
     Dim currentUser As User = CType(Session("RSUser"), User)
+    If currentUser Is Nothing Then
+      'No logged-in user, send them to an error page
+      Response.Redirect("ApplicationError.aspx?Error=022&Page=MoveDocument.aspx")
+      Return
+    End If
     If currentUser.IsAdministrator Or currentUser.IsPublisher Then
       _userID = currentUser.ID
     Else
