@@ -44,9 +44,7 @@ Public Class Common
 
     If NewFileName.Contains("[DateTime]") Then
       Dim offsetdate As DateTime = Dorveno.Scheduler.Common.GetOffsetDate(scheduledJob.ID)
-      ' "hh" is the 12-hour clock with no AM/PM marker, so a morning run and an evening run at the
-      ' same clock time give the same text.
-      Dim FormattedDate As String = offsetdate.ToString("yyyy_MM_dd hhmmss")
+      Dim FormattedDate As String = offsetdate.ToString("yyyy_MM_dd HHmmss")
       NewFileName = NewFileName.Replace("[DateTime]", FormattedDate)
     End If
 
@@ -288,13 +286,13 @@ Public Class Common
         If displaySecords = True Then
           ' Rebuilt from its parts to drop milliseconds. The yyyyMMdd form is read by SQL Server
           ' the same way under any language setting.
-          Dim dbDate As Date = CDate(ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":" & ValueToConvert.Second)
-          retValue = "'" & dbDate.ToString("yyyyMMdd HH:mm:ss") & "'"
+          Dim dbDate As Date = New Date(ValueToConvert.Year, ValueToConvert.Month, ValueToConvert.Day, ValueToConvert.Hour, ValueToConvert.Minute, ValueToConvert.Second)
+          retValue = "'" & dbDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
         Else
           ' Seconds are forced to 00 when displaySecords is False. displaySecords is ByRef but is
           ' never assigned here.
-          Dim dbDate As Date = CDate(ValueToConvert.Year & "/" & ValueToConvert.Month & "/" & ValueToConvert.Day & " " & ValueToConvert.Hour & ":" & ValueToConvert.Minute & ":00")
-          retValue = "'" & dbDate.ToString("yyyyMMdd HH:mm:ss") & "'"
+          Dim dbDate As Date = New Date(ValueToConvert.Year, ValueToConvert.Month, ValueToConvert.Day, ValueToConvert.Hour, ValueToConvert.Minute, 0)
+          retValue = "'" & dbDate.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
         End If
       Case "Access"
         'Access
@@ -1119,9 +1117,9 @@ Public Class Common
 
           ''// set the email sendto to the mailto property
           message.To.Clear()
-          message.To.Add(sendTOs)
 
           Try
+            message.To.Add(sendTOs)
             ' One send covers every recipient. If it fails, the error goes to RSLog and no
             ' ScheduleLog entry is written.
             client.Send(message)
@@ -1246,7 +1244,7 @@ Public Class Common
     End If
 
     If FTPFileName.Contains("[DateTime]") Then
-      Dim FormattedDate As String = Now.ToString("yyyy_MM_dd hhmmss")
+      Dim FormattedDate As String = Now.ToString("yyyy_MM_dd HHmmss")
       FTPFileName = FTPFileName.Replace("[DateTime]", FormattedDate)
     End If
 
