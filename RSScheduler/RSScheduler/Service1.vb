@@ -1202,9 +1202,9 @@ Public Class Service1
         Dim mergedFileName As String = ""
 
         Dim timestamp As String = DateTime.Now.ToString("yyyy_MM_dd HHmmssff")
-        ' GroupDescription becomes part of the path, so it must be valid in a file name. The
-        ' timestamp runs down to hundredths of a second.
-        mergedFileName = String.Format("{0}\Data\ScheduledOutput\{1}_{2}.pdf", ConfigurationManager.AppSettings("BasePath"), objGroup.GroupDescription, timestamp)
+        ' GroupDescription, with characters invalid in file names replaced, becomes part of the
+        ' path. The timestamp runs down to hundredths of a second.
+        mergedFileName = String.Format("{0}\Data\ScheduledOutput\{1}_{2}.pdf", ConfigurationManager.AppSettings("BasePath"), String.Join("_", If(objGroup.GroupDescription, "").Split(Path.GetInvalidFileNameChars())), timestamp)
 
         If Scheduler.Common.IsTraceLogOn Then
             Dim l As New Scheduler.RSLog
@@ -1271,7 +1271,7 @@ Public Class Service1
                     outputDoc = New PdfSharp.Pdf.PdfDocument
                     ' Each email run gets a new document and a newly timestamped file name.
                     timestamp = DateTime.Now.ToString("yyyy_MM_dd HHmmssff")
-                    mergedFileName = String.Format("{0}\Data\ScheduledOutput\{1}_{2}.pdf", ConfigurationManager.AppSettings("BasePath"), objGroup.GroupDescription, timestamp)
+                    mergedFileName = String.Format("{0}\Data\ScheduledOutput\{1}_{2}.pdf", ConfigurationManager.AppSettings("BasePath"), String.Join("_", If(objGroup.GroupDescription, "").Split(Path.GetInvalidFileNameChars())), timestamp)
                     pageCount = 0
                     uniqueEmail = drv("Email").ToString
                     fileName = drv("Filename").ToString
