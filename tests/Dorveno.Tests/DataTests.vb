@@ -50,4 +50,62 @@ Public Class DataTests
         Assert.NotNull(DynamicParameter.GetDynamicParameterByID(doc.ID))
     End Sub
 
+    <Fact>
+    Public Sub UsageListsOfAUserWithoutAdminRoleHoldEachRowOnce()
+        Dim admin As User = User.GetUserByUserName("admin")   ' a super user, with no delegated administrator role
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("UsageOnce", DocumentFolder.GetRootFolderID(), "", admin)
+        Dim docID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "usage.rpt", .Title = "Usage", .ReportType = "Crystal Report"})
+        DocumentUsage.InsertDocumentUsage(docID, admin.ID, Now)
+
+        Assert.Equal(1, DocumentUsage.GetLastRunList(docID, admin.ID).Tables(0).Rows.Count)
+        Assert.Equal(1, DocumentUsage.GetDocumentUserList(docID, admin.ID).Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TopDocumentsCountEachRunOnceWhateverTheUsersRoles()
+        Dim userID As Integer = User.InsertUser(New User With {.UserLogin = "dt_two_roles_top", .Password = "pw", .Active = True})
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("DTTopTwoRoles", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        Dim docID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "top.rpt", .Title = "Top", .ReportType = "Crystal Report"})
+        For Each name As String In {"DT Top First", "DT Top Second"}
+            Dim roleID As Integer = SecurityRole.InsertSecurityRole(name, "", False, False, False, False, 0)
+            UserRoles.InsertUserRole(roleID, userID, 0, 0, "admin")
+            FolderSecurity.InsertFolderSecurity(roleID, folderID)
+        Next
+        DocumentUsage.InsertDocumentUsage(docID, userID, Now)
+
+        Dim rows As DataRow() = DocumentUsage.GetTopDocuments(userID).Tables(0).Select("DocumentID = " & docID)
+        Assert.Single(rows)
+        Assert.Equal(1, CInt(rows(0)("CountOfRunDate")))
+    End Sub
+
+    <Fact>
+    Public Sub AdministratorRoleGrantedOnTheFolderIsFoundAndARevokedPrivilegeIsNotKept()
+        Dim userID As Integer = User.InsertUser(New User With {.UserLogin = "dt_folder_admin", .Password = "pw", .Active = True})
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("DT Folder Admin", "", False, True, True, False, 0)
+        UserRoles.InsertUserRole(roleID, userID, 0, 0, "admin")
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("DTFolderAdmin", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        FolderSecurity.InsertFolderSecurity(roleID, folderID)
+
+        Assert.Equal(roleID, SecurityRole.GetAdminRolesByFolder(userID, folderID).Single().ID)
+        Assert.True(User.GetUserByID(userID).IsPublisher)
+
+        SecurityRole.UpdateSecurityRole(roleID, "DT Folder Admin", "", False, True, False, False, 0)
+        Assert.False(User.GetUserByID(userID).IsPublisher)
+    End Sub
+
+    <Fact>
+    Public Sub FolderMovedAndRenamedAtOnceIsMovedOnDisk()
+        Dim admin As User = User.GetUserByUserName("admin")
+        Dim rootID As Integer = DocumentFolder.GetRootFolderID()
+        Dim movedID As Integer = DocumentFolder.InsertIntoDB("MoveMe", rootID, "", admin)
+        Dim targetID As Integer = DocumentFolder.InsertIntoDB("MoveTarget", rootID, "", admin)
+
+        DocumentFolder.UpdateFolder(movedID, "MoveMeRenamed", targetID, "", "admin")
+
+        Dim reportFolders As String = IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "ReportFolders")
+        Assert.Equal("MoveTarget/MoveMeRenamed", DocumentFolder.GetFullFolderPath(movedID, False, "/"))
+        Assert.True(IO.Directory.Exists(IO.Path.Combine(reportFolders, "MoveTarget", "MoveMeRenamed")))
+        Assert.False(IO.Directory.Exists(IO.Path.Combine(reportFolders, "MoveMe")))
+    End Sub
+
 End Class

@@ -62,4 +62,10 @@ Public Class ConnectionTests
         Assert.Null(doc.Database.Tables(0).LogOnInfo.ConnectionInfo.Password)
     End Sub
 
+    <Fact>
+    Public Sub AccentedConnectionPasswordDecryptsToItself()
+        Dim encrypted As String = Dorveno.Crypto.EncryptData("Zoë Müller")
+        Assert.Equal("Zoë Müller", Dorveno.Crypto.DecryptData(encrypted))
+    End Sub
+
 End Class

@@ -252,4 +252,64 @@ Public Class SchedulerTests
         Assert.False(File.Exists(oldTemp))
     End Sub
 
+    <Fact>
+    Public Sub AlertValueWithAnApostropheSelectsItsRows()
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerAlertQuote", OrdersReport.Replace("South", "O'Neil")), "Alert quote", "")
+        job.IsAlertReport = True
+        job.AlertTableColumn = "{Orders.Region}"
+        job.OutputTypeID = 4
+        job.IsEmailReport = True
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleOption.InsertScheduleOption(jobID, "OutputFileName", "Alert quote")
+        SiteProvider.GeneralData.InsertAlertDetail(New AlertDetails(0, jobID, "O'Neil", "oneil@example.com", "="))
+        RunPass()
+        Assert.Equal("Success", ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().Status)
+        Dim output As String = File.ReadAllText(Path.Combine(OutputFolder, "Alert quote.csv"))
+        Assert.Contains("O'Neil", output)
+        Assert.DoesNotContain("North", output)
+    End Sub
+
+    <Fact>
+    Public Sub GroupDoesNotRunBeforeItsStartDate()
+        Dim group As New Global.RSScheduler.Dorveno.Scheduler.ScheduleGroup
+        group.FrequencyID = 1
+        group.DaysToRun = "1,2,3,4,5,6,7"
+        group.StartDate = Date.Today.AddDays(2)
+        group.EndDate = Date.Today.AddYears(1)
+        group.StartTimeHour = 9
+        group.StartTimeMinute = 0
+        group.StartTimeAmPm = "AM"
+        group.DBWatchDate = Date.Today.AddHours(9)
+        Assert.False(group.IsTimeToRun)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyFirstWeekdayAndQuarterlyLastDayJobsAreDueOnThoseDays()
+        Dim firstMonday As Date = New Date(Date.Today.Year, Date.Today.Month, 1).AddMonths(1)
+        Do Until firstMonday.DayOfWeek = DayOfWeek.Monday
+            firstMonday = firstMonday.AddDays(1)
+        Loop
+        Dim monthly As New Global.RSScheduler.Dorveno.Scheduler.ScheduleJob
+        monthly.FrequencyId = 5
+        monthly.MonthlyTypeId = Global.RSScheduler.Dorveno.Scheduler.ScheduleJob.MonthlyType.Variable
+        monthly.VariableIntervalId = Global.RSScheduler.Dorveno.Scheduler.ScheduleJob.VariableInterval.First
+        monthly.VariableTargetID = Global.RSScheduler.Dorveno.Scheduler.ScheduleJob.VariableTarget.Monday
+        monthly.StartDate = firstMonday
+        monthly.StartTimeHour = 9
+        monthly.StartTimeMinute = 0
+        monthly.StartTimeAmPm = "AM"
+        Assert.Equal(firstMonday.AddHours(9), monthly.CalculateNextRunDate())
+
+        Dim quarterly As New Global.RSScheduler.Dorveno.Scheduler.ScheduleJob
+        quarterly.FrequencyId = 6
+        quarterly.VariableIntervalId = Global.RSScheduler.Dorveno.Scheduler.ScheduleJob.VariableInterval.Last
+        quarterly.VariableTargetID = Global.RSScheduler.Dorveno.Scheduler.ScheduleJob.VariableTarget.Day
+        quarterly.StartDate = New Date(2020, 1, 1)
+        quarterly.StartTimeHour = 9
+        quarterly.StartTimeMinute = 0
+        quarterly.StartTimeAmPm = "AM"
+        quarterly.DBWatchDate = New Date(2030, 3, 31, 9, 0, 0)
+        Assert.True(quarterly.IsTimeToRun)
+    End Sub
+
 End Class

@@ -325,4 +325,47 @@ Public Class AdminTests
         Assert.Null(ExportFolder.GetExportFolderByID(added.ID))
     End Sub
 
+    <Fact>
+    Public Sub SaveChangesTheUserTheFormWasOpenedForNotTheOneOpenedLast()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim first As String = NewName("user")
+        Dim second As String = NewName("user")
+        AddUser(client, first)
+        AddUser(client, second)
+        Dim list As String = client.Html, listUrl As String = client.Url
+
+        client.Post(New Dictionary(Of String, String), "gridUsers", RowCommand(list, ">" & first & "<", "btn:btnEditUser:"))
+        Dim firstForm As String = client.Html, firstUrl As String = client.Url
+        client.Html = list : client.Url = listUrl                  ' a second tab opens the other user
+        client.Post(New Dictionary(Of String, String), "gridUsers", RowCommand(list, ">" & second & "<", "btn:btnEditUser:"))
+        client.Html = firstForm : client.Url = firstUrl            ' back to the first tab, which is saved
+        Submit(client, New Dictionary(Of String, String) From {{"txtFirstName", "First"}, {"btnSave", "Save"}})
+
+        RSBase.PurgeCache("")
+        Assert.Equal("First", User.GetUserByUserName(first).FirstName)
+        Assert.Equal("Test", User.GetUserByUserName(second).FirstName)
+    End Sub
+
+    <Fact>
+    Public Sub CopyWithAnExistingLoginIsRefused()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim login As String = NewName("user")
+        AddUser(client, login)
+
+        client.Post(New Dictionary(Of String, String), "gridUsers", RowCommand(client.Html, ">" & login & "<", "btn:btnCopy:"))
+        Submit(client, New Dictionary(Of String, String) From {{"txtUserName", login}, {"btnSave", "Save"}})
+
+        Assert.Contains("<li>This login already exists.</li>", client.Html)
+        RSBase.PurgeCache("")
+        Assert.Single(User.GetAllUsers(0).Where(Function(u) u.UserLogin = login))
+    End Sub
+
+    <Fact>
+    Public Sub TraceLogsAfterTheSessionEndedGoesToSignOn()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/TestSignOn.aspx?end=1")
+        client.Get("/TraceLogs.aspx")
+        Assert.Contains("/SignOn.aspx", client.Url)
+    End Sub
+
 End Class

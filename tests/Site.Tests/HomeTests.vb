@@ -330,4 +330,14 @@ Public Class HomeTests
         Assert.Contains("<a href=""Users.aspx"">Users</a>", client.Html)
     End Sub
 
+    <Fact>
+    Public Sub MoveDocumentMenuPassesAFileNameWithAnAmpersandWhole()
+        Dim client As SiteClient = OpenHome()
+        Document.InsertDocument(New Document(0, Seeded.Value.FolderID, "R&D orders.rpt", "HT Ampersand file", "", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+        client.Post(Fields(), "RadTreeFolders", "expand:" & NodePath(client.Html, "HomeTests"))
+        client.Post(Fields(), "RadTreeFolders", "menu:" & NodePath(client.Html, "HT Ampersand file") & ":DocumentAdmin:2")   ' Move Document
+        Assert.Contains("/MoveDocument.aspx", client.Url)
+        Assert.Contains("id=""lblDocName"">R&amp;D orders.rpt<", client.Html)
+    End Sub
+
 End Class

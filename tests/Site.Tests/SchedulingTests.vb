@@ -160,4 +160,63 @@ Public Class SchedulingTests
         Assert.Empty(ScheduleHistory.GetScheduleHistoryByJobID(jobID))
     End Sub
 
+    <Fact>
+    Public Sub DateRangeWithATokenStartKeepsItsPlainEndDateUnflagged()
+        Dim reportID As Integer = AddReport("Range.rpt")
+        Dim client As SiteClient = SiteClient.SignedOn()
+        SaveNewSchedule(client, reportID, New Dictionary(Of String, String) From {
+            {"ASPxcboFrequency", "3"}, {"Count", "0"}, {"P0T", "Range"}, {"P0ElementType", "Date"},
+            {"P0AN", "FromDate"}, {"P0A", ""}, {"P0ADateToken", "CurrentDate"},
+            {"P0BN", "FromDate"}, {"P0B", "2030-12-31"}, {"P0BDateToken", "None"}})
+
+        Dim job As ScheduleJob = ScheduleJob.GetScheduleJobsByDocID(reportID).Single()
+        Dim parameters As List(Of ScheduleParameter) = ScheduleParameter.GetScheduleParameterByJobID(job.ID)
+        Assert.True(parameters.Single(Function(p) p.ParameterValue = "[CurrentDate]").DateToken)
+        Assert.False(parameters.Single(Function(p) p.ParameterValue = "2030-12-31").DateToken)
+    End Sub
+
+    ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
+    Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
+        Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
+        email = name & "@example.com"
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole(name, "", False, False, False, False, 0)
+        Dim userID As Integer = User.InsertUser(New User(0, name, "Member", "Of " & name, email, "pw", False, True, Date.Now, 0, "", "", "", ""))
+        UserRoles.InsertUserRole(roleID, userID, 0, 0, "admin")
+        Return roleID
+    End Function
+
+    <Fact>
+    Public Sub GroupRunNowMailsEachRoleMemberWhenOutputIsNotMerged()
+        Dim email As String = ""
+        Dim roleID As Integer = AddRoleWithMember("eachuser", email)
+        Dim jobID As Integer = AddJob(AddReport("GroupEachUser.rpt"), "Each user group job")
+        ScheduleParameter.InsertScheduleParameter(jobID, "FromDate", "[CurrentDate]", True, True)
+        Dim subject As String = "Each user group " & Guid.NewGuid.ToString("N")
+        Dim groupID As Integer = ScheduleGroup.InsertScheduleGroup(0, subject, roleID, ScheduleJob.Frequency.Daily, Date.Today, Date.Today.AddYears(1),
+                                                                   9, 0, "AM", 0, 0, 0, 0, Nothing, True, "", "portal@localhost", subject, "The orders", "", False, True)
+        ScheduleGroupJob.InsertScheduleGroupJob(groupID, jobID)
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/ScheduleGroups.aspx")
+        Dim row As String = Regex.Matches(client.Html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(r) r.Value.Contains(">" & subject & "<")).Value
+        client.Post(New Dictionary(Of String, String), "gridScheduledGroups", Regex.Match(row, "btn:btnRun:\d+").Value)
+
+        Dim mailFolder As String = IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "Data", "Mail")
+        Assert.Contains(IO.Directory.GetFiles(mailFolder, "*.eml"), Function(f) IO.File.ReadAllText(f).Contains("Subject: " & subject) AndAlso IO.File.ReadAllText(f).Contains(email))
+    End Sub
+
+    <Fact>
+    Public Sub UnsubscribeRecordsARoleMemberOfAJobWithNoDirectAddresses()
+        Dim email As String = ""
+        Dim roleID As Integer = AddRoleWithMember("unsub", email)
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(New ScheduleJob With {
+            .JobDescription = "Role mail job", .ReportID = AddReport("RoleMail.rpt"), .RoleID = roleID, .FrequencyID = ScheduleJob.Frequency.Daily,
+            .StartDate = Date.Today, .StartTimeHour = 9, .StartTimeMinute = 0, .StartTimeAmPm = "AM", .OutputTypeID = 2, .UseRoleForEmail = True,
+            .SendMailTo = "", .MailFrom = "", .MailSubject = "", .MailBody = "", .Active = True, .CreatedBy = 1})
+        Dim reader As New SiteClient
+        reader.Get("/Unsubscribe.aspx?jobID=" & jobID & "&email=" & Uri.EscapeDataString(email))
+
+        Assert.StartsWith(jobID & ",", UserOption.GetOptionValueByUserIDAndDescription(User.GetUserByUserName(email.Split("@"c)(0)).ID, "UnsubscribedFromJob"))
+        Assert.StartsWith(email & ",", ScheduleOption.GetOptionValueByJobIDAndDescription(jobID, "UnsubscribedEmail"))
+    End Sub
+
 End Class
