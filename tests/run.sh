@@ -34,7 +34,12 @@ SITE_DIR="$DORVENO_TEST_BASE" DB_PORT=none RUN_DIR="$run" bash site.sh start > /
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   sed -i -E "s#127\.0\.0\.1,[0-9]+#127.0.0.1,$DORVENO_TEST_PORT#; s#key=\"BasePath\" value=\"[^\"]*\"#key=\"BasePath\" value=\"$DORVENO_TEST_BASE\"#; s#key=\"SiteUrl\" value=\"[^\"]*\"#key=\"SiteUrl\" value=\"http://127.0.0.1:$SITE_PORT\"#; s#pickupDirectoryLocation=\"[^\"]*\"#pickupDirectoryLocation=\"$DORVENO_TEST_BASE/Data/Mail\"#; s#(<network host=\"127.0.0.1\" port=\")[0-9]+#\1$smtp_port#" "$dll.config"
-  out=$(timeout 1800 mono "$runner" "$dll" -parallel none "$@" 2>&1); rc=$?
+  # Mono can hang unloading the tests' AppDomain after the last test (its timer thread is aborted mid-sort);
+  # such a run prints no summary, so it is made once more.
+  for try in 1 2; do
+    out=$(timeout 600 mono "$runner" "$dll" -parallel none "$@" 2>&1); rc=$?
+    [ $rc -ne 124 ] && break
+  done
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+" | tail -1)
   if [ -z "$line" ]; then status=1; failed=$((failed + 1)); continue; fi
