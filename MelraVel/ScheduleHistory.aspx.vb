@@ -128,7 +128,7 @@ Public Class ScheduleHistory
             Case "off"
         End Select
         If ScheduleHistoryType <> "off" Then
-            'Get all history for Report JobID Sorted earliest to latest
+            'Get all history for Report JobID Sorted latest to earliest (newest EndTime first)
             Dim SL As List(Of FenreNix.ScheduleHistory) = FenreNix.ScheduleHistory.GetScheduleHistoryByJobID(JobID)
             For Each SH As FenreNix.ScheduleHistory In SL
                 Select Case ScheduleHistoryType
