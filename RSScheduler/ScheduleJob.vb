@@ -708,78 +708,78 @@ Public Class ScheduleJob
             myLog.Close()
         End If
         Try
-            While rs.Read
-                If Not IsDBNull(rs("JobDescription")) Then JobDescription = rs("JobDescription").ToString
-                FolderID = CInt(rs("FolderID"))
-                Folder = rs("Folder").ToString
-                ReportID = CInt(rs("ReportID"))
-                Report = rs("FileName").ToString
-                ReportType = rs("ReportType").ToString
-                RoleID = CInt(rs("RoleID"))
-                Role = rs("Role").ToString
+        While rs.Read
+            If Not IsDBNull(rs("JobDescription")) Then JobDescription = rs("JobDescription").ToString
+            FolderID = CInt(rs("FolderID"))
+            Folder = rs("Folder").ToString
+            ReportID = CInt(rs("ReportID"))
+            Report = rs("FileName").ToString
+            ReportType = rs("ReportType").ToString
+            RoleID = CInt(rs("RoleID"))
+            Role = rs("Role").ToString
 
-                If Not IsDBNull(rs("FrequencyID")) Then
-                    m_FrequencyId = CInt(rs("FrequencyID"))
-                    SetFrequency()
-                    ' Quarterly jobs also read their first/last and weekday settings from
-                    ' MonthlySchedule.
-                    If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
-                        GetMonthlyScheduleFromDb(JobId)
-                    End If
+            If Not IsDBNull(rs("FrequencyID")) Then
+                m_FrequencyId = CInt(rs("FrequencyID"))
+                SetFrequency()
+                ' Quarterly jobs also read their first/last and weekday settings from
+                ' MonthlySchedule.
+                If m_FrequencyId = Frequency.Monthly Or m_FrequencyId = Frequency.Quarterly Then
+                    GetMonthlyScheduleFromDb(JobId)
                 End If
-                If Not IsDBNull(rs("StartDate")) Then
-                    StartDate = CDate(rs("StartDate"))
-                Else
-                    StartDate = Nothing
-                End If
-                If Not IsDBNull(rs("EndDate")) Then
-                    EndDate = CDate(rs("EndDate"))
-                Else
-                    EndDate = Nothing
-                End If
-                If Not IsDBNull(rs("StartTimeHour")) Then StartTimeHour = CInt(rs("StartTimeHour")) Else StartTimeHour = 12
-                If Not IsDBNull(rs("StartTimeMinute")) Then StartTimeMinute = CInt(rs("StartTimeMinute")) Else StartTimeMinute = 0
-                If Not IsDBNull(rs("StartTimeAmPm")) Then StartTimeAmPm = rs("StartTimeAmPm").ToString Else StartTimeAmPm = "AM"
-                If Not IsDBNull(rs("HourlyStartTime")) Then HourlyStartTime = CInt(rs("HourlyStartTime")) Else HourlyStartTime = 0
-                If Not IsDBNull(rs("HourlyEndTime")) Then HourlyEndTime = CInt(rs("HourlyEndTime")) Else HourlyEndTime = 0
+            End If
+            If Not IsDBNull(rs("StartDate")) Then
+                StartDate = CDate(rs("StartDate"))
+            Else
+                StartDate = Nothing
+            End If
+            If Not IsDBNull(rs("EndDate")) Then
+                EndDate = CDate(rs("EndDate"))
+            Else
+                EndDate = Nothing
+            End If
+            If Not IsDBNull(rs("StartTimeHour")) Then StartTimeHour = CInt(rs("StartTimeHour")) Else StartTimeHour = 12
+            If Not IsDBNull(rs("StartTimeMinute")) Then StartTimeMinute = CInt(rs("StartTimeMinute")) Else StartTimeMinute = 0
+            If Not IsDBNull(rs("StartTimeAmPm")) Then StartTimeAmPm = rs("StartTimeAmPm").ToString Else StartTimeAmPm = "AM"
+            If Not IsDBNull(rs("HourlyStartTime")) Then HourlyStartTime = CInt(rs("HourlyStartTime")) Else HourlyStartTime = 0
+            If Not IsDBNull(rs("HourlyEndTime")) Then HourlyEndTime = CInt(rs("HourlyEndTime")) Else HourlyEndTime = 0
 
-                ' A NULL LastExecutionDate keeps Date.MinValue, so CalculateNextRunDate starts from
-                ' StartDate.
-                If Not IsDBNull(rs("LastExecutionDate")) Then LastExecutionDate = CDate(rs("LastExecutionDate"))
-                If Not IsDBNull(rs("OutputTypeID")) Then m_OutputTypeId = CInt(rs("OutputTypeID"))
-                ' These flag columns are converted with CBool without a NULL check, so they must not
-                ' be NULL.
-                LiveDataIsDisabled = CBool(rs("DisableLiveData"))
-                IsEmailReport = CBool(rs("IsEmailReport"))
-                If Not IsDBNull(rs("SendMailTo")) Then SendMailTo = rs("SendMailTo").ToString Else SendMailTo = ""
-                If Not IsDBNull(rs("MailFrom")) Then MailFrom = rs("MailFrom").ToString Else MailFrom = ""
-                If Not IsDBNull(rs("MailSubject")) Then MailSubject = rs("MailSubject").ToString Else MailSubject = ""
-                If Not IsDBNull(rs("MailBody")) Then MailBody = rs("MailBody").ToString Else MailBody = ""
-                IsAlertReport = CBool(rs("IsAlertReport"))
-                If Not IsDBNull(rs("AlertTableColumn")) Then AlertTableColumn = rs("AlertTableColumn").ToString Else AlertTableColumn = ""
-                SaveEmptyAlert = CBool(rs("SaveEmptyAlert"))
-                IsUnmanagedReport = CBool(rs("IsUnmanagedReport"))
-                If Not IsDBNull(rs("OutputFileName")) Then UnmanagedOutputFileName = rs("OutputFileName").ToString Else UnmanagedOutputFileName = ""
-                If Not IsDBNull(rs("FTPHostName")) Then FTPHostname = rs("FTPHostName").ToString Else FTPHostname = ""
-                If Not IsDBNull(rs("FTPUserName")) Then FTPUsername = rs("FTPUserName").ToString Else FTPUsername = ""
-                If Not IsDBNull(rs("FTPPassword")) Then FTPPassword = rs("FTPPassword").ToString Else FTPPassword = ""
-                If Not IsDBNull(rs("FTPRemoteFolder")) Then FTPRemoteFolder = rs("FTPRemoteFolder").ToString Else FTPRemoteFolder = ""
-                If Not IsDBNull(rs("FTPFileName")) Then FTPFileName = rs("FTPFileName").ToString Else FTPFileName = ""
-                If Not IsDBNull(rs("FTPPort")) Then FTPPort = CInt(rs("FTPPort")) Else FTPPort = 21
-                If Not IsDBNull(rs("FTPTransferType")) Then FTPTransferType = rs("FTPTransferType").ToString Else FTPTransferType = ""
-                If Not IsDBNull(rs("PrinterName")) Then PrinterName = rs("PrinterName").ToString Else PrinterName = ""
-                ' A NULL HistoryDuration keeps the current value, 10 from the constructor.
-                If Not IsDBNull(rs("HistoryDuration")) Then HistoryDuration = CInt(rs("HistoryDuration"))
-                If Not IsDBNull(rs("HistoryType")) Then HistoryType = rs("HistoryType").ToString Else HistoryType = ""
-                If Not IsDBNull(rs("DaysToRun")) Then DaysToRun = rs("DaysToRun").ToString Else DaysToRun = ""
-                UseEachUserInRole = CBool(rs("UseEachUserInRole"))
-                UseRoleForEmail = CBool(rs("UseRoleForEmail"))
-                If Not IsDBNull(rs("Active")) Then Active = CBool(rs("Active")) Else Active = True
-                If Not IsDBNull(rs("NextRunDate")) Then NextRunDate = CDate(rs("NextRunDate")) Else NextRunDate = Date.MinValue
-                ' If no row matches JobId, every field keeps its constructor default and m_ExistsInDb
-                ' stays False. Parameters are still loaded below.
-                m_ExistsInDb = True
-            End While
+            ' A NULL LastExecutionDate keeps Date.MinValue, so CalculateNextRunDate starts from
+            ' StartDate.
+            If Not IsDBNull(rs("LastExecutionDate")) Then LastExecutionDate = CDate(rs("LastExecutionDate"))
+            If Not IsDBNull(rs("OutputTypeID")) Then m_OutputTypeId = CInt(rs("OutputTypeID"))
+            ' These flag columns are converted with CBool without a NULL check, so they must not
+            ' be NULL.
+            LiveDataIsDisabled = CBool(rs("DisableLiveData"))
+            IsEmailReport = CBool(rs("IsEmailReport"))
+            If Not IsDBNull(rs("SendMailTo")) Then SendMailTo = rs("SendMailTo").ToString Else SendMailTo = ""
+            If Not IsDBNull(rs("MailFrom")) Then MailFrom = rs("MailFrom").ToString Else MailFrom = ""
+            If Not IsDBNull(rs("MailSubject")) Then MailSubject = rs("MailSubject").ToString Else MailSubject = ""
+            If Not IsDBNull(rs("MailBody")) Then MailBody = rs("MailBody").ToString Else MailBody = ""
+            IsAlertReport = CBool(rs("IsAlertReport"))
+            If Not IsDBNull(rs("AlertTableColumn")) Then AlertTableColumn = rs("AlertTableColumn").ToString Else AlertTableColumn = ""
+            SaveEmptyAlert = CBool(rs("SaveEmptyAlert"))
+            IsUnmanagedReport = CBool(rs("IsUnmanagedReport"))
+            If Not IsDBNull(rs("OutputFileName")) Then UnmanagedOutputFileName = rs("OutputFileName").ToString Else UnmanagedOutputFileName = ""
+            If Not IsDBNull(rs("FTPHostName")) Then FTPHostname = rs("FTPHostName").ToString Else FTPHostname = ""
+            If Not IsDBNull(rs("FTPUserName")) Then FTPUsername = rs("FTPUserName").ToString Else FTPUsername = ""
+            If Not IsDBNull(rs("FTPPassword")) Then FTPPassword = rs("FTPPassword").ToString Else FTPPassword = ""
+            If Not IsDBNull(rs("FTPRemoteFolder")) Then FTPRemoteFolder = rs("FTPRemoteFolder").ToString Else FTPRemoteFolder = ""
+            If Not IsDBNull(rs("FTPFileName")) Then FTPFileName = rs("FTPFileName").ToString Else FTPFileName = ""
+            If Not IsDBNull(rs("FTPPort")) Then FTPPort = CInt(rs("FTPPort")) Else FTPPort = 21
+            If Not IsDBNull(rs("FTPTransferType")) Then FTPTransferType = rs("FTPTransferType").ToString Else FTPTransferType = ""
+            If Not IsDBNull(rs("PrinterName")) Then PrinterName = rs("PrinterName").ToString Else PrinterName = ""
+            ' A NULL HistoryDuration keeps the current value, 10 from the constructor.
+            If Not IsDBNull(rs("HistoryDuration")) Then HistoryDuration = CInt(rs("HistoryDuration"))
+            If Not IsDBNull(rs("HistoryType")) Then HistoryType = rs("HistoryType").ToString Else HistoryType = ""
+            If Not IsDBNull(rs("DaysToRun")) Then DaysToRun = rs("DaysToRun").ToString Else DaysToRun = ""
+            UseEachUserInRole = CBool(rs("UseEachUserInRole"))
+            UseRoleForEmail = CBool(rs("UseRoleForEmail"))
+            If Not IsDBNull(rs("Active")) Then Active = CBool(rs("Active")) Else Active = True
+            If Not IsDBNull(rs("NextRunDate")) Then NextRunDate = CDate(rs("NextRunDate")) Else NextRunDate = Date.MinValue
+            ' If no row matches JobId, every field keeps its constructor default and m_ExistsInDb
+            ' stays False. Parameters are still loaded below.
+            m_ExistsInDb = True
+        End While
         Finally
             rs.Close()
         End Try
