@@ -1033,7 +1033,7 @@ Public Class ReportFolder
                 While (cmdReports.Read())
                     reportId = CInt(cmdReports.Item("ReportID"))
 
-                    Dim rp As Report = New Report(reportId)
+                    Dim rp As Report = New Report()
                     rp.DeleteFromDb(reportId)
                 End While
 
