@@ -145,11 +145,12 @@ Public Class RowSecurity
 
             ' confirmDelete receives five quoted strings in this order: folder, role, id, style
             ' ('1' or '0') and role flag ('Y' or 'N'). Example: javascript:confirmDelete('Sales',
-            ' 'Admin', '12', '1', 'N').
+            ' 'Admin', '12', '1', 'N'). Folder and role are script-escaped, and % is written as
+            ' \u0025 because a javascript: href is percent-decoded before it runs.
             href.Append("javascript:confirmDelete('")
-            href.Append(m_Folder)
+            href.Append(System.Web.HttpUtility.JavaScriptStringEncode(m_Folder).Replace("%", "\u0025"))
             href.Append("', '")
-            href.Append(m_Role)
+            href.Append(System.Web.HttpUtility.JavaScriptStringEncode(m_Role).Replace("%", "\u0025"))
             href.Append("', '")
             href.Append(m_RSRowId)
             href.Append("', '")

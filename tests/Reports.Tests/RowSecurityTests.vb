@@ -66,4 +66,12 @@ Public Class RowSecurityTests
         Assert.Equal("({Orders.Region} = 'North' OR {Orders.Region} = 'South' OR {Orders.Region} = 'East' )", security.GetRowSecurity())
     End Sub
 
+    <Fact>
+    Public Sub DeleteLinkOfARuleEscapesItsFolderAndRoleNames()
+        Dim rules As New Dorveno.RowSecurityCollection With {.UsePopupStyleHref = True}
+        rules.Add(12, 3, "Sales' Team", 7, "O'Neil 50%", "Orders", "Region", "=", "North")
+
+        Assert.Equal("javascript:confirmDelete('O\u0027Neil 50\u0025', 'Sales\u0027 Team', '12', '1', 'N')", rules.RowSecurityArray(0).DeleteHref)
+    End Sub
+
 End Class
