@@ -86,10 +86,14 @@ Public Class EVSATORole
         End Get
     End Property
 
+    ''' <summary>
+    ''' The Role name is script-escaped, with % written as \u0025 because a javascript: href is
+    ''' percent-decoded before it runs.
+    ''' </summary>
     Public ReadOnly Property DeleteHref() As String
         Get
             Dim href As New System.Text.StringBuilder("javascript:confirmDelete('")
-            href.Append(Role)
+            href.Append(System.Web.HttpUtility.JavaScriptStringEncode(Role).Replace("%", "\u0025"))
             href.Append("')")
             Return (href.ToString())
         End Get

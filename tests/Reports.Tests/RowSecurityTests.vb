@@ -74,4 +74,11 @@ Public Class RowSecurityTests
         Assert.Equal("javascript:confirmDelete('O\u0027Neil 50\u0025', 'Sales\u0027 Team', '12', '1', 'N')", rules.RowSecurityArray(0).DeleteHref)
     End Sub
 
+    <Fact>
+    Public Sub DeleteLinkOfARoleEscapesItsName()
+        Dim role As New Dorveno.EVSATORole(3, "Sales' Team", "", False, False, False, False)
+
+        Assert.Equal("javascript:confirmDelete('Sales\u0027 Team')", role.DeleteHref)
+    End Sub
+
 End Class
