@@ -321,11 +321,12 @@ Public Class ReportFolder
 
     Public ReadOnly Property RowSecurityOnClick() As String
         Get
-            Dim clickScript As String = String.Format("rsLookup('{0}'", Me.FolderName)
+            ' Folder and role names are script-escaped.
+            Dim clickScript As String = String.Format("rsLookup('{0}'", HttpUtility.JavaScriptStringEncode(Me.FolderName))
             ' In Visual Basic a string compared with Nothing is treated as empty, so an empty Role
             ' also omits the second argument. Example: rsLookup('Invoices', 'Admins').
             If Me.Role <> Nothing Then
-                clickScript += String.Format(", '{0}'", Me.Role)
+                clickScript += String.Format(", '{0}'", HttpUtility.JavaScriptStringEncode(Me.Role))
             End If
             clickScript += ")"
 

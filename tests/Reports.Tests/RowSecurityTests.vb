@@ -75,6 +75,13 @@ Public Class RowSecurityTests
     End Sub
 
     <Fact>
+    Public Sub RowSecurityClickOfAFolderEscapesItsFolderAndRoleNames()
+        Dim folder As New Dorveno.ReportFolder With {.FolderName = "O'Neil", .Role = "Sales' Team"}
+
+        Assert.Equal("rsLookup('O\u0027Neil', 'Sales\u0027 Team')", folder.RowSecurityOnClick)
+    End Sub
+
+    <Fact>
     Public Sub DeleteLinkOfARoleEscapesItsName()
         Dim role As New Dorveno.EVSATORole(3, "Sales' Team", "", False, False, False, False)
 
