@@ -193,6 +193,8 @@ Public Class ReportRowSecurity
 
                 ' "@USERID" picks the login, and "@USERID2" to "@USERID5" pick the user's
                 ' alternate IDs. Any other token starting with "@USERID" becomes an empty value.
+                ' Apostrophes in the value are doubled, as a Crystal string literal needs, so
+                ' O'Brien is written 'O''Brien'.
                 If ColumnValue.ToUpper.StartsWith("@USERID") Then
                     Dim Login As New User
 
@@ -213,7 +215,7 @@ Public Class ReportRowSecurity
                             LoginID = Login.UserLogin
                     End Select
 
-                    ColumnValue = LoginID
+                    ColumnValue = LoginID.Replace("'", "''")
                 End If
 
                 ' IN is expanded into an OR group of equalities. Non-IN operators are written

@@ -201,6 +201,8 @@ Public Class ReportRowSecurity
         ' @USERID is replaced by the User column of this user's Users row, and @USERID2 to
         ' @USERID5 by UserID2 to UserID5. A null column gives an empty value, and any other
         ' @USERID text is kept as written. After the role-list constructor, _UserID is 0.
+        ' Apostrophes in the user's value are doubled, as a Crystal string literal needs, so
+        ' O'Brien is written 'O''Brien'.
         If CompareValue.ToUpper.StartsWith("@USERID") Then
           ' Need to get values from user table
           Dim Reader As IDataReader
@@ -255,6 +257,7 @@ Public Class ReportRowSecurity
             Case "@USERID"
               CompareValue = User
           End Select
+          CompareValue = CompareValue.Replace("'", "''")
         End If
 
         ' IN rules become a bracketed OR of equality tests. A value starting with a quote is

@@ -67,6 +67,21 @@ Public Class RowSecurityTests
     End Sub
 
     <Fact>
+    Public Sub LoginWithAnApostropheIsAQuotedValueInTheSelection()
+        Dim userID As Integer = NewUser("o'neil.rs", "O'Neil")
+        Dim roleID As Integer = NewRole("RS Apostrophe", userID)
+        Dim folderID As Integer = NewFolder("RSApostrophe")
+        RowSecurity.InsertRowSecurityFromGrid(roleID, folderID, "Orders", "Region", "=", "@USERID2")
+        Dim doc As ReportDocument = Rpt.Open("rowsec4", "<report>" & Rpt.OrdersTable("", "O'Neil:20", "North:80") & "</report>")
+
+        Dim security As New Dorveno.ReportRowSecurity(doc.Database.Tables, "RSApostrophe", userID, "", "o'neil.rs")
+        doc.RecordSelectionFormula = security.GetRowSecurity()
+
+        Assert.Equal("{Orders.Region} = 'O''Neil'", doc.RecordSelectionFormula)
+        Assert.Equal(New String() {"""O'Neil"",""20"""}, Rpt.CsvRows(doc))
+    End Sub
+
+    <Fact>
     Public Sub DeleteLinkOfARuleEscapesItsFolderAndRoleNames()
         Dim rules As New Dorveno.RowSecurityCollection With {.UsePopupStyleHref = True}
         rules.Add(12, 3, "Sales' Team", 7, "O'Neil 50%", "Orders", "Region", "=", "North")

@@ -146,6 +146,34 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub EachUserWithAnApostropheInTheLoginGetsOnlyTheirRows()
+        Dim reportID As Integer = AddReport("SchedulerRowSecurityQuote", OrdersReport.Replace("South", "O'Neil"))
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions quote", "", False, False, False, True, 0)
+        User.InsertUser(New User With {.UserLogin = "O'Neil", .FirstName = "O'Neil", .LastName = "", .Email = "oneil.user@example.com", .Password = "x", .Active = True})
+        UserRoles.InsertUserRole(roleID, User.GetUserByUserName("O'Neil").ID, 0, 0, "admin")
+        RowSecurity.InsertRowSecurity(New RowSecurity With {.RoleID = roleID, .FolderID = Document.GetDocumentByID(reportID).FolderID, .Table = "Orders", .Column = "Region", .RowOperator = "=", .Value = "@USERID"})
+        Dim job As ScheduleJob = NewJob(reportID, "Each user quote", "")
+        job.OutputTypeID = 4
+        job.RoleID = roleID
+        job.UseEachUserInRole = True
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        Dim constants As ReportConstant = ReportConstant.GetReportConstant()
+        constants.UseRowSecurity = True
+        ReportConstant.UpdateReportConstant(constants)
+
+        Try
+            RunPass()
+        Finally
+            constants.UseRowSecurity = False
+            ReportConstant.UpdateReportConstant(constants)
+        End Try
+
+        Dim output As String = File.ReadAllText(Path.Combine(OutputFolder, ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().FileName))
+        Assert.Contains("O'Neil", output)
+        Assert.DoesNotContain("North", output)
+    End Sub
+
+    <Fact>
     Public Sub OutputFileNameTokensExpand()
         Dim report As String = OrdersReport.Replace("<table", "<parameter name=""Region"" type=""string""/><table")
         Dim job As ScheduleJob = NewJob(AddReport("SchedulerTokens", report), "Tokens", "")
