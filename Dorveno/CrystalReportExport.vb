@@ -634,6 +634,11 @@ Public Class CrystalReportExport
                     Dim AlertReportCriteria As String
 
                     AlertReportCriteria = ""
+                    ' The criteria come from the alert detail given to the constructor. The
+                    ' constructor without one leaves them empty.
+                    If m_AlertDetail IsNot Nothing Then
+                        AlertReportCriteria = m_AlertDetail.GetSelectionCriteria(oCrystalReport.Database.Tables)
+                    End If
 
                     If IsTraceLogOn() Then
                         Dim Logger As New EVSATOLog()

@@ -103,4 +103,26 @@ Public Class RowSecurityTests
         Assert.Equal("javascript:confirmDelete('Sales\u0027 Team')", role.DeleteHref)
     End Sub
 
+    <Fact>
+    Public Sub AlertExportKeepsOnlyTheRowsOfItsAlertValue()
+        Dim folderID As Integer = NewFolder("RSAlert")
+        IO.File.WriteAllText(IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "ReportFolders", "RSAlert", "Orders.rpt"),
+            "<report>" & Rpt.OrdersTable("", "North:20", "South:80") & "</report>")
+        Dim reportID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "Orders.rpt", .Title = "RSAlert", .ReportType = "Crystal Report"})
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("RS Alert", "", False, False, False, False, 0)
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(New ScheduleJob With {.JobDescription = "RS alert", .ReportID = reportID, .RoleID = roleID,
+            .FrequencyID = ScheduleJob.Frequency.Daily, .StartDate = Date.Today, .NextRunDate = Date.Now.AddDays(1), .OutputTypeID = 4,
+            .IsAlertReport = True, .AlertTableColumn = "{Orders.Region}", .Active = True, .CreatedBy = 1})
+        IO.Directory.CreateDirectory(IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "Data", "ScheduledOutput"))
+
+        Dim export As New Dorveno.CrystalReportExport(ScheduleJob.GetScheduleJobByID(jobID), New Dorveno.AlertDetail(0, jobID, "{Orders.Region}", "=", "North", "north@example.com"))
+        export.EmailOutput = False
+        export.DoExport()
+
+        Assert.True(export.WasExported)
+        Dim output As String = IO.File.ReadAllText(export.DestinationFileName.Replace("\", "/"))
+        Assert.Contains("North", output)
+        Assert.DoesNotContain("South", output)
+    End Sub
+
 End Class
