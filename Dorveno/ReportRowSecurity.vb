@@ -194,7 +194,8 @@ Public Class ReportRowSecurity
                 ' "@USERID" picks the login, and "@USERID2" to "@USERID5" pick the user's
                 ' alternate IDs. Any other token starting with "@USERID" becomes an empty value.
                 ' Apostrophes in the value are doubled, as a Crystal string literal needs, so
-                ' O'Brien is written 'O''Brien'.
+                ' O'Brien is written 'O''Brien'. A value that starts with a quote is already quoted
+                ' (a quoted value or list) and is kept as it is.
                 If ColumnValue.ToUpper.StartsWith("@USERID") Then
                     Dim Login As New User
 
@@ -215,7 +216,7 @@ Public Class ReportRowSecurity
                             LoginID = Login.UserLogin
                     End Select
 
-                    ColumnValue = LoginID.Replace("'", "''")
+                    ColumnValue = If(LoginID.StartsWith("'"), LoginID, LoginID.Replace("'", "''"))
                 End If
 
                 ' IN is expanded into an OR group of equalities. Non-IN operators are written

@@ -202,7 +202,8 @@ Public Class ReportRowSecurity
         ' @USERID5 by UserID2 to UserID5. A null column gives an empty value, and any other
         ' @USERID text is kept as written. After the role-list constructor, _UserID is 0.
         ' Apostrophes in the user's value are doubled, as a Crystal string literal needs, so
-        ' O'Brien is written 'O''Brien'.
+        ' O'Brien is written 'O''Brien'. A value that starts with a quote is already quoted
+        ' (a quoted value or list) and is kept as it is.
         If CompareValue.ToUpper.StartsWith("@USERID") Then
           ' Need to get values from user table
           Dim Reader As IDataReader
@@ -257,7 +258,7 @@ Public Class ReportRowSecurity
             Case "@USERID"
               CompareValue = User
           End Select
-          CompareValue = CompareValue.Replace("'", "''")
+          If Not CompareValue.StartsWith("'") Then CompareValue = CompareValue.Replace("'", "''")
         End If
 
         ' IN rules become a bracketed OR of equality tests. A value starting with a quote is
