@@ -6,8 +6,20 @@ Partial Public Class ExcelViewer
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim DocID As Integer
 
+        Dim CurrentUser As FenreNix.User = TryCast(Session("RSUser"), FenreNix.User)
+        If CurrentUser Is Nothing Then
+            Response.Redirect("SignOn.aspx", True)
+            Return
+        End If
+
         If Request.QueryString("DocID") IsNot Nothing Then
             DocID = CInt(Request.QueryString("DocID").ToString())
+            If Not CurrentUser.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(DocID, CurrentUser.ID) _
+            AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(Document.GetDocumentByID(DocID).FolderID, CurrentUser.ID) _
+            AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(DocID, CurrentUser.ID) Then
+                Response.Redirect("ApplicationError.aspx?Error=024&Page=ExcelViewer.aspx", True)
+                Return
+            End If
             Dim res As Boolean = LoadExcelDocument(DocID)
 
         End If

@@ -125,4 +125,36 @@ Public Class PublishingTests
         Assert.False(File.Exists(Path.Combine(BasePath, "ReportFolders", source, "orders.rpt")))
     End Sub
 
+    ''' <summary>A plain user (no role) named prefix and a short guid; returns the login.</summary>
+    Private Shared Function AddPlainUser(ByVal prefix As String) As String
+        Dim login As String = prefix & Guid.NewGuid().ToString("N").Substring(0, 8)
+        User.InsertUser(New User(0, login, "Plain", "User", login & "@example.com", "pw", False, True, Date.Now, 0, "", "", "", ""))
+        Return login
+    End Function
+
+    <Fact>
+    Public Sub SpreadsheetIsShownOnlyInASessionWithARightToIt()
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sheets")
+        Dim folderID As Integer = AddFolder(admin, folder)
+        File.WriteAllText(Path.Combine(BasePath, "ReportFolders", folder, "sheet.xlsx"), "Region,Amount" & vbLf & "West,70" & vbLf)
+        Dim docID As Integer = Document.InsertDocument(New Document(0, folderID, "sheet.xlsx", "Sheet", "A spreadsheet", "Excel", "Tester", "tester@localhost", "", True, "admin", Now))
+        Dim granted As String = AddPlainUser("sheetreader")
+        UserFolderSecurity.InsertUserFolderSecurity(User.GetUserByUserName(granted).ID, folderID, "admin")
+
+        admin.Get("/ExcelViewer.aspx?DocID=" & docID)
+        Assert.Contains("West,70", admin.Html)
+        Dim reader As SiteClient = SiteClient.SignedOn(granted)
+        reader.Get("/ExcelViewer.aspx?DocID=" & docID)
+        Assert.Contains("West,70", reader.Html)
+
+        Dim other As SiteClient = SiteClient.SignedOn(AddPlainUser("sheetother"))
+        other.Get("/ExcelViewer.aspx?DocID=" & docID)
+        Assert.DoesNotContain("West,70", other.Html)
+        admin.Get("/TestSignOn.aspx?end=1")   ' the session ends, the sign-on cookie stays
+        admin.Get("/ExcelViewer.aspx?DocID=" & docID)
+        Assert.Contains("/SignOn.aspx", admin.Url)
+        Assert.DoesNotContain("West,70", admin.Html)
+    End Sub
+
 End Class
