@@ -157,6 +157,12 @@ Partial Class CRViewerPDF
             Else
                 User = CType(Session.Item("RSUser"), FenreNix.User)
             End If
+            If Not User.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(intDocID, User.ID) _
+            AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(ReportBLL.FolderID, User.ID) _
+            AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(intDocID, User.ID) Then
+                Response.Redirect("ApplicationError.aspx?Error=024&Page=CRViewerPDF.aspx", True)
+                Return True
+            End If
 
             If blnLoadReport Then
                 Try

@@ -157,4 +157,23 @@ Public Class PublishingTests
         Assert.DoesNotContain("West,70", admin.Html)
     End Sub
 
+    <Fact>
+    Public Sub ExportViewerRunsAReportOnlyForAUserWithARightToIt()
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sales")
+        Dim folderID As Integer = AddFolder(admin, folder)
+        Publish(admin, folderID, folder, "Orders")
+        Dim docID As Integer = CInt(Regex.Match(admin.Url, "nodeValue=D(\d+)").Groups(1).Value)
+        Dim granted As String = AddPlainUser("exportreader")
+        UserFolderSecurity.InsertUserFolderSecurity(User.GetUserByUserName(granted).ID, folderID, "admin")
+
+        Dim reader As SiteClient = SiteClient.SignedOn(granted)
+        reader.Get("/CRViewerPDF.aspx?DocID=" & docID & "&viewer=csv")
+        Assert.Contains("$Region", reader.Html)   ' asked for the report's parameter
+        Dim other As SiteClient = SiteClient.SignedOn(AddPlainUser("exportother"))
+        other.Get("/CRViewerPDF.aspx?DocID=" & docID & "&viewer=csv")
+        Assert.Contains("/ApplicationError.aspx?Error=024", other.Url)
+        Assert.DoesNotContain("$Region", other.Html)
+    End Sub
+
 End Class
