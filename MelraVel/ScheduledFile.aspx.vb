@@ -44,6 +44,14 @@ Partial Public Class ScheduledFile
             Response.Redirect("ApplicationError.aspx?Error=008&Page=ScheduledFile.aspx?Folder=" & FolderID)
             Response.End()
         End If
+        ' The file asked for must be an output of that job, whose report is in that folder.
+        If Not CurrentUser.IsSuperUser AndAlso FileType <> "ReportNotPassed" Then
+            Dim History As BLL.ScheduleHistory = BLL.ScheduleHistory.GetScheduleHistoryByFilename(ReportName)
+            If History Is Nothing OrElse History.JobID <> JobID OrElse History.FolderID <> FolderID Then
+                Response.Redirect("ApplicationError.aspx?Error=008&Page=ScheduledFile.aspx?Folder=" & FolderID)
+                Response.End()
+            End If
+        End If
 
         Dim BasePath As String = System.Configuration.ConfigurationManager.AppSettings("BasePath")
         If Right(BasePath, 1) <> "\" Then

@@ -219,4 +219,25 @@ Public Class SchedulingTests
         Assert.StartsWith(email & ",", ScheduleOption.GetOptionValueByJobIDAndDescription(jobID, "UnsubscribedEmail"))
     End Sub
 
+    <Fact>
+    Public Sub ScheduledFileServesAUserOnlyTheOutputOfTheJobAndFolderAsked()
+        Dim jobID As Integer = AddJob(AddReport("Output.rpt"), "Output job")
+        Dim mine As String = "SchedulingTests_" & Guid.NewGuid.ToString("N") & ".csv"
+        Dim others As String = "SchedulingTests_" & Guid.NewGuid.ToString("N") & ".csv"
+        Dim outputFolder As String = IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "Data", "ScheduledOutput")
+        IO.File.WriteAllText(IO.Path.Combine(outputFolder, mine), "mine")
+        IO.File.WriteAllText(IO.Path.Combine(outputFolder, others), "others")
+        ScheduleHistory.InsertScheduleHistory(Guid.NewGuid.ToString, jobID, mine, "csv", "Success", Date.Now.AddSeconds(-2), Date.Now, "2 sec", "", "N", "", 0, False)
+        Dim login As String = "output" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim userID As Integer = User.InsertUser(New User(0, login, "Plain", "User", login & "@example.com", "pw", False, True, Date.Now, 0, "", "", "", ""))
+        UserFolderSecurity.InsertUserFolderSecurity(userID, FolderID.Value, "admin")
+        Dim client As SiteClient = SiteClient.SignedOn(login)
+
+        client.Get("/ScheduledFile.aspx?FolderID=" & FolderID.Value & "&Rpt=" & mine & "&FileType=csv&JobID=" & jobID)
+        Assert.Equal("mine", client.Html)
+        client.Get("/ScheduledFile.aspx?FolderID=" & FolderID.Value & "&Rpt=" & others & "&FileType=csv&JobID=" & jobID)
+        Assert.Contains("/ApplicationError.aspx?Error=008", client.Url)
+        Assert.NotEqual("others", client.Html)
+    End Sub
+
 End Class
