@@ -240,6 +240,11 @@ Public Class CRViewer
                 If GetDorvenoConfigBooleanValue("RSExpressUseEncryptedUserName", "0") Then
                     strUserName = strUserName.Replace(" ", "+")
                     strUserName = Dorveno.Common.Crypto.DecryptData(strUserName)
+                ElseIf (Session("RSUser") Is Nothing OrElse String.Compare(strUserName, CType(Session("RSUser"), FenreNix.User).UserLogin, True) <> 0) _
+                AndAlso (Request.QueryString("Key") Is Nothing OrElse Request.QueryString("Key").Trim.Length = 0) Then
+                    'a plain user name is taken only when it names the signed-on user or the link carries the document's key (checked above)
+                    Response.Redirect("ApplicationError.aspx?Error=003&Page=CRViewer.aspx&User=unknown&Report=" & strFileName, True)
+                    Return True
                 End If
                 If strUserName.Trim.Length = 0 Then
                     Response.Redirect("ApplicationError.aspx?Error=030&Page=CRViewer.aspx", True)

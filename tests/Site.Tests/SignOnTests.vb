@@ -63,4 +63,23 @@ Public Class SignOnTests
         Assert.False(FenreNix.LoggedInUsers.IsLoggedIn(sessionID))
     End Sub
 
+    <Fact>
+    Public Sub DirectLinkRunsAsTheNamedUserOnlyInThatUsersSession()
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = "SignOnTests " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        admin.Get("/EditFolders.aspx?Mode=A")
+        admin.Post(New Dictionary(Of String, String) From {{"txtFolderName", folder}, {"RadTreeFolders$chk", "0"}, {"btnSave", "Save"}})
+        Dim folderID As Integer = CInt(Text.RegularExpressions.Regex.Match(admin.Url, "nodeValue=F(\d+)").Groups(1).Value)
+        IO.File.WriteAllText(IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("BasePath"), "ReportFolders", folder, "orders.rpt"),
+            "<report title=""Orders""><table name=""Orders""><field name=""Region""/></table><rows><row Orders.Region=""Upland""/></rows></report>")
+        Dim docID As Integer = FenreNix.Document.InsertDocument(New FenreNix.Document(0, folderID, "orders.rpt", "Orders", "Orders", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+
+        admin.Get("/crviewer.aspx?DocID=" & docID & "&User=admin")
+        Assert.Contains("<td>Upland</td>", admin.Html)
+        Dim visitor As New SiteClient
+        visitor.Get("/crviewer.aspx?DocID=" & docID & "&User=admin")
+        Assert.Contains("/ApplicationError.aspx?Error=", visitor.Url)   ' 003, or 006 where the redirect ends LoadReport through its Catch
+        Assert.DoesNotContain("<td>Upland</td>", visitor.Html)
+    End Sub
+
 End Class
