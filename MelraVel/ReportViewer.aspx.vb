@@ -8,6 +8,11 @@ Public Class ReportViewer
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim CurrentUser As FenreNix.User = TryCast(Session("RSUser"), FenreNix.User)
+        If CurrentUser Is Nothing Then
+            Response.Redirect("SignOn.aspx", True)
+            Return
+        End If
         Dim docId As String = ""
         If Not Request.QueryString("DocID") Is Nothing Then
             docId = Request.QueryString("DocID")
@@ -15,6 +20,12 @@ Public Class ReportViewer
         Dim rptFilePath As String = ""
         Dim docIdValue As Integer
         If Not Integer.TryParse(docId, docIdValue) Then
+            Return
+        End If
+        If Not CurrentUser.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(docIdValue, CurrentUser.ID) _
+        AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(Document.GetDocumentByID(docIdValue).FolderID, CurrentUser.ID) _
+        AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(docIdValue, CurrentUser.ID) Then
+            Response.Redirect("ApplicationError.aspx?Error=024&Page=ReportViewer.aspx", True)
             Return
         End If
         rptFilePath = Document.GetDocumentByID(docIdValue).FilePath

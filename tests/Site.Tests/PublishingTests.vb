@@ -133,12 +133,14 @@ Public Class PublishingTests
     End Function
 
     <Fact>
-    Public Sub SpreadsheetIsShownOnlyInASessionWithARightToIt()
+    Public Sub SpreadsheetAndLayoutAreShownOnlyInASessionWithARightToIt()
         Dim admin As SiteClient = SiteClient.SignedOn()
         Dim folder As String = NewName("Sheets")
         Dim folderID As Integer = AddFolder(admin, folder)
         File.WriteAllText(Path.Combine(BasePath, "ReportFolders", folder, "sheet.xlsx"), "Region,Amount" & vbLf & "West,70" & vbLf)
         Dim docID As Integer = Document.InsertDocument(New Document(0, folderID, "sheet.xlsx", "Sheet", "A spreadsheet", "Excel", "Tester", "tester@localhost", "", True, "admin", Now))
+        File.WriteAllText(Path.Combine(BasePath, "ReportFolders", folder, "layout.repx"), "<?xml version=""1.0""?><XtraReportsLayoutSerializer Name=""SalesLayout"" />")
+        Dim layoutID As Integer = Document.InsertDocument(New Document(0, folderID, "layout.repx", "Layout", "A layout", "Dorveno Report", "Tester", "tester@localhost", "", True, "admin", Now))
         Dim granted As String = AddPlainUser("sheetreader")
         UserFolderSecurity.InsertUserFolderSecurity(User.GetUserByUserName(granted).ID, folderID, "admin")
 
@@ -147,14 +149,20 @@ Public Class PublishingTests
         Dim reader As SiteClient = SiteClient.SignedOn(granted)
         reader.Get("/ExcelViewer.aspx?DocID=" & docID)
         Assert.Contains("West,70", reader.Html)
+        reader.Get("/ReportViewer.aspx?DocID=" & layoutID)
+        Assert.Contains("SalesLayout", reader.Html)
 
         Dim other As SiteClient = SiteClient.SignedOn(AddPlainUser("sheetother"))
         other.Get("/ExcelViewer.aspx?DocID=" & docID)
         Assert.DoesNotContain("West,70", other.Html)
+        other.Get("/ReportViewer.aspx?DocID=" & layoutID)
+        Assert.DoesNotContain("SalesLayout", other.Html)
         admin.Get("/TestSignOn.aspx?end=1")   ' the session ends, the sign-on cookie stays
         admin.Get("/ExcelViewer.aspx?DocID=" & docID)
         Assert.Contains("/SignOn.aspx", admin.Url)
         Assert.DoesNotContain("West,70", admin.Html)
+        admin.Get("/ReportViewer.aspx?DocID=" & layoutID)
+        Assert.DoesNotContain("SalesLayout", admin.Html)
     End Sub
 
     <Fact>
