@@ -241,7 +241,7 @@ Partial Public Class AccessProvider
     ''' Returns Nothing when no option has this ID.
     ''' </summary>
     Public Overrides Function GetReportOptionByID(ByVal reportOptionID As Integer) As DocumentOptionDetails
-        Dim strSQL As String = "SELECT * FROM ReportOptions WHERE ReportOptionID = @ReportOptionID"
+        Dim strSQL As String = "SELECT * FROM ReportOptions WHERE ReportOptionsID = @ReportOptionID"
 
         Using cnDB As New OleDbConnection(ConnectionString)
             Dim cmDB As New OleDbCommand(strSQL, cnDB)
@@ -396,7 +396,7 @@ Partial Public Class AccessProvider
     End Function
 
     Public Overrides Function DeleteReportOptionByID(ByVal reportOptionID As Integer) As Boolean
-        Dim strSQL As String = "DELETE FROM ReportOptions WHERE ReportOptionID = @ReportOptionID"
+        Dim strSQL As String = "DELETE FROM ReportOptions WHERE ReportOptionsID = @ReportOptionID"
 
         Using cnDB As New OleDbConnection(ConnectionString)
             Dim cmDB As New OleDbCommand(strSQL, cnDB)

@@ -50,10 +50,7 @@ GO
 CREATE TABLE [dbo].[ReportDatabaseConnection] ( [ID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [ReportID] int NULL,
   [ConnectionID] int NULL, [ConnectionIndex] int NULL )
 GO
--- Name conflict: the reader and InsertReportOption's insert/update use ReportOptionsID (the key, read back with
--- @@IDENTITY); GetReportOptionByID and DeleteReportOptionByID filter on ReportOptionID. Neither of those two has a
--- caller, so ReportOptionID is kept only as a plain column so that their SQL still compiles (it matches no row).
-CREATE TABLE [dbo].[ReportOptions] ( [ReportOptionsID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [ReportOptionID] int NULL,
+CREATE TABLE [dbo].[ReportOptions] ( [ReportOptionsID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
   [ReportID] int NULL, [OptionDescription] varchar(500) NULL, [OptionValue] varchar(500) NULL )
 GO
 CREATE TABLE [dbo].[Reports] ( [ReportID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [FolderID] int NULL, [FileName] varchar(255) NULL,

@@ -201,7 +201,7 @@ Namespace SqlClient
         ''' </summary>
         Public Overrides Function GetReportOptionByID(ByVal reportOptionID As Integer) As DocumentOptionDetails
 
-            Const sql As String = "Select * FROM ReportOptions WHERE ReportOptionID = @ReportOptionID"
+            Const sql As String = "Select * FROM ReportOptions WHERE ReportOptionsID = @ReportOptionID"
 
             Using connection As New SqlConnection(Me.ConnectionString)
                 Dim command As New SqlCommand(sql, connection)
@@ -349,7 +349,7 @@ Namespace SqlClient
         ''' </summary>
         Public Overrides Function DeleteReportOptionByID(ByVal reportOptionID As Integer) As Boolean
 
-            Const sql As String = "DELETE FROM ReportOptions WHERE ReportOptionID = @ReportOptionID"
+            Const sql As String = "DELETE FROM ReportOptions WHERE ReportOptionsID = @ReportOptionID"
 
             Using connection As New SqlConnection(Me.ConnectionString)
                 Dim command As New SqlCommand(sql, connection)

@@ -108,4 +108,15 @@ Public Class DataTests
         Assert.False(IO.Directory.Exists(IO.Path.Combine(reportFolders, "MoveMe")))
     End Sub
 
+    <Fact>
+    Public Sub OptionIsReadAndDeletedByItsID()
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("DTOptionByID", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        Dim docID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "byid.rpt", .Title = "By ID", .ReportType = "Crystal Report"})
+        Dim optionID As Integer = DocumentOption.InsertDocumentOption(docID, "SendToFile", "out.pdf")
+
+        Assert.Equal("out.pdf", DocumentOption.GetOptionByID(optionID).OptionValue)
+        Assert.True(SiteProvider.GeneralData.DeleteReportOptionByID(optionID))
+        Assert.Empty(SiteProvider.GeneralData.GetReportOptionsByReportID(docID))
+    End Sub
+
 End Class
