@@ -300,7 +300,7 @@ Public Class DataConnection
 
     <DataObjectMethod(DataObjectMethodType.Select, True)> _
      Public Shared Function GetDatabaseConnections(Optional ByVal userID As Integer = 0) As List(Of DataConnection)
-        Dim name As String = "dataConnection"
+        Dim name As String = "dataConnection_User" & userID
         Dim records As List(Of DataConnection)
 
         ' A cached Nothing is treated as a miss, so a lookup only skips the database when a

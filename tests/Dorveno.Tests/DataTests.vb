@@ -119,4 +119,13 @@ Public Class DataTests
         Assert.Empty(SiteProvider.GeneralData.GetReportOptionsByReportID(docID))
     End Sub
 
+    <Fact>
+    Public Sub ConnectionListOfAUserWithoutRolesIsNotTheCachedFullList()
+        DataConnection.InsertDatabaseConnection("DTCONNSRV", "Sales", "report", "secret", "SQLServer", "Standard", "", False, "", "")
+        Dim userID As Integer = User.InsertUser(New User With {.UserLogin = "dt_no_connections", .Password = "pw", .Active = True})
+
+        Assert.Contains(DataConnection.GetDatabaseConnections(0), Function(c) c.ServerName = "DTCONNSRV")
+        Assert.Empty(DataConnection.GetDatabaseConnections(userID))
+    End Sub
+
 End Class
