@@ -239,9 +239,9 @@ Public Class DocumentOption
 
         Dim retVal As Boolean = SiteProvider.GeneralData.DeleteReportOptionByReportIDAndDescription(reportID, optionDescription)
 
-        ' Uses the same key shape as GetOptionValueByReportIDAndDescription, so that cached
-        ' value is dropped.
-        PurgeCacheItems("documentOption_ReportID" & reportID.ToString() & optionDescription)
+        ' The report's key starts every value key of the report too, so its cached option list
+        ' and its cached values are dropped together.
+        PurgeCacheItems("documentOption_ReportID" & reportID.ToString())
 
         Return retVal
 

@@ -128,4 +128,16 @@ Public Class DataTests
         Assert.Empty(DataConnection.GetDatabaseConnections(userID))
     End Sub
 
+    <Fact>
+    Public Sub OptionDeletedByDescriptionIsGoneFromTheCachedOptionList()
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("DTOptions", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        Dim docID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "options.rpt", .Title = "Options", .ReportType = "Crystal Report"})
+        DocumentOption.InsertDocumentOption(docID, "CRViewerExport", "True")
+        Assert.Single(DocumentOption.GetOptionByReportID(docID))
+
+        DocumentOption.DeleteDocumentOptionByReportIDAndDescription(docID, "CRViewerExport")
+
+        Assert.Empty(DocumentOption.GetOptionByReportID(docID))
+    End Sub
+
 End Class
