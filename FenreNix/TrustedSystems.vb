@@ -133,6 +133,7 @@ Public Class TrustedSystems
         retVal = JalnoNix.SiteProvider.GeneralData.DeleteTrustedSystemBySystemName(systemName)
 
         PurgeCacheItems("trustedSystems")
+        PurgeCacheItems("trustedUsers")
 
         Return retVal
     End Function

@@ -140,4 +140,16 @@ Public Class DataTests
         Assert.Empty(DocumentOption.GetOptionByReportID(docID))
     End Sub
 
+    <Fact>
+    Public Sub DeletedTrustedSystemNoLongerMapsItsCachedUsers()
+        Dim admin As User = User.GetUserByUserName("admin")
+        TrustedSystems.InsertTrustedSystem("DT Partner", "http://localhost/back")
+        TrustedUsers.InsertTrustedUser("DT Partner", "ext1", admin.ID)
+        Assert.NotNull(TrustedUsers.GetTrustedUserBySystemNameTrustedSystemUserID("DT Partner", "ext1"))
+
+        TrustedSystems.DeleteTrustedSystemBySystemName("DT Partner")
+
+        Assert.Null(TrustedUsers.GetTrustedUserBySystemNameTrustedSystemUserID("DT Partner", "ext1"))
+    End Sub
+
 End Class
