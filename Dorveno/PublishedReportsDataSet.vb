@@ -107,7 +107,8 @@ Public Class PublishedReportsDataSet
                     "Reports.Title, Reports.Author, Reports.AuthorContact, " & _
                     "Reports.Description, Reports.Viewer, Reports.Active, " & _
                     "Folders.FolderID, Folders.Folder, " & _
-                    "ScheduleJobs.DisableLiveData " & _
+                    "ScheduleJobs.DisableLiveData, " & _
+                    "Reports.ModifiedBy, Reports.ModifiedDate " & _
                 "FROM DocumentFavorite INNER JOIN ((Reports " & _
                     "INNER JOIN Folders ON Reports.FolderID = Folders.FolderID) " & _
                     "LEFT JOIN ScheduleJobs ON Reports.ReportID = ScheduleJobs.ReportID) " & _
