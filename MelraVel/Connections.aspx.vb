@@ -23,28 +23,26 @@ Public Class Connections
             Page.Title = reportName & " :: " & Page.Title
         End If
 
-        ' The role check runs only on the first load, not on postbacks or callbacks.
-        If Not Page.IsPostBack Then
-            Dim u As User = CType(Session("RSUser"), User)
-            If u Is Nothing Then
-                'No logged-in user, send them to an error page
-                Response.Redirect("ApplicationError.aspx?Error=022&Page=Connections.aspx")
-                Return
-            End If
+        ' The role check runs on every request, postbacks and grid callbacks too.
+        Dim u As User = CType(Session("RSUser"), User)
+        If u Is Nothing Then
+            'No logged-in user, send them to an error page
+            Response.Redirect("ApplicationError.aspx?Error=022&Page=Connections.aspx")
+            Return
+        End If
 
-            If Not u.IsSuperUser AndAlso Not u.IsAdministrator Then
-                ' Redirect ends the response here, so the hidden field is never set for other
-                ' users.
-                Response.Redirect("ApplicationError.aspx?Error=022&User=" & u.UserLogin & "&Page=Connections.aspx")
-            End If
+        If Not u.IsSuperUser AndAlso Not u.IsAdministrator Then
+            ' Redirect ends the response here, so the hidden field is never set for other
+            ' users.
+            Response.Redirect("ApplicationError.aspx?Error=022&User=" & u.UserLogin & "&Page=Connections.aspx")
+        End If
 
-            ' Super users get "0" and administrators get their own ID, so the value tells the two
-            ' roles apart.
-            If Not u.IsSuperUser AndAlso u.IsAdministrator Then
-                hideCurrentUserID.Value = u.ID.ToString()
-            Else
-                hideCurrentUserID.Value = "0"
-            End If
+        ' Super users get "0" and administrators get their own ID, so the value tells the two
+        ' roles apart.
+        If Not u.IsSuperUser AndAlso u.IsAdministrator Then
+            hideCurrentUserID.Value = u.ID.ToString()
+        Else
+            hideCurrentUserID.Value = "0"
         End If
     End Sub
 

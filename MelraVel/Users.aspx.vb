@@ -6,28 +6,24 @@ Public Class Users
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        If Not Page.IsPostBack Then
+        Dim reportAppName As String = FenreNix.ReportConstant.GetReportConstantProductName()
 
-            Dim reportAppName As String = FenreNix.ReportConstant.GetReportConstantProductName()
+        If reportAppName.Trim.Length > 0 Then
+            Me.Page.Title = reportAppName & " :: " & Me.Page.Title
+        End If
 
-            If reportAppName.Trim.Length > 0 Then
-                Me.Page.Title = reportAppName & " :: " & Me.Page.Title
-            End If
+        Dim usr As FenreNix.User = TryCast(Session("RSUser"), FenreNix.User)
+        If usr Is Nothing Then
+            Response.Redirect("SignOn.aspx")
+        End If
+        If Not usr.IsSuperUser AndAlso usr.IsAdministrator Then
+            hideCurrentUserID.Value = usr.ID.ToString
+        Else
+            hideCurrentUserID.Value = "0"
+        End If
 
-            Dim usr As FenreNix.User = TryCast(Session("RSUser"), FenreNix.User)
-            If usr Is Nothing Then
-                Response.Redirect("SignOn.aspx")
-            End If
-            If Not usr.IsSuperUser AndAlso usr.IsAdministrator Then
-                hideCurrentUserID.Value = usr.ID.ToString
-            Else
-                hideCurrentUserID.Value = "0"
-            End If
-
-            If Not usr.IsSuperUser AndAlso Not usr.IsAdministrator Then
-                Response.Redirect(String.Format("ApplicationError.aspx?Error=022&User={0}&Page=Users.aspx", usr.UserLogin))
-            End If
-
+        If Not usr.IsSuperUser AndAlso Not usr.IsAdministrator Then
+            Response.Redirect(String.Format("ApplicationError.aspx?Error=022&User={0}&Page=Users.aspx", usr.UserLogin))
         End If
 
     End Sub

@@ -60,6 +60,14 @@ Public Class AdminTests
         Return Regex.Matches(html, "<tr.*?</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(r) r.Value.Contains(text)).Value
     End Function
 
+    ''' <summary>A new user holding only the role given, made straight in the database; returns the login.</summary>
+    Private Shared Function NewUserInRole(ByVal roleID As Integer) As String
+        Dim login As String = NewName("user")
+        User.InsertUser(New User(0, login, "Test", "User", "", "pw", False, True, Now, 0, "", "", "", ""))
+        UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
+        Return login
+    End Function
+
     Private Shared Sub AddUser(ByVal client As SiteClient, ByVal login As String)
         client.Get("/EditUser.aspx?Mode=A")
         client.Post(New Dictionary(Of String, String) From {
@@ -366,6 +374,26 @@ Public Class AdminTests
         client.Get("/TestSignOn.aspx?end=1")
         client.Get("/TraceLogs.aspx")
         Assert.Contains("/SignOn.aspx", client.Url)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionsAndUsersRefuseAPostbackOfAUserWhoIsNoAdministrator()
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim server As String = NewName("SRV")
+        admin.Get("/EditConnection.aspx?Mode=A")
+        Submit(admin, New Dictionary(Of String, String) From {{"ASPxTxtServerName", server}, {"ASPxTxtDatabaseName", "Sales"}, {"ASPxbtnOk", "OK"}})
+        Assert.Contains(">" & server & "<", admin.Html)
+
+        Dim viewer As SiteClient = SiteClient.SignedOn(NewUserInRole(4))   ' the seeded Viewer role
+        For Each page As String In {"Connections", "Users"}
+            viewer.Get("/" & page & ".aspx")
+            Assert.Contains("/ApplicationError.aspx?Error=022", viewer.Url)
+            viewer.Url = SiteClient.SiteUrl & "/" & page & ".aspx" : viewer.Html = ""   ' a grid postback sent straight to the page
+            viewer.Post(New Dictionary(Of String, String), "grid" & page, "sort:0")
+            Assert.Contains("/ApplicationError.aspx?Error=022", viewer.Url)
+            Assert.DoesNotContain(">" & server & "<", viewer.Html)
+            Assert.DoesNotContain(">admin<", viewer.Html)
+        Next
     End Sub
 
 End Class
