@@ -49,6 +49,10 @@ Partial Public Class EditRole
 
         Dim mode As String = Request.QueryString("Mode")
         _roleID = CInt(Request.QueryString("Role"))
+        ' An administrator who is not a super user manages only the roles assigned to their admin role.
+        If Not currentUser.IsSuperUser AndAlso _roleID > 0 AndAlso Not SecurityRole.GetAssignedAdminRoles(_userID).Exists(Function(r) r.ID = _roleID) Then
+            Response.Redirect("ApplicationError.aspx?Error=022&User=" & currentUser.UserLogin & "&Page=EditRole.aspx")
+        End If
 
         If mode = Nothing Then
             mode = "C"

@@ -396,4 +396,19 @@ Public Class AdminTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub AdministratorWhoIsNoSuperUserEditsOnlyTheRolesAssignedToTheirRole()
+        Dim adminRole As Integer = SecurityRole.InsertSecurityRole(NewName("admins"), "", False, True, False, False, 0)
+        Dim assigned As String = NewName("role")
+        Dim assignedRole As Integer = SecurityRole.InsertSecurityRole(assigned, "", False, False, True, False, 0)
+        UserRoles.InsertUserRole(adminRole, 0, assignedRole, 0, "admin")
+        Dim client As SiteClient = SiteClient.SignedOn(NewUserInRole(adminRole))
+
+        client.Get("/EditRole.aspx?Role=" & assignedRole)
+        Assert.Contains("Edit Role for " & assigned, client.Html)
+        client.Get("/EditRole.aspx?Role=1")   ' the seeded super-user role
+        Assert.Contains("/ApplicationError.aspx?Error=022", client.Url)
+        Assert.DoesNotContain("Edit Role for Administrator", client.Html)
+    End Sub
+
 End Class
