@@ -202,7 +202,7 @@ Public Class EditDynamicParameter
         Dim MyDynamicParameter As New DynamicParameter
         Try
 
-            MyDynamicParameter = DynamicParameter.GetDynamicParameterByID(CType(Request.QueryString("ParameterId"), Integer))
+            MyDynamicParameter.ConnectionID = CType(ddlServerName.SelectedItem.Value, Integer)
             ctlTestError.InnerHtml = "&nbsp;"
 
             If Dorveno.RSCommon.IsTraceLogOn Then

@@ -411,4 +411,26 @@ Public Class AdminTests
         Assert.DoesNotContain("Edit Role for Administrator", client.Html)
     End Sub
 
+    <Fact>
+    Public Sub PickListTestOfANewDynamicParameterReadsTheChosenConnection()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim dsn As String = NewName("Regions")
+        Dim database As String = Path.Combine(BasePath, dsn & ".sqlite")
+        Using connection As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & database)
+            connection.Open()
+            Call New Odbc.OdbcCommand("CREATE TABLE Regions (Code TEXT, Name TEXT)", connection).ExecuteNonQuery()
+            Call New Odbc.OdbcCommand("INSERT INTO Regions VALUES ('North', 'Northern region')", connection).ExecuteNonQuery()
+        End Using
+        File.AppendAllText(Environment.GetEnvironmentVariable("ODBCINI"), vbLf & "[" & dsn & "]" & vbLf & "Driver=SQLite3" & vbLf & "Database=" & database & vbLf)
+        client.Get("/EditConnection.aspx?Mode=A")   ' a pick-list connection (type 1) on a DSN (data source 3)
+        client.Post(New Dictionary(Of String, String) From {{"cboConnectionType", "1"}, {"ASPxTxtServerName", dsn}, {"cboDataSource", "3"}, {"ASPxbtnOk", "OK"}})
+        Dim docID As Integer = Document.InsertDocument(New Document(0, 1, "regions.rpt", NewName("regions"), "", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+
+        client.Get("/EditDynamicParameter.aspx?Mode=A&ReportId=" & docID)   ' a new parameter: none is stored yet
+        Dim connectionID As String = Regex.Match(client.Html, "<option value=""(\d+)"">" & dsn & "<").Groups(1).Value
+        client.Post(New Dictionary(Of String, String) From {{"ddlServerName", connectionID}, {"txtSQL", "SELECT Code AS ValueColumn, Name AS DescriptionColumn FROM Regions"}}, "btnTestPickList")
+
+        Assert.Contains("value=""North"">Northern region</option>", client.Html)
+    End Sub
+
 End Class
