@@ -286,11 +286,11 @@ Partial Public Class EditRole
         Dim currentNodeChecked As Boolean = currentNode.Checked
 
         If chkSelectChildNodes.Checked Then
-            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, currentNodeChecked, True, False)
+            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, currentNodeChecked, True, False, TryCast(Session("RSUser"), FenreNix.User))
         ElseIf Not chkSelectChildNodes.Checked AndAlso currentNodeChecked Then
-            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False)
+            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False, TryCast(Session("RSUser"), FenreNix.User))
         ElseIf Not chkSelectChildNodes.Checked AndAlso Not currentNodeChecked Then
-            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False)
+            TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False, TryCast(Session("RSUser"), FenreNix.User))
         End If
 
         currentNode.Expanded = True
@@ -300,7 +300,7 @@ Partial Public Class EditRole
         Dim currentNode As RadTreeNode = e.Node
         Dim currentNodeID As Integer = CInt(currentNode.Value.Substring(1))
 
-        TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False)
+        TreeFunctions.LoadChildNodes(currentNode, currentNodeID, False, True, False, TryCast(Session("RSUser"), FenreNix.User))
         currentNode.Expanded = True
     End Sub
 

@@ -555,11 +555,11 @@ Partial Public Class EditUser
             Dim isChecked As Boolean = selectedNode.Checked
 
             If chkSelectChildNodes.Checked = True Then
-                TreeFunctions.LoadChildNodes(selectedNode, parentID, isChecked, True, False)
+                TreeFunctions.LoadChildNodes(selectedNode, parentID, isChecked, True, False, TryCast(Session("RSUser"), FenreNix.User))
             ElseIf chkSelectChildNodes.Checked = False AndAlso isChecked = True Then
-                TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False)
+                TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False, TryCast(Session("RSUser"), FenreNix.User))
             ElseIf chkSelectChildNodes.Checked = False AndAlso isChecked = False Then
-                TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False)
+                TreeFunctions.LoadChildNodes(selectedNode, parentID, False, True, False, TryCast(Session("RSUser"), FenreNix.User))
             End If
 
             selectedNode.Expanded = True

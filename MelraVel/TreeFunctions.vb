@@ -392,7 +392,7 @@ Public Class TreeFunctions
                 ItemChecked = True
             End If
 
-            LoadChildNodes(objNode, intFolderID, ItemChecked, LoadSubFolders, LoadDocuments AndAlso UserID <= 0)   'Adds/Updates the node based on the folder settings
+            LoadChildNodes(objNode, intFolderID, ItemChecked, LoadSubFolders, LoadDocuments AndAlso UserID <= 0, TryCast(HttpContext.Current.Session("RSUser"), User))   'Adds/Updates the node based on the folder settings and the user's rights
 
             ' With LoadDocuments set and no UserID, LoadChildNodes has already added this folder's
             ' documents as UserID 0, and this second pass only resets their check state. With a
@@ -406,7 +406,7 @@ Public Class TreeFunctions
         End If
     End Sub
 
-    Public Shared Sub LoadChildNodes(ByRef objParentNode As RadTreeNode, ByVal FolderID As Integer, ByVal ItemChecked As Boolean, Optional ByVal LoadSubFolders As Boolean = False, Optional LoadDocuments As Boolean = False)
+    Public Shared Sub LoadChildNodes(ByRef objParentNode As RadTreeNode, ByVal FolderID As Integer, ByVal ItemChecked As Boolean, Optional ByVal LoadSubFolders As Boolean = False, Optional LoadDocuments As Boolean = False, Optional ByVal RightsOf As User = Nothing)
         Dim colDocumentFolders As New List(Of DocumentFolder)
         colDocumentFolders = DocumentFolder.GetChildFolders(FolderID)
 
@@ -417,6 +417,9 @@ Public Class TreeFunctions
             ' so reloading a branch never duplicates nodes.
             Dim objChildNode As RadTreeNode = objParentNode.Nodes.FindNodeByValue(nodeValue)
             If objChildNode Is Nothing Then
+                ' With RightsOf given, a folder that user may not see is left out, as GenerateTreeView
+                ' leaves it out of that user's tree.
+                If RightsOf IsNot Nothing AndAlso Not IsFolderVisible(f.ID, RightsOf) Then Continue For
                 objChildNode = New RadTreeNode(nodeTitle, nodeValue)
                 objChildNode.ExpandMode = TreeNodeExpandMode.ServerSide
                 objChildNode.Checked = ItemChecked
@@ -435,10 +438,10 @@ Public Class TreeFunctions
                 objChildNode.Checked = ItemChecked
                 objChildNode.ExpandParentNodes()
             End If
-            ' With LoadSubFolders the whole subtree beneath FolderID is loaded, every level taking
-            ' the same check state.
+            ' With LoadSubFolders the whole subtree beneath FolderID is loaded (with RightsOf, the
+            ' part that user may see), every level taking the same check state.
             If LoadSubFolders = True Then
-                LoadChildNodes(objChildNode, f.ID, ItemChecked, LoadSubFolders, LoadDocuments)
+                LoadChildNodes(objChildNode, f.ID, ItemChecked, LoadSubFolders, LoadDocuments, RightsOf)
             End If
         Next
 
@@ -449,6 +452,18 @@ Public Class TreeFunctions
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Whether the user sees the folder in the tree GenerateTreeView builds: a superuser sees every
+    ''' folder, anyone else one granted to one of their roles or, with user security on, to them or
+    ''' through one of its documents.
+    ''' </summary>
+    Private Shared Function IsFolderVisible(ByVal FolderID As Integer, ByVal objUser As User) As Boolean
+        If objUser.IsSuperUser OrElse DocumentFolder.IsAuthorizedFolder(FolderID, objUser.ID) Then Return True
+        If Not Dorveno.RSCommon.IsUserSecurityOn() Then Return False
+        Return UserFolderSecurity.IsUserAuthorizedToFolder(FolderID, objUser.ID) _
+            OrElse UserDocumentSecurity.GetUserDocumentSecurityDS(objUser.ID).Tables(0).Select("FolderID = " & FolderID).Length > 0
+    End Function
 
     Public Shared Sub LoadDocumentNodes(ByRef objParentNode As RadTreeNode, ByVal FolderID As Integer, ByVal UserID As Integer, ByVal ItemChecked As Boolean)
         'UserID is needed so that the Document Manager knows which documents to display.

@@ -107,6 +107,23 @@ Public Class HomeTests
         Return d
     End Function
 
+    ''' <summary>Adds a folder through EditFolders under the folder the tree shows at parentPath ("0" the root); returns its ID.</summary>
+    Private Shared Function AddFolder(ByVal client As SiteClient, ByVal name As String, ByVal parentPath As String) As Integer
+        client.Get("/EditFolders.aspx?Mode=A")
+        client.Post(Fields("txtFolderName", name, "RadTreeFolders$chk", parentPath, "btnSave", "Save"))
+        Return CInt(Regex.Match(client.Url, "nodeValue=F(\d+)").Groups(1).Value)
+    End Function
+
+    ''' <summary>A new user holding only a new role with the flags given and the folder granted to it; returns the login.</summary>
+    Private Shared Function NewUserWithFolder(ByVal folderID As Integer, ByVal publisher As Boolean, Optional ByVal administrator As Boolean = False) As String
+        Dim login As String = "user" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole(login & "role", "", False, administrator, publisher, False, 0)
+        FolderSecurity.InsertFolderSecurity(roleID, folderID)
+        User.InsertUser(New User(0, login, "Test", "User", "", "pw", False, True, Now, 0, "", "", "", ""))
+        UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
+        Return login
+    End Function
+
     ''' <summary>Searches Home for the title and runs the first document found.</summary>
     Private Shared Function RunFromSearch(ByVal client As SiteClient, ByVal title As String) As String
         client.Post(Fields("aspxtxtSearch", title, "aspxbtnSearch", "Search"))
@@ -338,6 +355,42 @@ Public Class HomeTests
         client.Post(Fields(), "RadTreeFolders", "menu:" & NodePath(client.Html, "HT Ampersand file") & ":DocumentAdmin:2")   ' Move Document
         Assert.Contains("/MoveDocument.aspx", client.Url)
         Assert.Contains("id=""lblDocName"">R&amp;D orders.rpt<", client.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ExpandingAGrantedFolderShowsNoSubfolderTheUserIsNotGranted()
+        Dim page As String = "/MoveDocument.aspx?DocID=" & Doc("HT Orders") & "&DocName=orders.rpt&FolderID="
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim granted As String = "HT granted " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim grantedID As Integer = AddFolder(admin, granted, "0")
+        admin.Get("/EditFolders.aspx?Mode=A")
+        AddFolder(admin, granted & " sub", NodePath(admin.Html, granted))
+        Dim publisher As SiteClient = SiteClient.SignedOn(NewUserWithFolder(grantedID, True))
+
+        publisher.Get(page & grantedID)
+        Assert.NotEqual("", NodePath(publisher.Html, granted))
+        publisher.Post(Fields(), "RadTreeFolders", "expand:" & NodePath(publisher.Html, granted))
+        Assert.DoesNotContain(">" & granted & " sub<", publisher.Html)
+        admin.Get(page & grantedID)
+        admin.Post(Fields(), "RadTreeFolders", "expand:" & NodePath(admin.Html, granted))
+        Assert.Contains(">" & granted & " sub<", admin.Html)   ' the super user sees it
+    End Sub
+
+    <Fact>
+    Public Sub ClickingAGrantedFolderOfARoleShowsNoSubfolderTheAdministratorIsNotGranted()
+        Dim admin As SiteClient = SiteClient.SignedOn()
+        Dim granted As String = "HT role folder " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim grantedID As Integer = AddFolder(admin, granted, "0")
+        admin.Get("/EditFolders.aspx?Mode=A")
+        AddFolder(admin, granted & " sub", NodePath(admin.Html, granted))
+        Dim delegated As SiteClient = SiteClient.SignedOn(NewUserWithFolder(grantedID, False, True))
+
+        delegated.Get("/EditRole.aspx?Mode=A")
+        delegated.Post(Fields(), "RadTreeFolders", "click:" & NodePath(delegated.Html, granted))
+        Assert.DoesNotContain(">" & granted & " sub<", delegated.Html)
+        admin.Get("/EditRole.aspx?Mode=A")
+        admin.Post(Fields(), "RadTreeFolders", "click:" & NodePath(admin.Html, granted))
+        Assert.Contains(">" & granted & " sub<", admin.Html)   ' the super user sees it
     End Sub
 
 End Class
