@@ -918,9 +918,9 @@ Partial Public Class ReportParameters
                 End If
                 If blnIncludeItemInList Then
                     sbOptionList.Append(" value=""")
-                    sbOptionList.Append(objDataRow.Item("ValueColumn").ToString)
+                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDataRow.Item("ValueColumn").ToString))
                     sbOptionList.Append(""">")
-                    sbOptionList.Append(objDataRow.Item("DescriptionColumn").ToString)
+                    sbOptionList.Append(System.Web.HttpUtility.HtmlEncode(objDataRow.Item("DescriptionColumn").ToString))
                     sbOptionList.Append("</option>" & vbNewLine)
                 End If
             Next

@@ -393,4 +393,21 @@ Public Class HomeTests
         Assert.Contains(">" & granted & " sub<", admin.Html)   ' the super user sees it
     End Sub
 
+    <Fact>
+    Public Sub LookupRowsWithAnAmpersandAreEncodedInTheParameterPrompt()
+        Dim client As SiteClient = OpenHome()
+        Dim database As String = Path.Combine(BasePath, "HomeTestsDepartments" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".sqlite")
+        Using connection As New Odbc.OdbcConnection("Driver=SQLite3;Database=" & database)
+            connection.Open()
+            Call New Odbc.OdbcCommand("CREATE TABLE Departments (Code TEXT, Name TEXT)", connection).ExecuteNonQuery()
+            Call New Odbc.OdbcCommand("INSERT INTO Departments VALUES ('R&D', 'Research & Development')", connection).ExecuteNonQuery()
+        End Using
+        Dim docID As Integer = Document.InsertDocument(New Document(0, Seeded.Value.FolderID, "byregion.rpt", "HT Departments", "Pick list with an ampersand", "Crystal Report", "Tester", "tester@localhost", "", True, "admin", Now))
+        Dim connectionID As Integer = DataConnection.InsertDatabaseConnection("HomeTestsDepartments", "", "", "", "DSN", "ConnectString", "Driver=SQLite3;Database=" & database, False, "", "")
+        DynamicParameter.InsertDynamicParameter(New DynamicParameter(0, docID, connectionID, "Region", "SELECT Code AS ValueColumn, Name AS DescriptionColumn FROM Departments"))
+
+        client.Get("/CRViewerPDF.aspx?DocID=" & docID & "&viewer=csv&paramType=RS")
+        Assert.Contains("<option  value=""R&amp;D"">Research &amp; Development</option>", client.Html)
+    End Sub
+
 End Class
