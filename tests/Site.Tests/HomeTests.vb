@@ -394,6 +394,22 @@ Public Class HomeTests
     End Sub
 
     <Fact>
+    Public Sub DeleteFolderMenuOfAUserWhoIsNoAdministratorLeavesTheFolder()
+        Dim admin As SiteClient = OpenHome()
+        Dim name As String = "HT kept " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim folderID As Integer = AddFolder(admin, name, "0")
+        Dim viewer As SiteClient = SiteClient.SignedOn(NewUserWithFolder(folderID, False))
+        viewer.Get("/Home.aspx")
+        Dim node As String = NodePath(viewer.Html, name)
+        Assert.NotEqual("", node)
+
+        viewer.Post(Fields(), "RadTreeFolders", "menu:" & node & ":Folder:2")   ' Delete Folder
+        RSBase.PurgeCache("")
+        Assert.NotNull(DocumentFolder.GetFolderByFolderID(folderID))
+        Assert.NotEqual("", NodePath(viewer.Html, name))
+    End Sub
+
+    <Fact>
     Public Sub LookupRowsWithAnAmpersandAreEncodedInTheParameterPrompt()
         Dim client As SiteClient = OpenHome()
         Dim database As String = Path.Combine(BasePath, "HomeTestsDepartments" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".sqlite")
