@@ -118,9 +118,7 @@ Public Class CRViewer2
         End If
 
         intUserID = user.UserID
-        If Not user.IsSuperUser AndAlso Not FenreNix.Document.HasPermissionsToRunDocument(reportID, intUserID) _
-        AndAlso Not FenreNix.UserFolderSecurity.IsUserAuthorizedToFolder(FenreNix.Document.GetDocumentByID(reportID).FolderID, intUserID) _
-        AndAlso Not FenreNix.UserDocumentSecurity.IsUserAuthorizedToDocument(reportID, intUserID) Then
+        If Not user.IsSuperUser AndAlso Not DorvenoWeb.CommonWeb.MayRunDocument(intUserID, reportID) Then
             Response.Redirect("ApplicationError.aspx?Error=024&Page=CRViewer2.aspx&Report=" & strReportName, True)
             Return False
         End If

@@ -157,9 +157,7 @@ Partial Class CRViewerPDF
             Else
                 User = CType(Session.Item("RSUser"), FenreNix.User)
             End If
-            If Not User.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(intDocID, User.ID) _
-            AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(ReportBLL.FolderID, User.ID) _
-            AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(intDocID, User.ID) Then
+            If Not User.IsSuperUser AndAlso Not DorvenoWeb.CommonWeb.MayRunDocument(User.ID, intDocID) Then
                 Response.Redirect("ApplicationError.aspx?Error=024&Page=CRViewerPDF.aspx", True)
                 Return True
             End If

@@ -14,9 +14,7 @@ Partial Public Class ExcelViewer
 
         If Request.QueryString("DocID") IsNot Nothing Then
             DocID = CInt(Request.QueryString("DocID").ToString())
-            If Not CurrentUser.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(DocID, CurrentUser.ID) _
-            AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(Document.GetDocumentByID(DocID).FolderID, CurrentUser.ID) _
-            AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(DocID, CurrentUser.ID) Then
+            If Not CurrentUser.IsSuperUser AndAlso Not DorvenoWeb.CommonWeb.MayRunDocument(CurrentUser.ID, DocID) Then
                 Response.Redirect("ApplicationError.aspx?Error=024&Page=ExcelViewer.aspx", True)
                 Return
             End If

@@ -22,9 +22,7 @@ Public Class ReportViewer
         If Not Integer.TryParse(docId, docIdValue) Then
             Return
         End If
-        If Not CurrentUser.IsSuperUser AndAlso Not Document.HasPermissionsToRunDocument(docIdValue, CurrentUser.ID) _
-        AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(Document.GetDocumentByID(docIdValue).FolderID, CurrentUser.ID) _
-        AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(docIdValue, CurrentUser.ID) Then
+        If Not CurrentUser.IsSuperUser AndAlso Not DorvenoWeb.CommonWeb.MayRunDocument(CurrentUser.ID, docIdValue) Then
             Response.Redirect("ApplicationError.aspx?Error=024&Page=ReportViewer.aspx", True)
             Return
         End If

@@ -256,9 +256,7 @@ Public Class CRViewer
                     Return True
                 Else
                     If Not objRSUser.IsSuperUser Then
-                        If Not Document.HasPermissionsToRunDocument(intDocID, objRSUser.ID) _
-                        AndAlso Not UserFolderSecurity.IsUserAuthorizedToFolder(doc.FolderID, objRSUser.ID) _
-                        AndAlso Not UserDocumentSecurity.IsUserAuthorizedToDocument(intDocID, objRSUser.ID) Then
+                        If Not DorvenoWeb.CommonWeb.MayRunDocument(objRSUser.ID, intDocID) Then
                             'if the user does not have permissions to this report then stop 
                             Response.Redirect("ApplicationError.aspx?Error=024&Page=CRViewer.aspx&User=" & strUserName & "&Report=" & strFileName, True)
                             Return True

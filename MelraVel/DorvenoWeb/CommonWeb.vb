@@ -107,6 +107,16 @@ Public Class CommonWeb
     End Function
 
     ''' <summary>
+    ''' Whether the user may open the document: a right to run it, to its folder or to the document
+    ''' itself. Super users are checked by the callers.
+    ''' </summary>
+    Public Shared Function MayRunDocument(ByVal userID As Integer, ByVal docID As Integer) As Boolean
+        Return FenreNix.Document.HasPermissionsToRunDocument(docID, userID) _
+            OrElse FenreNix.UserFolderSecurity.IsUserAuthorizedToFolder(FenreNix.Document.GetDocumentByID(docID).FolderID, userID) _
+            OrElse FenreNix.UserDocumentSecurity.IsUserAuthorizedToDocument(docID, userID)
+    End Function
+
+    ''' <summary>
     ''' Applies the report's configured send-to-file and send-to-e-mail options for docID. Each runs
     ''' in its own Try, so a failed file export doesn't stop the e-mail. fileLocationID &gt; 0 and a
     ''' non-blank extFileName override the configured folder and name. viewerNumber 0 to 5 picks the
