@@ -234,8 +234,10 @@ Public Class EVSATORole
 
         dr = SQLHelper.GetDataReader(sqlSelect)
         If dr.Read() Then
+            dr.Close()
             Return (True)
         Else
+            dr.Close()
             Return (False)
         End If
     End Function
@@ -246,8 +248,10 @@ Public Class EVSATORole
 
         dr = SQLHelper.GetDataReader(sqlSelect)
         If dr.Read() Then
+            dr.Close()
             Return (True)
         Else
+            dr.Close()
             Return (False)
         End If
     End Function
@@ -276,6 +280,7 @@ Public Class EVSATORole
                 Exit While
             End If
         End While
+        dr.Close()
         Return hasPermissions
     End Function
 
@@ -306,6 +311,7 @@ Public Class EVSATORole
                 Exit While
             End If
         End While
+        dr.Close()
         Return hasPermissions
     End Function
 
@@ -334,6 +340,7 @@ Public Class EVSATORole
                 Exit While
             End If
         End While
+        dr.Close()
         Return hasPermissions
     End Function
 End Class
