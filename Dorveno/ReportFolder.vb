@@ -112,6 +112,7 @@ Public Class ReportDBLogIn
                             alternatePassword = dtrOptions("OptionValue").ToString
                         End If
                     End While
+                    dtrOptions.Close()
 
                     If alternateLogin.Trim.Length > 0 Then
                         vTableLogonInfo.ConnectionInfo.UserID = alternateLogin
@@ -967,6 +968,7 @@ Public Class ReportFolder
             ' this folder's own disk delete later fails.
             ReportFolder.DeleteFromDB(childFolderId, False)
         End While
+        cmdChildFolders.Close()
 
         'Only delete the folder if delete is set to true
         If DeletePhysicalFolder = True Then
@@ -1037,6 +1039,7 @@ Public Class ReportFolder
                     Dim rp As Report = New Report()
                     rp.DeleteFromDb(reportId)
                 End While
+                cmdReports.Close()
 
                 'Delete the Folder Reference at last
                 sql = "DELETE FROM Folders WHERE FolderID = " & FolderId
@@ -1084,6 +1087,7 @@ Public Class ReportFolder
 
             ReportFolder.DeleteFromDB(childFolderId, False)
         End While
+        cmdChildFolders.Close()
     End Sub
 
 #End Region
