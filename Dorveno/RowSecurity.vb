@@ -110,7 +110,7 @@ Public Class RowSecurity
             Dim href As New StringBuilder()
 
             ' Example: with RSRowId 12, the pop style flag on and the role flag on, this gives
-            ' EditRowSecurity.aspx?Mode=C&RSRowId=12&Style=1&Folder=<folder>&Role=<role>.
+            ' EditRowSecurity.aspx?Mode=C&RSRowId=12&Style=1&Folder=<folder>&Role=<role>, folder and role URL-encoded.
             href.Append("EditRowSecurity.aspx?Mode=C&RSRowId=")
             href.Append(m_RSRowId)
             href.Append("&Style=")
@@ -123,7 +123,7 @@ Public Class RowSecurity
                 ' if that flag is set.
                 href.Append("1")
                 href.Append("&Folder=")
-                href.Append(m_Folder)
+                href.Append(System.Web.HttpUtility.UrlEncode(m_Folder))
             Else
                 href.Append("0")
             End If
@@ -131,7 +131,7 @@ Public Class RowSecurity
             ' This check is independent of the style flag, so Role can appear with either style.
             If (m_IncludeRoleInEditHref) Then
                 href.Append("&Role=")
-                href.Append(m_Role)
+                href.Append(System.Web.HttpUtility.UrlEncode(m_Role))
             End If
 
             Return href.ToString()

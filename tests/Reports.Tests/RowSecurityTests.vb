@@ -90,6 +90,17 @@ Public Class RowSecurityTests
     End Sub
 
     <Fact>
+    Public Sub EditLinkOfARuleCarriesAFolderAndRoleWithAnAmpersandWhole()
+        Dim rules As New Dorveno.RowSecurityCollection With {.UsePopupStyleHref = True}
+        rules.Add(12, 3, "Sales & Marketing", 7, "R&D #2", "Orders", "Region", "=", "North")
+        rules.RowSecurityArray(0).IncludeRoleInEditHref = True
+
+        Dim query As Collections.Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(rules.RowSecurityArray(0).EditHref.Split("?"c)(1))
+        Assert.Equal("R&D #2", query("Folder"))
+        Assert.Equal("Sales & Marketing", query("Role"))
+    End Sub
+
+    <Fact>
     Public Sub RowSecurityClickOfAFolderEscapesItsFolderAndRoleNames()
         Dim folder As New Dorveno.ReportFolder With {.FolderName = "O'Neil", .Role = "Sales' Team"}
 
