@@ -96,9 +96,9 @@ Public Class SharedDocument
     Public Shared Function DeleteSharedDocumentByDocumentID(ByVal documentID As Integer) As Boolean
         Dim _result As Boolean = DAL.SiteProvider.GeneralData.DeleteSharedDocumentByDocumentID(documentID)
 
-        ' Document 5 gives "sharedDocument_DocumentID5". As above, the purge follows the
-        ' database call.
-        PurgeCacheItems("sharedDocument_DocumentID" & documentID.ToString)
+        ' The document's folders are not known here, so every cached folder list is purged. As
+        ' above, the purge follows the database call.
+        PurgeCacheItems("sharedDocument_FolderID")
 
         Return _result
     End Function

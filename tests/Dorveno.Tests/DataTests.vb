@@ -141,6 +141,18 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub SharedDocumentDeletedByItsIDIsGoneFromTheCachedFolderList()
+        Dim folderID As Integer = DocumentFolder.InsertIntoDB("DTShared", DocumentFolder.GetRootFolderID(), "", User.GetUserByUserName("admin"))
+        Dim docID As Integer = Document.InsertDocument(New Document With {.FolderID = folderID, .FileName = "shared.rpt", .Title = "Shared", .ReportType = "Crystal Report"})
+        SharedDocument.InsertSharedDocument(docID, folderID, "admin", Now)
+        Assert.Single(SharedDocument.GetSharedDocumentsByFolderID(folderID))
+
+        SharedDocument.DeleteSharedDocumentByDocumentID(docID)
+
+        Assert.Empty(SharedDocument.GetSharedDocumentsByFolderID(folderID))
+    End Sub
+
+    <Fact>
     Public Sub DeletedTrustedSystemNoLongerMapsItsCachedUsers()
         Dim admin As User = User.GetUserByUserName("admin")
         TrustedSystems.InsertTrustedSystem("DT Partner", "http://localhost/back")
