@@ -744,7 +744,8 @@ Public Class Common
     ' when it exists. It then sends either one message per recipient or one message to all.
     Using message As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage
 
-      If MyJob.MailFrom IsNot Nothing Then
+      ' A missing or blank MailFrom leaves From for SmtpClient to take from the mail settings.
+      If MyJob.MailFrom IsNot Nothing AndAlso MyJob.MailFrom.Trim.Length > 0 Then
         message.From = New System.Net.Mail.MailAddress(MyJob.MailFrom)
       End If
 

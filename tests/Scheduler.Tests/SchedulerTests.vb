@@ -26,6 +26,17 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub JobWithABlankMailFromIsMailedFromTheConfiguredSender()
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerNoFrom", OrdersReport), "No sender job", "nofrom.reader@example.com")
+        job.MailFrom = ""
+        ScheduleJob.InsertScheduleJob(job)
+
+        RunPass()
+
+        Assert.Contains("scheduler@localhost", MailsTo("nofrom.reader@example.com").Single())
+    End Sub
+
+    <Fact>
     Public Sub MissedJobIsQueuedAndRun()
         Dim job As ScheduleJob = NewJob(AddReport("SchedulerMissed", OrdersReport), "Missed job", "")
         job.NextRunDate = ThisMinute().AddMinutes(-3)
