@@ -1078,6 +1078,8 @@ Public Class Common
               Dim sValue As String = ""
               Dim dr As IDataReader
               dr = Global.FenreNix.GeneralSQL.GetDataReader("SELECT Users.Email FROM Users INNER JOIN UserRoles ON Users.UserID = UserRoles.UserID WHERE UserRoles.RoleID = " & MyJob.RoleID)
+              ' When mailing the whole role, no unsubscribe text is appended, because one message
+              ' body goes to every address.
 
               Do While dr.Read()
 
@@ -1094,15 +1096,6 @@ Public Class Common
                     Dim aLog As New RSLog
                     aLog.WriteEntry("Email Report 5", "EmailTo", sValue.Trim)
                     aLog.Close()
-                  End If
-
-                  If unsubval.Trim.Length > 0 Then
-                    Dim tBody As String = ""
-                    Dim eBodytemp As String = eBody
-                    'If there is a Unsubscribe, add it in here and create a temp e-mail msg body
-                    tBody = unsubval.Replace("<EmailAddress>", sValue.Trim)
-                    eBodytemp = eBodytemp & "<br /><br />" & tBody
-                    message.Body = eBodytemp
                   End If
 
                   If sendTOs.Trim.Length > 0 Then

@@ -157,6 +157,30 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub RoleMailedAsOneGroupCarriesNoMembersUnsubscribeAddress()
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Group readers", "", False, False, False, True, 0)
+        For Each login As String In {"GroupA", "GroupB"}
+            User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower & ".reader@example.com", .Password = "x", .Active = True})
+            UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
+        Next
+        Dim job As ScheduleJob = NewJob(AddReport("SchedulerGroupMail", OrdersReport), "Group mail", "")
+        job.RoleID = roleID
+        job.UseRoleForEmail = True
+        job.IsEmailReport = True
+        Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
+        ScheduleOption.InsertScheduleOption(jobID, "EmailOneAtATime", "no")
+        ScheduleOption.InsertScheduleOption(jobID, "UnsubscribeFlag", "true")
+        ScheduleOption.InsertScheduleOption(jobID, "UnsubscribeText", "Unsubscribe <EmailAddress>")
+
+        RunPass()
+
+        Dim mail As String = MailsTo("groupa.reader@example.com").Single()
+        Assert.Contains("groupb.reader@example.com", mail)
+        Dim body As String = mail.Split({"base64" & vbCrLf & vbCrLf}, StringSplitOptions.None)(1).Split({vbCrLf & vbCrLf}, StringSplitOptions.None)(0)
+        Assert.Equal("Attached.", Text.Encoding.UTF8.GetString(Convert.FromBase64String(body.Replace(vbCrLf, ""))).TrimStart(ChrW(&HFEFF)))
+    End Sub
+
+    <Fact>
     Public Sub EachUserWithAnApostropheInTheLoginGetsOnlyTheirRows()
         Dim reportID As Integer = AddReport("SchedulerRowSecurityQuote", OrdersReport.Replace("South", "O'Neil"))
         Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions quote", "", False, False, False, True, 0)
