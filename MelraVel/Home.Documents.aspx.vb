@@ -104,7 +104,7 @@ Partial Public Class Home
 
         ElseIf e.CommandName = "DeleteFav" Then
             'Delete the Favorite
-            FenreNix.DocumentFavorite.DeleteDocumentFavoriteByDocumentID(CInt(e.CommandArgument))
+            FenreNix.DocumentFavorite.DeleteDocumentFavoriteByID(CInt(e.CommandArgument))
             Dim lstDocFavorites As List(Of BLL.DocumentFavorite) = BLL.DocumentFavorite.GetDocumentFavoriteByUserID(_UserID)
             repeaterFavorites.DataSource = lstDocFavorites
             repeaterFavorites.DataBind()
@@ -119,7 +119,7 @@ Partial Public Class Home
 
         ElseIf e.CommandName = "DeleteFav" Then
             'Delete the Favorite
-            FenreNix.DocumentFavorite.DeleteDocumentFavoriteByDocumentID(CInt(e.CommandArgument))
+            FenreNix.DocumentFavorite.DeleteDocumentFavoriteByID(CInt(e.CommandArgument))
             Dim lstDocFavorites As List(Of BLL.DocumentFavorite) = BLL.DocumentFavorite.GetDocumentFavoriteByUserID(_UserID)
             repeaterFavoritesHome.DataSource = lstDocFavorites
             repeaterFavoritesHome.DataBind()

@@ -62,7 +62,7 @@
         <ItemTemplate><div class="favorite" style='<%# SetRowVisibility(Eval("DocumentActive").ToString()) %>'>
           <asp:ImageButton ID="imgbtnRunFav" runat="server" CommandName="RunFavImage" CommandArgument='<%# Eval("DocumentID") %>' AlternateText="Run" />
           <asp:LinkButton ID="lnkbtnRunFav" runat="server" CommandName="RunFavLink" CommandArgument='<%# Eval("DocumentID") %>' Text='<%# HttpUtility.HtmlEncode(Eval("DocumentTitle")) %>' />
-          <asp:LinkButton ID="lnkbtnDeleteFav" runat="server" CommandName="DeleteFav" CommandArgument='<%# Eval("DocumentID") %>' Text="Remove Favorite" />
+          <asp:LinkButton ID="lnkbtnDeleteFav" runat="server" CommandName="DeleteFav" CommandArgument='<%# Eval("ID") %>' Text="Remove Favorite" />
         </div></ItemTemplate>
       </asp:Repeater>
     </dx:ASPxRoundPanel>
@@ -140,7 +140,7 @@
       <ItemTemplate><div class="favorite" style='<%# SetRowVisibility(Eval("DocumentActive").ToString()) %>'>
         <asp:ImageButton ID="imgbtnRunFav" runat="server" CommandName="RunFavImage" CommandArgument='<%# Eval("DocumentID") %>' AlternateText="Run" />
         <asp:LinkButton ID="lnkbtnRunFav" runat="server" CommandName="RunFavLink" CommandArgument='<%# Eval("DocumentID") %>' Text='<%# HttpUtility.HtmlEncode(Eval("DocumentTitle")) %>' />
-        <asp:LinkButton ID="lnkbtnDeleteFav" runat="server" CommandName="DeleteFav" CommandArgument='<%# Eval("DocumentID") %>' Text="Remove Favorite" />
+        <asp:LinkButton ID="lnkbtnDeleteFav" runat="server" CommandName="DeleteFav" CommandArgument='<%# Eval("ID") %>' Text="Remove Favorite" />
       </div></ItemTemplate>
     </asp:Repeater>
   </div></div>

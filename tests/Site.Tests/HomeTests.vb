@@ -153,6 +153,8 @@ Public Class HomeTests
     <Fact>
     Public Sub DocumentShowsItsDetailsAndIsAddedToAndRemovedFromTheFavourites()
         Dim client As SiteClient = OpenHome()
+        Dim otherID As Integer = User.GetUserByUserName(NewUserWithFolder(Seeded.Value.FolderID, False)).ID
+        DocumentFavorite.InsertDocumentFavorite(Doc("HT Orders"), otherID)   ' another user's favorite of the same document
         client.Post(Fields(), "RadTreeFolders", "click:" & NodePath(client.Html, "HomeTests"))
         client.Post(Fields(), "RadTreeFolders", "click:" & NodePath(client.Html, "HT Orders"))
         Assert.Contains("<b>Description:</b> Orders of every region", client.Html)
@@ -163,6 +165,7 @@ Public Class HomeTests
         Assert.True(favourite.Success)
         client.Post(Fields(), favourite.Groups(1).Value & "$lnkbtnDeleteFav")
         Assert.DoesNotContain("lnkbtnRunFav&#39;,&#39;&#39;)"">HT Orders<", client.Html)
+        Assert.Contains(Doc("HT Orders"), DocumentFavorite.GetDocumentFavoriteByUserID(otherID).Select(Function(f) f.DocumentID))
     End Sub
 
     <Fact>
