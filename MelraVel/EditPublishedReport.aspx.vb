@@ -373,7 +373,11 @@ Public Class EditPublishedReport
                 End If
 
                 txtDBLogin.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBLogin")
-                txtDBPassword.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword")
+                If Dorveno.RSCommon.IsEncryptPasswordsOn() Then
+                    txtDBPassword.Text = Dorveno.Common.Crypto.DecryptData(FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword"))
+                Else
+                    txtDBPassword.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword")
+                End If
 
             Case "Hyperlink"
                 rowCurrentFolder.Visible = False

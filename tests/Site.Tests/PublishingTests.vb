@@ -81,6 +81,47 @@ Public Class PublishingTests
         Assert.Equal(sql, saved.LookupSQL)
     End Sub
 
+    ''' <summary>The text boxes of the current page with the values they show, as a browser posts them back.</summary>
+    Private Shared Function TextBoxes(ByVal html As String) As Dictionary(Of String, String)
+        Dim fields As New Dictionary(Of String, String)
+        For Each tag As Match In Regex.Matches(html, "<input [^>]*type=""text""[^>]*>")
+            fields(Regex.Match(tag.Value, "name=""([^""]*)""").Groups(1).Value) = WebUtility.HtmlDecode(Regex.Match(tag.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        Return fields
+    End Function
+
+    <Fact>
+    Public Sub AlternatePasswordIsShownDecryptedAndSavedAgainAsItWasWhenPasswordsAreEncrypted()
+        Dim client As SiteClient = SiteClient.SignedOn()
+        Dim folder As String = NewName("Sales")
+        Publish(client, AddFolder(client, folder), folder, "Orders")
+        Dim docID As Integer = CInt(Regex.Match(client.Url, "nodeValue=D(\d+)").Groups(1).Value)
+        Dim config As String = Path.Combine(BasePath, "Data", "Dorveno.config")
+        Dim before As String = File.ReadAllText(config)
+        Try
+            Dorveno.RSCommon.UpdateDorvenoConfig("EncryptPasswords", "1")
+            For Each password As String In {"s3cret", Nothing}   ' set on one edit, then kept as shown on the next
+                client.Get("/EditPublishedReport.aspx?Mode=C&ReportId=" & docID)
+                Dim fields As Dictionary(Of String, String) = TextBoxes(client.Html)
+                If password IsNot Nothing Then
+                    fields("txtDBLogin") = "reader"
+                    fields("txtDBPassword") = password
+                Else
+                    Assert.Equal("s3cret", fields("txtDBPassword"))
+                End If
+                fields("DefaultViewer") = "optViewerCR"
+                fields("chkActive") = "on"
+                fields("RadTreeFolders$chk") = NodePath(client.Html, folder)
+                fields("btnSave") = "Save"
+                client.Post(fields)
+                RSBase.PurgeCache("")
+                Assert.Equal("s3cret", Dorveno.Common.Crypto.DecryptData(DocumentOption.GetOptionValueByReportIDAndDescription(docID, "AlternateDBPassword")))
+            Next
+        Finally
+            File.WriteAllText(config, before)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub EmptyTitleIsRefused()
         Dim client As SiteClient = SiteClient.SignedOn()
