@@ -376,7 +376,7 @@ Partial Public Class ReportParameters
                                                     Dim strOptionText As String = ""
                                                     Dim strOptionValue As String = ""
                                                     For Each objParam As ScheduleParameter In RSParameterCollection
-                                                        If objParam.ParameterValue = objParameter.Name Then
+                                                        If objParam.ParameterName = objParameter.Name Then
                                                             If intIteration Mod 2 = 0 Then
                                                                 strOptionText = "[" & objParam.ParameterValue & " .. "
                                                                 strOptionValue = objParam.ParameterValue & "~"

@@ -16,12 +16,12 @@ Public Class SchedulingTests
             Return CInt(Regex.Match(client.Url, "nodeValue=F(\d+)").Groups(1).Value)
         End Function)
 
-    ''' <summary>A stand-in .rpt (stubs/CrystalDecisions/RptLoader.cs) with one date parameter, published as a Document in that folder.</summary>
-    Private Shared Function AddReport(fileName As String) As Integer
+    ''' <summary>A stand-in .rpt (stubs/CrystalDecisions/RptLoader.cs) with one parameter (a date one unless given), published as a Document in that folder.</summary>
+    Private Shared Function AddReport(fileName As String, Optional parameter As String = "<parameter name=""FromDate"" type=""date""/>") As Integer
         Dim reportID As Integer = Document.InsertDocument(New Document With {
             .FolderID = FolderID.Value, .FileName = fileName, .Title = fileName, .ReportType = "Crystal Report", .Active = True})
         IO.File.WriteAllText(Document.GetDocumentByID(reportID).FilePath.Replace("\", "/"),
-            "<report title=""Orders""><parameter name=""FromDate"" type=""date""/><table name=""Orders""><field name=""Region""/></table>" &
+            "<report title=""Orders"">" & parameter & "<table name=""Orders""><field name=""Region""/></table>" &
             "<rows><row Orders.Region=""North""/></rows></report>")
         Return reportID
     End Function
@@ -173,6 +173,25 @@ Public Class SchedulingTests
         Dim parameters As List(Of ScheduleParameter) = ScheduleParameter.GetScheduleParameterByJobID(job.ID)
         Assert.True(parameters.Single(Function(p) p.ParameterValue = "[CurrentDate]").DateToken)
         Assert.False(parameters.Single(Function(p) p.ParameterValue = "2030-12-31").DateToken)
+    End Sub
+
+    ''' <summary>A job of a report with the given Region parameter and these saved rows for it (value, include flag), opened for editing.</summary>
+    Private Shared Function EditedJobWithRegion(fileName As String, parameter As String, ParamArray rows As Object()) As String
+        Dim jobID As Integer = AddJob(AddReport(fileName, parameter), fileName & " job")
+        For i As Integer = 0 To rows.Length - 1 Step 2
+            ScheduleParameter.InsertScheduleParameter(jobID, "Region", CStr(rows(i)), CBool(rows(i + 1)), False)
+        Next
+        Dim client As SiteClient = SiteClient.SignedOn()
+        client.Get("/EditSchedule.aspx?Mode=C&JobID=" & jobID)
+        Return client.Html
+    End Function
+
+    <Fact>
+    Public Sub MultiValuedRangeListShowsTheSavedRange()
+        Dim html As String = EditedJobWithRegion("SavedRange.rpt", "<parameter name=""Region"" kind=""range"" multiple=""true"" editable=""false""/>",
+                                                 "East", True, "West", True)
+        Dim list As String = Regex.Match(html, "<select[^>]*name='lstRangeValuesP0'>.*?</select>", RegexOptions.Singleline).Value
+        Assert.Contains("<option value=""East~West"">[East .. West]", list)
     End Sub
 
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
