@@ -387,7 +387,7 @@ Partial Public Class ReportParameters
                                                                 sbHTML.Append(System.Web.HttpUtility.HtmlEncode(strOptionText))
                                                                 sbHTML.Append(vbTab & vbTab & "</option>" & vbNewLine)
                                                             End If
-                                                            intIteration = 1
+                                                            intIteration += 1
                                                         End If
                                                     Next
                                                 End If

@@ -194,6 +194,16 @@ Public Class SchedulingTests
         Assert.Contains("<option value=""East~West"">[East .. West]", list)
     End Sub
 
+    <Fact>
+    Public Sub MultiValuedRangeListShowsEachSavedRangePair()
+        Dim html As String = EditedJobWithRegion("SavedRanges.rpt", "<parameter name=""Region"" kind=""range"" multiple=""true"" editable=""false""/>",
+                                                 "East", True, "West", True, "North", True, "South", True)
+        Dim list As String = Regex.Match(html, "<select[^>]*name='lstRangeValuesP0'>.*?</select>", RegexOptions.Singleline).Value
+        Assert.Contains("<option value=""East~West"">[East .. West]", list)
+        Assert.Contains("<option value=""North~South"">[North .. South]", list)
+        Assert.Equal(2, Regex.Matches(list, "<option ").Count)
+    End Sub
+
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
     Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
         Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
