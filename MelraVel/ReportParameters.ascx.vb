@@ -853,12 +853,16 @@ Partial Public Class ReportParameters
         End If
         Dim objScheduleParameter As ScheduleParameter = Nothing
         Dim blnFound As Boolean = False
+        Dim intIteration As Integer = 1
         If ParameterDataSource = ParameterValueSource.ScheduledJob Then
             For Each objScheduleParameter In RSParameterCollection
                 If objScheduleParameter.ParameterName = Parameter.Name Then
-
-                    blnFound = True
-                    Exit For
+                    ' A range is saved as two rows of its name, start then end: the end takes the 2nd.
+                    If ValueType <> ValueType.EndRange OrElse intIteration = 2 Then
+                        blnFound = True
+                        Exit For
+                    End If
+                    intIteration += 1
                 End If
             Next
         Else
@@ -976,7 +980,7 @@ Partial Public Class ReportParameters
                                 sbOptionList.Append(vbTab & vbTab & vbTab & vbTab & "<option ")
                                 If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                     Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                    If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                    If objParameterValueRange.EndValue.ToString = objScheduleParameter.ParameterValue Then
                                         strDefaultValue = objScheduleParameter.ParameterValue
                                         sbOptionList.Append("selected")
                                     End If

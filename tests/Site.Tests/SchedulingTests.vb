@@ -204,6 +204,15 @@ Public Class SchedulingTests
         Assert.Equal(2, Regex.Matches(list, "<option ").Count)
     End Sub
 
+    <Fact>
+    Public Sub RangeEndListPreselectsTheSavedEndValue()
+        Dim html As String = EditedJobWithRegion("RangeEnd.rpt", "<parameter name=""Region"" kind=""range"" editable=""false""><default start=""A"" end=""M""/><default start=""N"" end=""Z""/></parameter>",
+                                                 "A", True, "Z", True)
+        Dim list As String = Regex.Match(html, "<select[^>]*name=""P0B"" >.*?</select>", RegexOptions.Singleline).Value
+        Assert.Contains("<option selected value=""Z"">", list)
+        Assert.DoesNotContain("selected value=""M""", list)
+    End Sub
+
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
     Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
         Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
