@@ -1168,7 +1168,7 @@ Partial Public Class ReportParameters
                                 For Each objParameterValueBase In Parameter.DefaultValues
                                     If TypeOf (objParameterValueBase) Is ParameterRangeValue Then
                                         Dim objParameterValueRange As ParameterRangeValue = CType(objParameterValueBase, ParameterRangeValue)
-                                        If objParameterValueRange.StartValue.ToString = objScheduleParameter.ParameterValue Then
+                                        If objParameterValueRange.EndValue.ToString = objScheduleParameter.ParameterValue Then
                                             strDefaultValue = objScheduleParameter.ParameterValue
                                             sbOptionList.Append("selected")
                                         End If

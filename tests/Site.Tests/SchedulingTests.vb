@@ -213,6 +213,15 @@ Public Class SchedulingTests
         Assert.DoesNotContain("selected value=""M""", list)
     End Sub
 
+    <Fact>
+    Public Sub MultiValuedRangeEndListMarksTheSavedEndValueSelected()
+        ' A custom start (5) with the default's end (10): the end list is to mark the end selected.
+        Dim html As String = EditedJobWithRegion("MultiRangeEnd.rpt", "<parameter name=""Region"" type=""number"" kind=""range"" multiple=""true""><default start=""1"" end=""10""/></parameter>",
+                                                 "5", True, "10", True)
+        Dim list As String = Regex.Match(html, "<select runat=""server"" id=""P0B"".*?</td>", RegexOptions.Singleline).Value
+        Assert.Contains("<option selected value=""10"">", list)
+    End Sub
+
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
     Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
         Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
