@@ -1251,15 +1251,15 @@ Partial Public Class ReportParameters
                 If ParameterDataSource = ParameterValueSource.ScheduledJob Then
                     If objScheduleParameter IsNot Nothing Then
                         If ValueType = ValueType.BeginRange Then
-                            If CInt(objScheduleParameter.ParameterValue) Then
+                            If objScheduleParameter.IncludeValue Then
                                 sbOptionList.Append(" checked ")
                             End If
                         ElseIf ValueType = ValueType.EndRange Then
-                            If CInt(objScheduleParameter.ParameterValue) Then
+                            If objScheduleParameter.IncludeValue Then
                                 sbOptionList.Append(" checked ")
                             End If
                         Else
-                            If CInt(objScheduleParameter.ParameterValue) Then
+                            If objScheduleParameter.IncludeValue Then
                                 sbOptionList.Append(" checked ")
                             End If
                         End If

@@ -222,6 +222,15 @@ Public Class SchedulingTests
         Assert.Contains("<option selected value=""10"">", list)
     End Sub
 
+    <Fact>
+    Public Sub RangeListIncludeBoxesFollowTheSavedIncludeFlags()
+        Dim html As String = EditedJobWithRegion("RangeInclude.rpt", "<parameter name=""Region"" kind=""range""><default start=""A"" end=""M""/></parameter>",
+                                                 "North", True, "South", False)
+        Assert.Contains(" checked ", Regex.Match(html, "<input[^>]*name=""CHK0A""[^>]*>").Value)
+        Assert.Matches("<input[^>]*name=""CHK0B""[^>]*>", html)
+        Assert.DoesNotContain("checked", Regex.Match(html, "<input[^>]*name=""CHK0B""[^>]*>").Value)
+    End Sub
+
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
     Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
         Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
