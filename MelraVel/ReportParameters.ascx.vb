@@ -697,15 +697,17 @@ Partial Public Class ReportParameters
         strTextBox &= vbTab & vbTab & vbTab & "<input type='text' class='ParameterInputElement' id='" & Name & "' name='" & Name & "' value='"
         If ParameterDataSource = ParameterValueSource.ScheduledJob Then
             If Parameter.EnableAllowMultipleValue = False Then
+                Dim intIteration As Integer = 1
                 For Each objParam As ScheduleParameter In RSParameterCollection
                     If objParam.ParameterName = Parameter.Name Then
-                        If ValueType = ValueType.BeginRange AndAlso objParam.ParameterValue <> "SPNull" Then
+                        If ValueType = ValueType.BeginRange AndAlso objParam.ParameterValue <> "SPNull" AndAlso intIteration = 1 Then
                             strTextBox &= System.Web.HttpUtility.HtmlEncode(objParam.ParameterValue)
-                        ElseIf ValueType = ValueType.EndRange AndAlso objParam.ParameterValue <> "SPNull" Then
+                        ElseIf ValueType = ValueType.EndRange AndAlso objParam.ParameterValue <> "SPNull" AndAlso intIteration = 2 Then
                             strTextBox &= System.Web.HttpUtility.HtmlEncode(objParam.ParameterValue)
-                        ElseIf objParam.ParameterValue <> "SPNull" Then
+                        ElseIf ValueType = ValueType.Discrete AndAlso objParam.ParameterValue <> "SPNull" Then
                             strTextBox &= System.Web.HttpUtility.HtmlEncode(objParam.ParameterValue)
                         End If
+                        intIteration += 1
                     End If
                 Next
             End If
@@ -744,22 +746,23 @@ Partial Public Class ReportParameters
 
         'Display the include checkbox if needed for this parameter.
         If ParameterDataSource = ParameterValueSource.ScheduledJob Then
+            Dim intIteration As Integer = 1
             For Each objParam As ScheduleParameter In RSParameterCollection
                 If objParam.ParameterName = Parameter.Name Then
-                    Select Case ValueType
-                        Case ValueType.BeginRange
-                            Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
-                            strTextBox &= "<br />"
-                            strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
-                            If objParam.IncludeValue Then strTextBox &= "checked "
-                            strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
-                        Case ValueType.EndRange
-                            Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
-                            strTextBox &= "<br />"
-                            strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
-                            If objParam.IncludeValue Then strTextBox &= "checked "
-                            strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
-                    End Select
+                    If ValueType = ValueType.BeginRange AndAlso intIteration = 1 Then
+                        Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
+                        strTextBox &= "<br />"
+                        strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
+                        If objParam.IncludeValue Then strTextBox &= "checked "
+                        strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
+                    ElseIf ValueType = ValueType.EndRange AndAlso intIteration = 2 Then
+                        Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
+                        strTextBox &= "<br />"
+                        strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
+                        If objParam.IncludeValue Then strTextBox &= "checked "
+                        strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
+                    End If
+                    intIteration += 1
                 End If
             Next
         Else

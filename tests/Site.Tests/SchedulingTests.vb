@@ -231,6 +231,24 @@ Public Class SchedulingTests
         Assert.DoesNotContain("checked", Regex.Match(html, "<input[^>]*name=""CHK0B""[^>]*>").Value)
     End Sub
 
+    <Fact>
+    Public Sub RangeTextBoxesShowTheSavedStartAndEndApart()
+        Dim html As String = EditedJobWithRegion("RangeBoxes.rpt", "<parameter name=""Region"" kind=""both""/>", "North", True, "South", False)
+        Assert.Contains("id='P0A' name='P0A' value='North'", html)
+        Assert.Contains("id='P0B' name='P0B' value='South'", html)
+    End Sub
+
+    <Fact>
+    Public Sub RangeTextBoxesCarryOneIncludeBoxEach()
+        Dim html As String = EditedJobWithRegion("RangeBoxInclude.rpt", "<parameter name=""Region"" kind=""both""/>", "North", True, "South", False)
+        Dim startBoxes As MatchCollection = Regex.Matches(html, "<input[^>]*name='CHK0A'[^>]*>")
+        Dim endBoxes As MatchCollection = Regex.Matches(html, "<input[^>]*name='CHK0B'[^>]*>")
+        Assert.Equal(1, startBoxes.Count)
+        Assert.Contains("checked", startBoxes(0).Value)
+        Assert.Equal(1, endBoxes.Count)
+        Assert.DoesNotContain("checked", endBoxes(0).Value)
+    End Sub
+
     ''' <summary>A new role with one member who has a mail address; returns the role ID and the address.</summary>
     Private Shared Function AddRoleWithMember(ByVal prefix As String, ByRef email As String) As Integer
         Dim name As String = prefix & Guid.NewGuid.ToString("N").Substring(0, 8)
