@@ -216,7 +216,15 @@ Partial Public Class EditRole
 
             Dim appUserID As Integer = 0
             Dim appUserName As String = "Unknown"
-            UserRoles.DeleteUserRoleByRoleID(_roleID)
+            If _isSuperUser Then
+                UserRoles.DeleteUserRoleByRoleID(_roleID)
+            Else
+                ' Only members among the users this administrator sees (LoadUsers) are chosen again below; the others stay.
+                Dim shownUsers As List(Of FenreNix.User) = FenreNix.User.GetAllUsers(_userID)
+                For Each userRole As UserRoles In UserRoles.GetUserRolesByRoleID(_roleID)
+                    If userRole.UserID = 0 OrElse shownUsers.Exists(Function(u) u.ID = userRole.UserID) Then UserRoles.DeleteUserRoleByID(userRole.ID)
+                Next
+            End If
             appUserName = _userLogin
 
             For Each lstItem As ListEditItem In Me.lbChoosen.Items

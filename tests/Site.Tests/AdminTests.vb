@@ -412,6 +412,24 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub RoleSavedByAnAdministratorWhoIsNoSuperUserKeepsTheMembersTheyDoNotSee()
+        Dim adminRole As Integer = SecurityRole.InsertSecurityRole(NewName("admins"), "", False, True, False, False, 0)
+        Dim assignedRole As Integer = SecurityRole.InsertSecurityRole(NewName("role"), "", False, False, True, False, 0)
+        UserRoles.InsertUserRole(adminRole, 0, assignedRole, 0, "admin")
+        Dim shown As Integer = User.GetUserByUserName(NewUserInRole(assignedRole)).ID
+        UserRoles.InsertUserRole(adminRole, 0, 0, shown, "admin")   ' assigned to the admin role: its administrators see this user
+        Dim unseen As Integer = User.GetUserByUserName(NewUserInRole(assignedRole)).ID
+        Dim client As SiteClient = SiteClient.SignedOn(NewUserInRole(adminRole))
+
+        client.Get("/EditRole.aspx?Role=" & assignedRole)
+        Submit(client, New Dictionary(Of String, String) From {{"ASPxbtnSave", "Save"}})
+
+        Assert.EndsWith("/Roles.aspx", client.Url)
+        RSBase.PurgeCache("")
+        Assert.Equal({shown, unseen}, UserRoles.GetUserRolesByRoleID(assignedRole).Select(Function(r) r.UserID).OrderBy(Function(id) id))
+    End Sub
+
+    <Fact>
     Public Sub PickListTestOfANewDynamicParameterReadsTheChosenConnection()
         Dim client As SiteClient = SiteClient.SignedOn()
         Dim dsn As String = NewName("Regions")
