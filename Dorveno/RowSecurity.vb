@@ -123,7 +123,7 @@ Public Class RowSecurity
                 ' if that flag is set.
                 href.Append("1")
                 href.Append("&Folder=")
-                href.Append(System.Web.HttpUtility.UrlEncode(m_Folder))
+                href.Append(Uri.EscapeDataString(m_Folder))
             Else
                 href.Append("0")
             End If
@@ -131,7 +131,7 @@ Public Class RowSecurity
             ' This check is independent of the style flag, so Role can appear with either style.
             If (m_IncludeRoleInEditHref) Then
                 href.Append("&Role=")
-                href.Append(System.Web.HttpUtility.UrlEncode(m_Role))
+                href.Append(Uri.EscapeDataString(m_Role))
             End If
 
             Return href.ToString()

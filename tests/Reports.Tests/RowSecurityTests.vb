@@ -95,9 +95,7 @@ Public Class RowSecurityTests
         rules.Add(12, 3, "Sales & Marketing", 7, "R&D #2", "Orders", "Region", "=", "North")
         rules.RowSecurityArray(0).IncludeRoleInEditHref = True
 
-        Dim query As Collections.Specialized.NameValueCollection = Web.HttpUtility.ParseQueryString(rules.RowSecurityArray(0).EditHref.Split("?"c)(1))
-        Assert.Equal("R&D #2", query("Folder"))
-        Assert.Equal("Sales & Marketing", query("Role"))
+        Assert.EndsWith("&Folder=R%26D%20%232&Role=Sales%20%26%20Marketing", rules.RowSecurityArray(0).EditHref)
     End Sub
 
     <Fact>
