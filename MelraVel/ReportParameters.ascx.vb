@@ -746,23 +746,25 @@ Partial Public Class ReportParameters
 
         'Display the include checkbox if needed for this parameter.
         If ParameterDataSource = ParameterValueSource.ScheduledJob Then
-            Dim intIteration As Integer = 1
+            Dim intIteration As Integer = 0
             For Each objParam As ScheduleParameter In RSParameterCollection
-                If objParam.ParameterName = Parameter.Name Then
-                    If ValueType = ValueType.BeginRange AndAlso intIteration = 1 Then
-                        Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
-                        strTextBox &= "<br />"
-                        strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
-                        If objParam.IncludeValue Then strTextBox &= "checked "
-                        strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
-                    ElseIf ValueType = ValueType.EndRange AndAlso intIteration = 2 Then
-                        Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
-                        strTextBox &= "<br />"
-                        strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
-                        If objParam.IncludeValue Then strTextBox &= "checked "
-                        strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
-                    End If
-                    intIteration += 1
+                If objParam.ParameterName = Parameter.Name Then intIteration += 1
+                ' A range is saved as two rows of its name, start then end: the end takes the 2nd.
+                If objParam.ParameterName = Parameter.Name AndAlso intIteration = If(ValueType = ValueType.EndRange, 2, 1) Then
+                    Select Case ValueType
+                        Case ValueType.BeginRange
+                            Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
+                            strTextBox &= "<br />"
+                            strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
+                            If objParam.IncludeValue Then strTextBox &= "checked "
+                            strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
+                        Case ValueType.EndRange
+                            Dim strBoxName As String = "CHK" & Name.Remove(0, 1)
+                            strTextBox &= "<br />"
+                            strTextBox &= "<input type='checkbox' class='ParameterInputElement' value='ON' "
+                            If objParam.IncludeValue Then strTextBox &= "checked "
+                            strTextBox &= "name='" & strBoxName & "' />Include this value" & vbNewLine
+                    End Select
                 End If
             Next
         Else
