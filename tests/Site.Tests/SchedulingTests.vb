@@ -187,14 +187,6 @@ Public Class SchedulingTests
     End Function
 
     <Fact>
-    Public Sub MultiValuedRangeListShowsTheSavedRange()
-        Dim html As String = EditedJobWithRegion("SavedRange.rpt", "<parameter name=""Region"" kind=""range"" multiple=""true"" editable=""false""/>",
-                                                 "East", True, "West", True)
-        Dim list As String = Regex.Match(html, "<select[^>]*name='lstRangeValuesP0'>.*?</select>", RegexOptions.Singleline).Value
-        Assert.Contains("<option value=""East~West"">[East .. West]", list)
-    End Sub
-
-    <Fact>
     Public Sub MultiValuedRangeListShowsEachSavedRangePair()
         Dim html As String = EditedJobWithRegion("SavedRanges.rpt", "<parameter name=""Region"" kind=""range"" multiple=""true"" editable=""false""/>",
                                                  "East", True, "West", True, "North", True, "South", True)
@@ -232,15 +224,10 @@ Public Class SchedulingTests
     End Sub
 
     <Fact>
-    Public Sub RangeTextBoxesShowTheSavedStartAndEndApart()
+    Public Sub RangeTextBoxesShowTheSavedStartAndEndApartWithOneIncludeBoxEach()
         Dim html As String = EditedJobWithRegion("RangeBoxes.rpt", "<parameter name=""Region"" kind=""both""/>", "North", True, "South", False)
         Assert.Contains("id='P0A' name='P0A' value='North'", html)
         Assert.Contains("id='P0B' name='P0B' value='South'", html)
-    End Sub
-
-    <Fact>
-    Public Sub RangeTextBoxesCarryOneIncludeBoxEach()
-        Dim html As String = EditedJobWithRegion("RangeBoxInclude.rpt", "<parameter name=""Region"" kind=""both""/>", "North", True, "South", False)
         Dim startBoxes As MatchCollection = Regex.Matches(html, "<input[^>]*name='CHK0A'[^>]*>")
         Dim endBoxes As MatchCollection = Regex.Matches(html, "<input[^>]*name='CHK0B'[^>]*>")
         Assert.Equal(1, startBoxes.Count)
