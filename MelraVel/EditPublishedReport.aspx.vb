@@ -373,11 +373,8 @@ Public Class EditPublishedReport
                 End If
 
                 txtDBLogin.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBLogin")
-                If Dorveno.RSCommon.IsEncryptPasswordsOn() Then
-                    txtDBPassword.Text = Dorveno.Common.Crypto.DecryptData(FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword"))
-                Else
-                    txtDBPassword.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword")
-                End If
+                txtDBPassword.Text = FenreNix.DocumentOption.GetOptionValueByReportIDAndDescription(myReport.ID, "AlternateDBPassword")
+                If Dorveno.RSCommon.IsEncryptPasswordsOn() Then txtDBPassword.Text = Dorveno.Common.Crypto.DecryptData(txtDBPassword.Text)
 
             Case "Hyperlink"
                 rowCurrentFolder.Visible = False
