@@ -125,11 +125,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub EachUserInRoleGetsOnlyTheRowsTheirRowSecurityAllows()
         Dim reportID As Integer = AddReport("SchedulerRowSecurity", OrdersReport)
-        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions", "", False, False, False, True, 0)
-        For Each login As String In {"North", "South"}
-            User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower & ".user@example.com", .Password = "x", .Active = True})
-            UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
-        Next
+        Dim roleID As Integer = AddRoleWithUsers("Regions", "North", "South")
         RowSecurity.InsertRowSecurity(New RowSecurity With {.RoleID = roleID, .FolderID = Document.GetDocumentByID(reportID).FolderID, .Table = "Orders", .Column = "Region", .RowOperator = "=", .Value = "@USERID"})
         Dim job As ScheduleJob = NewJob(reportID, "Each user", "")
         job.OutputTypeID = 4
@@ -158,11 +154,7 @@ Public Class SchedulerTests
 
     <Fact>
     Public Sub RoleMailedAsOneGroupCarriesNoMembersUnsubscribeAddress()
-        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Group readers", "", False, False, False, True, 0)
-        For Each login As String In {"GroupA", "GroupB"}
-            User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower & ".reader@example.com", .Password = "x", .Active = True})
-            UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
-        Next
+        Dim roleID As Integer = AddRoleWithUsers("Group readers", "GroupA", "GroupB")
         Dim job As ScheduleJob = NewJob(AddReport("SchedulerGroupMail", OrdersReport), "Group mail", "")
         job.RoleID = roleID
         job.UseRoleForEmail = True
@@ -174,8 +166,8 @@ Public Class SchedulerTests
 
         RunPass()
 
-        Dim mail As String = MailsTo("groupa.reader@example.com").Single()
-        Assert.Contains("groupb.reader@example.com", mail)
+        Dim mail As String = MailsTo("groupa.user@example.com").Single()
+        Assert.Contains("groupb.user@example.com", mail)
         Dim body As String = mail.Split({"base64" & vbCrLf & vbCrLf}, StringSplitOptions.None)(1).Split({vbCrLf & vbCrLf}, StringSplitOptions.None)(0)
         Assert.Equal("Attached.", Text.Encoding.UTF8.GetString(Convert.FromBase64String(body.Replace(vbCrLf, ""))).TrimStart(ChrW(&HFEFF)))
     End Sub
@@ -183,9 +175,7 @@ Public Class SchedulerTests
     <Fact>
     Public Sub EachUserWithAnApostropheInTheLoginGetsOnlyTheirRows()
         Dim reportID As Integer = AddReport("SchedulerRowSecurityQuote", OrdersReport.Replace("South", "O'Neil"))
-        Dim roleID As Integer = SecurityRole.InsertSecurityRole("Regions quote", "", False, False, False, True, 0)
-        User.InsertUser(New User With {.UserLogin = "O'Neil", .FirstName = "O'Neil", .LastName = "", .Email = "oneil.user@example.com", .Password = "x", .Active = True})
-        UserRoles.InsertUserRole(roleID, User.GetUserByUserName("O'Neil").ID, 0, 0, "admin")
+        Dim roleID As Integer = AddRoleWithUsers("Regions quote", "O'Neil")
         RowSecurity.InsertRowSecurity(New RowSecurity With {.RoleID = roleID, .FolderID = Document.GetDocumentByID(reportID).FolderID, .Table = "Orders", .Column = "Region", .RowOperator = "=", .Value = "@USERID"})
         Dim job As ScheduleJob = NewJob(reportID, "Each user quote", "")
         job.OutputTypeID = 4

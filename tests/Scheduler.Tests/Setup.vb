@@ -41,6 +41,16 @@ Friend Module Setup
             .NextRunDate = due, .Active = True, .CreatedBy = 1}
     End Function
 
+    ''' <summary>A scheduler role with a user for each login, mailed at login.user@example.com (lower case, no apostrophe).</summary>
+    Friend Function AddRoleWithUsers(role As String, ParamArray logins As String()) As Integer
+        Dim roleID As Integer = SecurityRole.InsertSecurityRole(role, "", False, False, False, True, 0)
+        For Each login As String In logins
+            User.InsertUser(New User With {.UserLogin = login, .FirstName = login, .LastName = "", .Email = login.ToLower.Replace("'", "") & ".user@example.com", .Password = "x", .Active = True})
+            UserRoles.InsertUserRole(roleID, User.GetUserByUserName(login).ID, 0, 0, "admin")
+        Next
+        Return roleID
+    End Function
+
     ''' <summary>Waits for the next minute when this one is nearly over, so a pass starts in the minute a test set up.</summary>
     Friend Sub AwayFromMinuteEnd()
         If Date.Now.Second > 50 Then Threading.Thread.Sleep((61 - Date.Now.Second) * 1000)
