@@ -134,16 +134,8 @@ Public Class SchedulerTests
         job.UseRoleForEmail = True
         job.IsEmailReport = True
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
-        Dim constants As ReportConstant = ReportConstant.GetReportConstant()
-        constants.UseRowSecurity = True
-        ReportConstant.UpdateReportConstant(constants)
 
-        Try
-            RunPass()
-        Finally
-            constants.UseRowSecurity = False
-            ReportConstant.UpdateReportConstant(constants)
-        End Try
+        RunPassWithRowSecurity()
 
         Dim outputs As List(Of String) = ScheduleHistory.GetScheduleHistoryByJobID(jobID).Select(Function(h) File.ReadAllText(Path.Combine(OutputFolder, h.FileName))).ToList()
         Assert.Equal(2, outputs.Count)
@@ -182,16 +174,8 @@ Public Class SchedulerTests
         job.RoleID = roleID
         job.UseEachUserInRole = True
         Dim jobID As Integer = ScheduleJob.InsertScheduleJob(job)
-        Dim constants As ReportConstant = ReportConstant.GetReportConstant()
-        constants.UseRowSecurity = True
-        ReportConstant.UpdateReportConstant(constants)
 
-        Try
-            RunPass()
-        Finally
-            constants.UseRowSecurity = False
-            ReportConstant.UpdateReportConstant(constants)
-        End Try
+        RunPassWithRowSecurity()
 
         Dim output As String = File.ReadAllText(Path.Combine(OutputFolder, ScheduleHistory.GetScheduleHistoryByJobID(jobID).Single().FileName))
         Assert.Contains("O'Neil", output)

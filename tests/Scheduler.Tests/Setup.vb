@@ -73,6 +73,19 @@ Friend Module Setup
         GetType(RSScheduler.Service1).GetMethod("ScheduleHistoryCleanup", flags).Invoke(service, Nothing)
     End Sub
 
+    ''' <summary>RunPass with the report constant UseRowSecurity on, turned off again after it.</summary>
+    Friend Sub RunPassWithRowSecurity()
+        Dim constants As ReportConstant = ReportConstant.GetReportConstant()
+        constants.UseRowSecurity = True
+        ReportConstant.UpdateReportConstant(constants)
+        Try
+            RunPass()
+        Finally
+            constants.UseRowSecurity = False
+            ReportConstant.UpdateReportConstant(constants)
+        End Try
+    End Sub
+
     Friend Function MailsTo(address As String) As List(Of String)
         Return Directory.GetFiles(MailFolder, "*.eml").Where(Function(f) File.GetLastWriteTime(f) >= RunStart.AddSeconds(-1)).
             Select(Function(f) File.ReadAllText(f)).Where(Function(t) t.Contains(address)).ToList()
