@@ -888,6 +888,7 @@ Public Class Common
                 End If
 
               Loop
+              dr.Close()
 
             Else 'MyJob.UseEachUserInRole
 
@@ -1072,6 +1073,7 @@ Public Class Common
                 End If
 
               Loop
+              dr.Close()
 
             Else 'MyJob.UseEachUserInRole
 
