@@ -211,7 +211,7 @@ Public Class CRViewer
                     Dim strUniqueKey As String = DocumentOption.GetOptionValueByReportIDAndDescription(intDocID, "RSExpressUniqueKey")
                     If strUniqueKey <> strKey Then
                         Response.Redirect("ApplicationError.aspx?Error=028&Page=CRViewer.aspx")
-                        ' Under Mono the redirect does not end LoadReport; True ends it here without Page_Load's 006.
+                        ' Where the redirect does not end LoadReport, True ends it here without Page_Load's 006.
                         Return True
                     End If
                 End If
@@ -487,7 +487,8 @@ Public Class CRViewer
                 Catch
                 End Try
             End If
-            Return False
+            ' A redirect's abort ends here with True, so Page_Load adds no 006 where the abort is not raised again (as under Mono).
+            Return TypeOf ex Is System.Threading.ThreadAbortException
         End Try
     End Function
 

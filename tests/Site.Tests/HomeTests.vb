@@ -293,7 +293,7 @@ Public Class HomeTests
         Assert.Contains("<td>East</td><td>50</td>", client.Html)
 
         client.Get(link & "fedcba9876543210fedcba9876543210")
-        Assert.Contains("/ApplicationError.aspx?Error=", client.Url)
+        Assert.Contains("/ApplicationError.aspx?Error=028&", client.Url)
         Assert.DoesNotContain("<td>East</td><td>50</td>", client.Html)
     End Sub
 

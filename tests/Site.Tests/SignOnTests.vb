@@ -78,7 +78,7 @@ Public Class SignOnTests
         Assert.Contains("<td>Upland</td>", admin.Html)
         Dim visitor As New SiteClient
         visitor.Get("/crviewer.aspx?DocID=" & docID & "&User=admin")
-        Assert.Contains("/ApplicationError.aspx?Error=", visitor.Url)   ' 003, or 006 where the redirect ends LoadReport through its Catch
+        Assert.Contains("/ApplicationError.aspx?Error=003&", visitor.Url)
         Assert.DoesNotContain("<td>Upland</td>", visitor.Html)
     End Sub
 
